@@ -1,0 +1,10 @@
+namespace VELDATIX.Ribbon
+{
+    public interface IKeyNavigate
+    {
+        /// <summary>
+        /// Returns a single KeyTip, not a collection.
+        /// </summary>
+        KeyTip GetKeyTips();
+    }
+}

@@ -1,0 +1,8 @@
+Imports System.Windows
+
+Namespace Controls.UIControls
+Partial Public Class WatingControl
+
+
+End Class
+End Namespace

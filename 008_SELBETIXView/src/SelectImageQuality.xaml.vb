@@ -1,0 +1,19 @@
+Partial Public Class SelectImageQuality
+    ''' <summary>
+    ''' Stays 0 unless OK is clicked. Closing the window any other way leaves it unset.
+    ''' </summary>
+    Public Quality As Integer
+    Public Sub New()
+        Me.InitializeComponent()
+        Me.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterScreen
+        Me.WindowStyle = System.Windows.WindowStyle.ToolWindow
+        Me.Title = "Select image quality"
+        ' Add any initialization after the InitializeComponent() call.
+
+    End Sub
+    Private Sub ButtonOK_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+        Me.Quality = CInt(dudOutlineWidth.Value)
+        Me.Close()
+    End Sub
+
+End Class
