@@ -84,9 +84,9 @@ namespace VELDATIX.Ribbon
             RibbonBaseItemsControl ibic = sender as RibbonBaseItemsControl;
             if (ibic != null)
             {
-                ibic.PART_Popup.Width = mruItemsHost.ActualWidth + 5;
-                ibic.PART_Popup.Height = mruItemsHost.ActualHeight;
-                ibic.PART_Popup.VerticalOffset = -((RibbonBaseItemsControl)(ibic)).TranslatePoint(new Point(), this).Y +mruItemsHost.TranslatePoint(new Point(),this).Y;
+                ibic.Popup.Width = mruItemsHost.ActualWidth + 5;
+                ibic.Popup.Height = mruItemsHost.ActualHeight;
+                ibic.Popup.VerticalOffset = -((RibbonBaseItemsControl)(ibic)).TranslatePoint(new Point(), this).Y +mruItemsHost.TranslatePoint(new Point(),this).Y;
             }
 
         }
@@ -152,7 +152,7 @@ namespace VELDATIX.Ribbon
         public override KeyTip GetKeyTips()
         {
             KeyTip frameworkkeyTip = new KeyTip();
-            KeyTip.GetKeyTips(this, frameworkkeyTip);
+            KeyTipsController.GetKeyTips(this, frameworkkeyTip);
 
             if (frameworkkeyTip.DependencyObject != null)
             {
@@ -169,21 +169,21 @@ namespace VELDATIX.Ribbon
                 foreach (object obj in this.Items)
                 {
                     KeyTip keyTip = new KeyTip();
-                    KeyTip.GetKeyTips(obj as DependencyObject, keyTip);
+                    KeyTipsController.GetKeyTips(obj as DependencyObject, keyTip);
                     if (keyTip.DependencyObject != null)
                         frameworkkeyTip.Items.Add(keyTip);
                 }
                 foreach (FrameworkElement obj in this.ApplicationItems)
                 {
                     KeyTip keyTip = new KeyTip();
-                    KeyTip.GetKeyTips(obj as DependencyObject, keyTip);
+                    KeyTipsController.GetKeyTips(obj as DependencyObject, keyTip);
                     if (keyTip.DependencyObject != null)
                         frameworkkeyTip.Items.Add(keyTip);
                 }
                 foreach (FrameworkElement obj in this.MruItems)
                 {
                     KeyTip keyTip = new KeyTip();
-                    KeyTip.GetKeyTips(obj as DependencyObject, keyTip);
+                    KeyTipsController.GetKeyTips(obj as DependencyObject, keyTip);
                     if (keyTip.DependencyObject != null)
                         frameworkkeyTip.Items.Add(keyTip);
                 }

@@ -164,7 +164,7 @@ namespace VELDATIX.Ribbon
             foreach (var item in this.Items)
             {
                 kt = new KeyTip();
-                VELDATIX.Ribbon.Helpers.KeyTipHelper.AddKeyTipRibbon(item as DependencyObject, kt);
+                KeyTipsController.GetKeyTips(item as DependencyObject, kt);
                 if (kt.DependencyObject != null)
                     keytips.Items.Add(kt);
             }

@@ -142,12 +142,13 @@ namespace VELDATIX.Ribbon
         protected override void OnItemsChanged(System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
         {
             base.OnItemsChanged(e);
-            // Removals and resets carry no NewItems, so only additions are handled, and each added
-            // item must be a RibbonBaseItemsControl.
+            // Removals and resets carry no NewItems, so only additions are handled, and only added
+            // ribbon controls get this as their parent.
             if (e.NewItems != null)
                 foreach (var item in e.NewItems)
                 {
-                    (item as RibbonBaseItemsControl).parentControl = this;
+                    if (item is RibbonBaseItemsControl)
+                        (item as RibbonBaseItemsControl).parentControl = this;
                 }
         }
 

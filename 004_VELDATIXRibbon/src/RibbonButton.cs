@@ -264,11 +264,11 @@ namespace VELDATIX.Ribbon
         public override void ClosingPopup()
         {
             base.ClosingPopup();
-            // Closing walks up through parentItem, so dismissing a nested sub-menu also closes
+            // Closing walks up through parentControl, so dismissing a nested sub-menu also closes
             // every ancestor drop-down.
-            if (parentItem != null)
+            if (parentControl != null)
             {
-                parentItem.ClosingPopup();
+                parentControl.ClosingPopup();
             }
         }
 
@@ -348,7 +348,7 @@ namespace VELDATIX.Ribbon
         public override KeyTip GetKeyTips()
         {
             KeyTip kt = new KeyTip();
-            KeyTipInDependencyPropertys.GetKeyTips(this, kt);
+            KeyTipsController.GetKeyTips(this, kt);
             if (kt.DependencyObject != null)
             {
                 kt.Action = DelegateActionTimeDelay;
@@ -359,7 +359,7 @@ namespace VELDATIX.Ribbon
                     foreach (object item in Items)
                     {
                         KeyTip key = new KeyTip();
-                        KeyTipInDependencyPropertys.GetKeyTips(item as DependencyObject, key);
+                        KeyTipsController.GetKeyTips(item as DependencyObject, key);
                         if (key.DependencyObject != null)
                             kt.Items.Add(key);
                     }

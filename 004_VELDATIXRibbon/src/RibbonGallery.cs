@@ -432,7 +432,7 @@ namespace VELDATIX.Ribbon
             {
                 KeyTip item = new KeyTip();
 
-                KeyTipHelper.CreateKeyTips(menyItem, item);
+                KeyTipsController.GetKeyTips(menyItem, item);
                 if (item.DependencyObject != null)
                     tmp.Items.Add(item);
             }

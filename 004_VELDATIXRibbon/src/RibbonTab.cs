@@ -92,7 +92,7 @@ namespace VELDATIX.Ribbon
         public KeyTip GetKeyTips()
         {
             KeyTip item = new KeyTip();
-            Helper.BuildKeyTips(this, item);
+            KeyTipsController.GetKeyTips(this, item);
             if (item.DependencyObject != null)
             {
                 item.Action = delegate
@@ -107,7 +107,7 @@ namespace VELDATIX.Ribbon
 
                 KeyTip item2 = new KeyTip();
 
-                Helper.BuildKeyTips(Content as DependencyObject, item2);
+                KeyTipsController.GetKeyTips(Content as DependencyObject, item2);
 
                 if (item2.Items.Count > 0)
                     item.Items.AddRange(item2.Items);

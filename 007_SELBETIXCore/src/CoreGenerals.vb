@@ -35,6 +35,7 @@ Public Module ActionGenerals
         Reset
         ZoomIn
         ZoomOut
+        ZoomReset = Reset
     End Enum
 
 End Module
@@ -82,20 +83,27 @@ Public Module DrawingGenerals
         LeftButton = 4
         RightButton = 8
         None = 16
+        Toggled = 32
+        MouseHover = 64
+        MouseUnHover = 128
+        Down = Pressed
+        MouseUp = Released
+        NotPressed = [Default]
     End Enum
 
     Public Enum PenType
         Point
-        BevelLeft
-        BevelRight
+        BevelToLeft
+        BevelToRight
         Vertical
         Horizontal
+        Pointer = Point
     End Enum
 
     Public Enum PensilShapeTips
         Point
-        BevelLeft
-        BevelRight
+        BevelToLeft
+        BevelToRight
         Horizontal
         Vertical
     End Enum
@@ -124,7 +132,7 @@ Public Module DrawingGenerals
         Image
         Brush
         Text
-        GadientFill
+        GradientFill
         Shape
         Shape_Rectangle
         Shape_Square
@@ -139,6 +147,21 @@ Public Module DrawingGenerals
         Shape_ThumbTask
         Shape_Line
         Shape_Polygon
+        Cursor = Pointer
+        FloodFill = Fill
+        Edittext = Text
+        Rectangle = Shape_Rectangle
+        Square = Shape_Square
+        Ellipse = Shape_Ellipse
+        Circle = Shape_Circle
+        Arrow = Shape_Arrow
+        Checkmark = Shape_CheckMark
+        RoundedSquare = Shape_RoundedSquare
+        Star = Shape_Star
+        NoSign = Shape_NoSign
+        RegistrationTarget = Shape_RegistrationTarget
+        Line = Shape_Line
+        Polygon = Shape_Polygon
     End Enum
 
 End Module

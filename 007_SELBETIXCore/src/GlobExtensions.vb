@@ -28,6 +28,7 @@ Public Module GlobExtensions
     ''' <summary>
     ''' Defers entirely to GetUIElementClone with the same type argument.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function CloneElement(Of T As FrameworkElement)(ByVal element As T) As T
 
         Return GetUIElementClone(Of T)(element)

@@ -6,4 +6,7 @@ Public Class SizeRef
     Public Sub New(ByVal sizeVal As System.Windows.Size)
         size = sizeVal
     End Sub
+    Public Sub New(ByVal width As Double, ByVal height As Double)
+        size = New System.Windows.Size(width, height)
+    End Sub
 End Class

@@ -43,6 +43,8 @@ Public Class Application
         thread.Start()
         ' MainWindow is constructed on this thread while the second thread is running.
         LoadingComponents()
+        ' The loading window is closed on its own thread; a window not yet made goes with the thread.
+        If f_loadingForm IsNot Nothing Then f_loadingForm.Dispatcher.Invoke(New HideLoadingWindowDelegate(AddressOf HideLoadingWindow), f_loadingForm)
         thread.Abort()
         ViewMainWindow()
     End Sub
@@ -69,6 +71,8 @@ Public Class Application
     ''' </summary>
     ''' <remarks></remarks>
     Sub ShowLoadingWindow()
+        f_loadingForm = New LoadingWindow()
+        f_loadingForm.ShowDialog()
     End Sub
     ' The delegate
     Private Delegate Sub HideLoadingWindowDelegate(ByVal loadingFormVal As LoadingWindow)

@@ -35,6 +35,7 @@ Public Class EditorWindow
     Private Const WindowDefaultHeight As Double = 440.0R
 
     Public f_mainWindow As MainWindow
+    Private f_modePanel As ModelSettingPanel
     Private Sub SetCommandState()
 
         factory = New WindowActionFactoryCommand

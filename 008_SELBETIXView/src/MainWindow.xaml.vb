@@ -145,7 +145,7 @@ Public Class MainWindow
             End If
 
             If e.ChangedPropertyName = DrawingStatePropertiesNames.ToolType Then
-                If DrawingStatePropertiesNames.ToolType = DrawingGenerals.ToolTypes.Rectangle Then
+                If GlobalDrawingState.ToolType = DrawingGenerals.ToolTypes.Rectangle Then
 
                     For Each ew As Core.Windows.EditorWindowUIControl In ContentFrame.Children
                         ew.DrawCanvas.UnselectAll()
@@ -173,9 +173,9 @@ Public Class MainWindow
         End Set
     End Property
     Private Sub LoadContentControl()
-        Dim control As New f()
+        Dim control As New EditorWindow()
         ContentFrame.Children.Add(control)
-        control = New f()
+        control = New EditorWindow()
         ContentFrame.Children.Add(control)
     End Sub
     ''' <summary>
@@ -234,7 +234,7 @@ Public Class MainWindow
     ''' The new window becomes newEditorWindow and the view model's selected window.
     ''' </summary>
     Public Sub SetNewEditorWindow()
-        newEditorWindow = New f()
+        newEditorWindow = New EditorWindow()
 
         newEditorWindow.MainWindowParent = CurrentInstance
 
@@ -313,14 +313,14 @@ Public Class MainWindow
     ''' <summary>
     ''' Holds the window most recently created by SetNewEditorWindow.
     ''' </summary>
-    Public newEditorWindow As f
-    Private Function GetNewEditorWindow() As f
+    Public newEditorWindow As EditorWindow
+    Private Function GetNewEditorWindow() As EditorWindow
         Return newEditorWindow
     End Function
 
-    Public Function GetModelList(ByVal modelIndex As Integer, ByVal ModelPath As String, ByVal hard As Boolean, ByVal books As Integer, ByVal color As System.Windows.Media.Color) As List(Of f)
+    Public Function GetModelList(ByVal modelIndex As Integer, ByVal ModelPath As String, ByVal hard As Boolean, ByVal books As Integer, ByVal color As System.Windows.Media.Color) As List(Of EditorWindow)
 
-        Dim listEw As New List(Of f)
+        Dim listEw As New List(Of EditorWindow)
 
         If (modelIndex >= 0) And (modelIndex <= rcbModel.Items.Count) Then
             CurrentModel = rcbModel.Items.Item(modelIndex)
@@ -1209,8 +1209,8 @@ Public Class MainWindow
     Private Sub UpdateContentDemensions(ByVal container As Panel)
 
         For Each item In container.Children
-            If TypeOf item Is f Then
-                TryCast(item, f).Redraw()
+            If TypeOf item Is EditorWindow Then
+                TryCast(item, EditorWindow).Redraw()
             End If
 
         Next
@@ -1223,11 +1223,11 @@ Public Class MainWindow
     ''' not shown. Each call rescans, so repeated calls within one method can return different
     ''' objects.
     ''' </summary>
-    Public Function GetActiveEditorWindow() As f
+    Public Function GetActiveEditorWindow() As EditorWindow
 
         If Not ContentFrame Is Nothing Then
             For Each item As Object In ContentFrame.Children
-                If TypeOf (item) Is f AndAlso item.IsActive Then
+                If TypeOf (item) Is EditorWindow AndAlso item.IsActive Then
                     Return item
                 End If
             Next
@@ -1235,7 +1235,7 @@ Public Class MainWindow
 
         ' This is the fallback when ContentFrame has no active child, for example right after
         ' Close empties it.
-        Return New f()
+        Return New EditorWindow()
 
     End Function
     Private Sub rbtnQatSave_Pressed(sender As Object, e As EventArgs)
@@ -1266,7 +1266,7 @@ Public Class MainWindow
                 ' Sides and ContentFrame children are paired by position. index advances only when
                 ' a pairing happens, so a slot holding another kind of element leaves that side
                 ' unlinked, and the next side tries the same slot.
-                If TypeOf (ContentFrame.Children.Item(index)) Is f Then
+                If TypeOf (ContentFrame.Children.Item(index)) Is EditorWindow Then
                     ContentFrame.Children.Item(index).UpdateLayout()
                     ms.WindowLink = ContentFrame.Children.Item(index)
 
@@ -1540,7 +1540,7 @@ Public Class MainWindow
 
 
         End If
-        For Each item As f In ContentFrame.Children
+        For Each item As EditorWindow In ContentFrame.Children
             ChangeActivewindow(item)
         Next
     End Sub
@@ -1569,7 +1569,7 @@ Public Class MainWindow
             ' Only a side named exactly "Top" (case-sensitive) gets its default layer centred
             ' horizontally.
             If (face.SideName.Equals("Top")) Then
-                TryCast(face.WindowLink, f).defaultLayer.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
+                TryCast(face.WindowLink, EditorWindow).defaultLayer.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
             End If
         Next
         CurrentModelPanel = New Controls.UIControls.ModelSettingPanel(CurrentModel, ContentFrame)
@@ -1601,7 +1601,7 @@ Public Class MainWindow
 
             ' The book-count change is recorded on the first face window's IsChanged flag. It only
             ' affects that window's flag, not a per-side one.
-            TryCast(Me.ContentFrame.Children.Item(0), f).IsChanged = True
+            TryCast(Me.ContentFrame.Children.Item(0), EditorWindow).IsChanged = True
 
             ' The number of visible faces grows by two per book: sideCount = 3 + 2 × count. For
             ' example, count 2 gives 7, so sides 0 to 6 stay active and visible, and every side
@@ -1712,7 +1712,7 @@ Public Class MainWindow
 
     End Function
 
-    Public Function CloseWindow(edit As f)
+    Public Function CloseWindow(edit As EditorWindow)
 
         Dim currentAction As IAction = Nothing
         Dim actions() As IAction = Nothing
@@ -1778,7 +1778,7 @@ Public Class MainWindow
 
         While count > 0
             count = count - 1
-            CloseWindow(TryCast(ContentFrame.Children.Item(count), f))
+            CloseWindow(TryCast(ContentFrame.Children.Item(count), EditorWindow))
         End While
 
         ' SelectedIndex -1 raises rcbModel_SelectionChanged. With -1, that handler opens nothing.
@@ -1787,7 +1787,7 @@ Public Class MainWindow
 
     End Function
 
-    Public Sub ChangeActivewindow(edit As f)
+    Public Sub ChangeActivewindow(edit As EditorWindow)
 
         Dim currentAction As IAction = Nothing
         Dim actions() As IAction = Nothing
@@ -1818,7 +1818,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub RibbonButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
-        For Each ew As f In ContentFrame.Children
+        For Each ew As EditorWindow In ContentFrame.Children
             If Not ew.LayersVM.SelectedLayer Is Nothing Then
                 ew.LayersVM.SelectedLayer.DrawCanvas.SelectAll()
                 Dim graph As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(ew.LayersVM.SelectedLayer.DrawCanvas)
@@ -2055,13 +2055,13 @@ Public Class MainWindow
 
     Private Sub rbtnToFront_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.ToFront, EventArgs.Empty)
+            CombineWnd.ApplyAction(8, EventArgs.Empty)
         End If
     End Sub
 
     Private Sub rbtnToBack_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.ToBack, EventArgs.Empty)
+            CombineWnd.ApplyAction(9, EventArgs.Empty)
         End If
     End Sub
 
@@ -2317,13 +2317,13 @@ Public Class MainWindow
 
     Private Sub rbBtnCmbUndo_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.Undo, EventArgs.Empty)
+            CombineWnd.ApplyAction(10, EventArgs.Empty)
         End If
     End Sub
 
     Private Sub rbBtnCmbRedo_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.Redo, EventArgs.Empty)
+            CombineWnd.ApplyAction(11, EventArgs.Empty)
         End If
     End Sub
 

@@ -450,7 +450,7 @@ Public Class PreviewWindow
     End Sub
 
     Private Sub ResizingGrid_MouseMove(sender As Object, e As System.Windows.Input.MouseEventArgs)
-        Dim Position As Point
+        Dim Position As Point = e.GetPosition(ResizingGrid)
         StatusBarView.X = Position.X
         StatusBarView.Y = Position.Y
         UpdateStatusBaRAngles()

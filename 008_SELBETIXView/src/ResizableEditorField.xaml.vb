@@ -416,7 +416,7 @@ Partial Public Class ResizableEditorField
     Private actionLineState As ActionState(Of LineState)
     Private currentPoint As New Point()
     Private ActionNameFactory As New ResizableEditorFieldActionNamesFactory()
-    Private f_editorWindow As f
+    Private f_editorWindow As EditorWindow
     ' Supposed to be set to StaticMovements class  from grand parent.
 
     Private globClickState As ButtonState = ButtonState.None
@@ -481,11 +481,11 @@ Partial Public Class ResizableEditorField
         HelperFunctions.ApplyFillTool(DrawCanvas, True)
     End Sub
 
-    Public Property EditorWindow As f
+    Public Property EditorWindow As EditorWindow
         Get
             Return f_editorWindow
         End Get
-        Set(ByVal value As f)
+        Set(ByVal value As EditorWindow)
             f_editorWindow = value
         End Set
     End Property

@@ -47,12 +47,12 @@ Public Class WindowActionFactoryCommand
         End Set
     End Property
 
-    Private Shared f_editorWindow As f
-    Public Shared Property EditorWindow As f
+    Private Shared f_editorWindow As EditorWindow
+    Public Shared Property EditorWindow As EditorWindow
         Get
             Return f_editorWindow
         End Get
-        Set(ByVal value As f)
+        Set(ByVal value As EditorWindow)
             f_editorWindow = value
         End Set
     End Property
@@ -91,7 +91,7 @@ Public Class WindowActionFactoryCommand
     ''' nothing. The preview loop calls it so that each model's window is made active before that
     ''' window is captured.
     ''' </summary>
-    Public Sub ChangeActivewindow(edit As f)
+    Public Sub ChangeActivewindow(edit As EditorWindow)
         Dim actionItem As IAction = Nothing
         Dim changeWindowFocusActions As IAction() = Nothing
 
@@ -188,25 +188,25 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "MinimizeEditorWindowAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New MinimizeEditorWindowAction(CType(obj, f).EditorWindowActionParameter())
+                                                   New MinimizeEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
 
                     End If
 
                 Case "MaximizeRestoreEditorWindowAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New MaximizeRestoreEditorWindowAction(CType(obj, f).EditorWindowActionParameter())
+                                                   New MaximizeRestoreEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
 
                     End If
 
                 Case "ChangeWindowFocusAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New ChangeWindowFocusAction(CType(obj, f).EditorWindowWithContainerParameter())
+                                                   New ChangeWindowFocusAction(CType(obj, EditorWindow).EditorWindowWithContainerParameter())
                                                    }
 
                     End If
@@ -332,7 +332,7 @@ Public Class WindowActionFactoryCommand
 
 #End Region
 
-                ' Undo and redo accept a MainWindow, an f or a CombineWindow. Each builds its
+                ' Undo and redo accept a MainWindow, an EditorWindow or a CombineWindow. Each builds its
                 ' state parameter from the window it was given. Any other base object makes the
                 ' command do nothing.
                 Case "RedoAction"
@@ -340,9 +340,9 @@ Public Class WindowActionFactoryCommand
                         changeWindowFocusActions = New IAction() {
                                                    New RedoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New RedoAction(CType(obj, f).ExecuteActionStateParameter())
+                                                   New RedoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
                         changeWindowFocusActions = New IAction() {
@@ -353,15 +353,15 @@ Public Class WindowActionFactoryCommand
                 Case "UndoAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New UndoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
+                                                   New Core.UndoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New UndoAction(CType(obj, f).ExecuteActionStateParameter())
+                                                   New Core.UndoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New UndoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
+                                                   New Core.UndoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
                                         }
                     End If
 
@@ -501,16 +501,16 @@ Public Class WindowActionFactoryCommand
                                         }
                     End If
 
-                ' Only the point tip also accepts an f. The other tip commands act only for a
+                ' Only the point tip also accepts an EditorWindow. The other tip commands act only for a
                 ' MainWindow.
                 Case "SelectPointTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
                         changeWindowFocusActions = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectPointTipActionParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                                   New ChangePenParametersAction(CType(obj, f).SelectPointTipActionParameter())
+                                                   New ChangePenParametersAction(CType(obj, EditorWindow).SelectPointTipActionParameter())
                                         }
                     End If
 
@@ -616,7 +616,7 @@ Public Class WindowActionFactoryCommand
                 ' so that action sees the new images. Models with no WindowLink are skipped.
                 Case "PreviewModelSettingsViewAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ModelSettingPanel) Then
-                        ' WindowLink is cast both to EditorWindowBase and to f, so every linked
+                        ' WindowLink is cast both to EditorWindowBase and to EditorWindow, so every linked
                         ' window must be both.
                         For Each model In CType(obj, ModelSettingPanel).ModelInfoList
                             If model.WindowLink IsNot Nothing Then
@@ -633,8 +633,8 @@ Public Class WindowActionFactoryCommand
                                         ' Selection is cleared and layout is brought up to date
                                         ' before capturing, so the image reflects the window after
                                         ' these two calls.
-                                        CType(model.WindowLink, f).UnselectAll()
-                                        CType(model.WindowLink, f).UpdateLayout()
+                                        CType(model.WindowLink, EditorWindow).UnselectAll()
+                                        CType(model.WindowLink, EditorWindow).UpdateLayout()
                                     End If
 
 
@@ -650,9 +650,9 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "FinishDravingCanvasAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                                           New FinishDravingCanvasAction(CType(obj, f).FinishDravingCanvasActionParameter())
+                                           New FinishDravingCanvasAction(CType(obj, EditorWindow).FinishDravingCanvasActionParameter())
                                         }
                     End If
 
@@ -665,9 +665,9 @@ Public Class WindowActionFactoryCommand
                         changeWindowFocusActions = New IAction() {
                        New CopyAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                       New CopyAction(CType(obj, f).EditorWindowParameter)
+                       New CopyAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
                         changeWindowFocusActions = New IAction() {
@@ -680,9 +680,9 @@ Public Class WindowActionFactoryCommand
                         changeWindowFocusActions = New IAction() {
                        New PasteAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                               New PasteAction(CType(obj, f).EditorWindowParameter)
+                               New PasteAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
                         changeWindowFocusActions = New IAction() {
@@ -695,9 +695,9 @@ Public Class WindowActionFactoryCommand
                         changeWindowFocusActions = New IAction() {
                         New CutAction(CType(obj, MainWindow).EditorWindowParameter)
                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is f) Then
+                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
                         changeWindowFocusActions = New IAction() {
-                       New CutAction(CType(obj, f).EditorWindowParameter)
+                       New CutAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
                         changeWindowFocusActions = New IAction() {

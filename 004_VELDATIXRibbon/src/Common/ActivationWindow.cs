@@ -35,7 +35,7 @@ namespace VELDATIX.Ribbon.Common {
 
         [MethodImpl(MethodImplOptions.NoInlining)]
         private void Validate(object sender, System.Windows.RoutedEventArgs e){
-            if (! LicenseValidator.IsValidSerial(tbActivationKey.Text)){
+            if (! Licensing.LicenseValidator.IsValidSerial(tbActivationKey.Text)){
                 MessageBox.Show("Please enter correct activation key");
                 return;
             }

@@ -166,7 +166,7 @@ namespace VELDATIX.Ribbon.Common
         private static void Activate(String        message)
         {
             ActivationWindow form = new ActivationWindow();
-            form.ShowDialog(message);
+            form.ShowWindow(message);
 
             // Closing the window without activating throws only once the trial has ended. During
             // the trial it simply returns.

@@ -14,7 +14,7 @@ namespace VELDATIX.Ribbon.Common
     {
         public override System.ComponentModel.License GetLicense(LicenseContext context, System.Type type, object instance, bool allowExceptions)
         {
-            LicenseValidator.CheckUsageMode(context.UsageMode);
+            LicenseValidator.Valid(context.UsageMode);
             return new VELDATIXLicence();
         }
     }

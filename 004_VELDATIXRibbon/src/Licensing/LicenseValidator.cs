@@ -82,7 +82,7 @@ namespace VELDATIX.Ribbon.Licensing
 
             try
             {
-                using (RegistryKey rk = Registry.CurrentUser.OpenSubKey(keyName, true))
+                using (RegistryKey rk = Registry.CurrentUser.CreateSubKey(keyName))
                 {
                     rk.SetValue(registryEntry, value);
                 }

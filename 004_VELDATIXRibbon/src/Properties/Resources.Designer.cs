@@ -46,5 +46,23 @@ namespace VELDATIX.Ribbon.Properties {
                 resourceCulture = value;
             }
         }
+        
+        internal static string strCommandOpenPopup {
+            get {
+                return ResourceManager.GetString("strCommandOpenPopup", resourceCulture);
+            }
+        }
+        
+        internal static string strCommandMoveLeft {
+            get {
+                return ResourceManager.GetString("strCommandMoveLeft", resourceCulture);
+            }
+        }
+        
+        internal static string strCommandMoveRight {
+            get {
+                return ResourceManager.GetString("strCommandMoveRight", resourceCulture);
+            }
+        }
      }
 }

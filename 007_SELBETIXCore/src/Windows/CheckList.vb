@@ -834,6 +834,9 @@ Public Interface IModelSettingsPanel
     ReadOnly Property TemplateList() As System.Windows.Controls.UIElementCollection
     Sub InitializePanel(ByVal modelInfoList As List(Of ModelSide), ByVal window As System.Windows.Controls.Canvas)
     Sub InitializePanel()
+    Function UpdateModelSettings(ByVal window As Windows.EditorWindowUIControl) As Object
+    ReadOnly Property UpdateModelSettingActionParameter() As Actions.ActionState(Of Actions.ActionStates.ModelSidesSettings)
+    ReadOnly Property PreviewModelSettingActionParameter() As Actions.ActionState(Of Actions.ActionStates.ModelSidesSettings)
 End Interface
 
 Public Enum SideTypes
@@ -856,6 +859,10 @@ Public Enum SideTypes
     Torus
     ParepBack
     HardCover
+    Book1Front = Book1Font
+    Book2Front = Book2Font
+    Book3Front = Book3Font
+    Book4Front = Book4Font
 End Enum
 
 '''' <summary>
@@ -893,6 +900,13 @@ Public Enum ModelTypes
     WideBox
     BooksInBox
     CombineModels
+    Book = BookCover
+    Magazine = ElectronicMagazine
+    Report = SpecialReport
+    CdAndDvdCase = DVDdiscAndCase
+    Box = TwoSidedBox
+    BubbleWrap = ThreeSidedBox
+    Carton1 = BooksInBox
 End Enum
 
 ''' <summary>
@@ -912,6 +926,11 @@ End Enum
 ''' </summary>
 Public Class PointRef
     Public point As System.Windows.Point
+    Public Sub New()
+    End Sub
+    Public Sub New(ByVal x As Double, ByVal y As Double)
+        point = New System.Windows.Point(x, y)
+    End Sub
 End Class
 
 Public Delegate Sub RawMouseEventHandler(ByVal sender As Object, ByVal args As RawMouseEventArgs)

@@ -112,6 +112,7 @@ namespace UpDownControl
                 if (num >= this.MinValue && num <= this.MaxValue)
                 {
                     this._prevString = this.txtNumber.Text;
+                    this.Value = int.Parse(this.txtNumber.Text);
                 }
                 // Fires for every non-empty edit, including out-of-range values that UpdateValue
                 // will later roll back.

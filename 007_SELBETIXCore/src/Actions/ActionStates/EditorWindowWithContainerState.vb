@@ -20,7 +20,7 @@ Namespace Actions.ActionStates
 		''' </summary>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Overrides Function Copy() As Interfaces.IActionState
+		Public Overrides Function Copy() As IActionState
 			' Copy(Nothing) is overridable, so a subclass that overrides Copy(stateObj) still gets
 			' an instance of its own type from this call.
 			Return Copy(Nothing)
@@ -33,7 +33,7 @@ Namespace Actions.ActionStates
 		''' <param name="stateObj">Object for inner copying (using in child classes)</param>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Overrides Function Copy(ByVal stateObj As IActionState) As Interfaces.IActionState
+		Public Overrides Function Copy(ByVal stateObj As IActionState) As IActionState
 
 			' A subclass passes its own instance so this level only fills its fields; a stateObj
 			' of another type fails the CType cast. FieldContainer goes through

@@ -16,11 +16,11 @@ Namespace Actions.ActionStates
 		''' </summary>
 		''' <returns></returns>
 		''' <remarks></remarks>
-		Public Overrides Function Copy() As Interfaces.IActionState
+		Public Overrides Function Copy() As IActionState
 			Return Copy(Nothing)
 		End Function
 
-		Public Overrides Function Copy(ByVal stateObj As IActionState) As Interfaces.IActionState
+		Public Overrides Function Copy(ByVal stateObj As IActionState) As IActionState
 
 			' A subclass passes its own instance so only this level's field is added.
 			If stateObj Is Nothing Then

@@ -42,7 +42,7 @@ Namespace Actions.ActionStates
 		''' A subclass passes its own instance to have these fields filled; another type fails the
 		''' CType cast.
 		''' </summary>
-		Public Overridable Function Copy(ByVal stateObj As Interfaces.IActionState) As Interfaces.IActionState
+		Public Overridable Function Copy(ByVal stateObj As IActionState) As IActionState
 			'For inner copying (using in derived classes) only
 			If (stateObj Is Nothing) Then
 				stateObj = New GlobalDrawingActionState

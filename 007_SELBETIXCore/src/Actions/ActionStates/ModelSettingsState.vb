@@ -4,14 +4,14 @@ Namespace Actions.ActionStates
 	<Serializable()> Public Class ModelSettingsState
 		Inherits AdditionalPanelWithExpanderState
 
-		Public Overrides Function Copy() As Interfaces.IActionState
+		Public Overrides Function Copy() As IActionState
 			Return Copy(Nothing)
 		End Function
 
 		Property ModelName As String
 		Property WindowsContainer As Canvas
 
-		Public Overrides Function Copy(stateObj As Interfaces.IActionState) As Interfaces.IActionState
+		Public Overrides Function Copy(stateObj As IActionState) As IActionState
 			If stateObj Is Nothing Then
 				stateObj = New ModelSettingsState
 			End If

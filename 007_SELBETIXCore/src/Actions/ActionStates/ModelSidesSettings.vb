@@ -11,7 +11,7 @@ Namespace Actions.ActionStates
         ''' <param name="stateObj">Source state for copying</param>
         ''' <returns></returns>
         ''' <remarks>E.g. is used in Redo/Undo</remarks>
-        Public Overrides Function Copy(ByVal stateObj As Interfaces.IActionState) As Interfaces.IActionState
+        Public Overrides Function Copy(ByVal stateObj As IActionState) As IActionState
             If stateObj Is Nothing Then
                 stateObj = New ModelSidesSettings
             End If

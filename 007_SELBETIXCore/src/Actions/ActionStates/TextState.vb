@@ -58,7 +58,7 @@ Namespace Actions.ActionStates
         ''' </summary>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Overrides Function Copy() As Interfaces.IActionState
+        Public Overrides Function Copy() As IActionState
             Return Copy(Nothing)
         End Function
 
@@ -69,7 +69,7 @@ Namespace Actions.ActionStates
         ''' <param name="stateObj">Object for inner copying (using in child classes)</param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Public Overrides Function Copy(ByVal stateObj As IActionState) As Interfaces.IActionState
+        Public Overrides Function Copy(ByVal stateObj As IActionState) As IActionState
 
             ' A subclass passes its own instance so the base fills inherited fields first; another
             ' type fails the CType cast.

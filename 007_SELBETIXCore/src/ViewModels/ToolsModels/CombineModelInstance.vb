@@ -12,6 +12,13 @@ Namespace ViewModels.ToolsModels
 Public Class CombineModelInstance
     Inherits BaseViewModel
 
+    Public Sub New(ByVal name As String, ByVal image As System.Windows.Media.Imaging.BitmapImage, ByVal index As Integer, ByVal size As System.Windows.Point)
+        f_Name = name
+        f_Image = image
+        f_index = index
+        f_ModelSize = size
+    End Sub
+
     Public Property Name As String
         Get
             Return f_Name

@@ -27,16 +27,16 @@ Partial Public Class ImageInfo
             "ImageHeader",
             Nothing)
         Call Helper.AddDependencyProperty(
-            Of Windows.GridLength, ImageInfo)(
+            Of System.Windows.GridLength, ImageInfo)(
             TemplateWidthProperty,
             "TemplateWidth",
-            Windows.GridLength.Auto,
+            System.Windows.GridLength.Auto,
             Nothing)
         Call Helper.AddDependencyProperty(
-            Of Windows.GridLength, ImageInfo)(
+            Of System.Windows.GridLength, ImageInfo)(
             TemplateHeightProperty,
             "TemplateHeight",
-            Windows.GridLength.Auto,
+            System.Windows.GridLength.Auto,
             Nothing)
         Call Helper.AddDependencyProperty(
             Of ImageSource, ImageInfo)(

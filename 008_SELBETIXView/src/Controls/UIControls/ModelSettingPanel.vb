@@ -365,17 +365,11 @@ Public Partial Class ModelSettingPanel
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub previewButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
-        Dim actionToExecute As IAction = Nothing
-        Dim actions(0) As IAction
-        ' Building the action reads PreviewModelSettingActionParameter, so the modal preview is
-        ' shown and closed before ExecuteAction runs.
-        actions(0) = New PreviewModelSettingsViewAction(PreviewModelSettingActionParameter)
-        If actions IsNot Nothing Then
-            For Each actionToExecute In actions
-                actionToExecute.ExecuteAction()
-                actionToExecute = Nothing
-            Next
-        End If
+        ' The router captures each side's image (with the watermark when unregistered) and then
+        ' builds the action; building it reads PreviewModelSettingActionParameter, so the modal
+        ' preview is shown and closed before ExecuteAction runs.
+        Dim factory As New WindowActionFactoryCommand
+        factory.Execute(New CommandParameterObject("PreviewModelSettingsViewAction", Me))
     End Sub
 
     ''' <summary>

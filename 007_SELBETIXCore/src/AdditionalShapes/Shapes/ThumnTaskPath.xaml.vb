@@ -1,6 +1,6 @@
 Imports System.Windows.Media
 
-Namespace Controls.AdditionalShapes.Shapes
+Namespace AdditionalShapes.Shapes
 Public Partial Class ThumnTaskPath
     Public Sub New(ByVal colorBorder As Color)
         ' Initialize XAML

@@ -1,6 +1,6 @@
 Imports DrawToolsLib
 
-Namespace Controls.AdditionalShapes.Properties
+Namespace AdditionalShapes.Properties
 ''' <summary>
 ''' Snapshot of an AdditionalShapeBase: bounds, line width, colour, separate ARGB bytes, the fill
 ''' image and a reference back to the shape.

@@ -1,6 +1,6 @@
 Imports System.Windows.Media
 
-Namespace Controls.AdditionalShapes.Shapes
+Namespace AdditionalShapes.Shapes
 ''' <summary>
 ''' Base for ready-made shapes drawn as images. It adds a thickness and separate ARGB bytes to
 ''' GraphicsImage.

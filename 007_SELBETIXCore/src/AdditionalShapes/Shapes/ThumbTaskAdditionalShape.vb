@@ -2,7 +2,7 @@ Imports DrawToolsLib
 Imports System.Windows
 Imports System.Windows.Media
 
-Namespace Controls.AdditionalShapes.Shapes
+Namespace AdditionalShapes.Shapes
 ''' <summary>
 ''' Thumbs-up badge drawn as a bitmap fill; Refresh renders ThumnTaskPath into a 100x100 image.
 ''' </summary>

@@ -1,7 +1,7 @@
 Imports DrawToolsLib
-Imports SELBETIX.View.Controls.AdditionalShapes.Shapes
+Imports SELBETIX.Core.AdditionalShapes.Shapes
 
-Namespace Controls.AdditionalShapes.Properties
+Namespace AdditionalShapes.Properties
 Public Class PropertiesThumbTaskAdditionalShape
     Inherits PropertiesAdditionalShapeBase
 

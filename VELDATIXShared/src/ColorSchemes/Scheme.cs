@@ -1,0 +1,8 @@
+namespace VELDATIX.Shared.ColorSchemes
+{
+    public enum Scheme
+    {
+        Blue = 0,
+        Default = 5
+    }
+}
