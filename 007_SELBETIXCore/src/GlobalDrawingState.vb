@@ -124,6 +124,8 @@ Public Module GlobalDrawingState
             Dim tool As GraphicsText = TryCast(NewTool, GraphicsText)
             TextModel.FontSize = Integer.Parse(tool.TextFontSize.ToString())
             TextModel.Font = New System.Windows.Media.FontFamily(tool.TextFontFamilyName)
+            ' Unset first, so taking over the new text's corner moves nothing (see textModel_Move).
+            f_Position = New Point(0, 0)
             TextModel.XPositon = tool.Left
             TextModel.YPositon = tool.Top
             ' Records the text's corner so that later Move deltas are measured from it.

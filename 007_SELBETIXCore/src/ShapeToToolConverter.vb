@@ -9,58 +9,54 @@ Public Class ShapeToToolConverter
 
 
     ''' <summary>
-    ''' Maps by the numeric value of ToolTypes, not by its name, so renumbering that enum
-    ''' changes the result with no compile error. 0, 3, unlisted values and non-ToolTypes input
-    ''' all give ToolType.None.
+    ''' Maps each tool to the canvas tool that draws it: Brush to Scribble, RoundedSquare to
+    ''' Squiggle and Star to StarBurst, the others to the canvas tool of the same name. Pointer,
+    ''' Eraser, Shape and non-ToolTypes input give ToolType.None.
     ''' </summary>
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         If TypeOf value Is DrawingGenerals.ToolTypes Then
-            ' CByte needs the enum value to fit 0 to 255. A larger value throws
-            ' OverflowException before any case is tried.
-            Select Case CByte(value)
-                Case 1
+            Select Case CType(value, DrawingGenerals.ToolTypes)
+                Case DrawingGenerals.ToolTypes.Pen
                     Return DrawToolsLib.ToolType.Pen
-                Case 0
+                Case DrawingGenerals.ToolTypes.None
                     Return DrawToolsLib.ToolType.None
-                Case 6
+                Case DrawingGenerals.ToolTypes.Text
                     Return DrawToolsLib.ToolType.Text
-                Case 2
+                Case DrawingGenerals.ToolTypes.Shape_Line
                     Return DrawToolsLib.ToolType.Line
-                Case 3
+                Case DrawingGenerals.ToolTypes.Pointer
                     Return DrawToolsLib.ToolType.None
-                Case 4
+                Case DrawingGenerals.ToolTypes.Fill
                     Return DrawToolsLib.ToolType.Fill
-                Case 13
+                Case DrawingGenerals.ToolTypes.Shape_Ellipse
                     Return DrawToolsLib.ToolType.Ellipse
-                Case 12
+                Case DrawingGenerals.ToolTypes.Shape_Rectangle
                     Return DrawToolsLib.ToolType.Rect
-                Case 21
+                Case DrawingGenerals.ToolTypes.Shape_Arrow
                     Return DrawToolsLib.ToolType.Arrow
-                Case 22
+                Case DrawingGenerals.ToolTypes.Shape_ThumbTask
                     Return DrawToolsLib.ToolType.Thumb
-                Case 10
+                Case DrawingGenerals.ToolTypes.Shape_Circle
                     Return DrawToolsLib.ToolType.Circle
-                Case 11
+                Case DrawingGenerals.ToolTypes.Shape_Square
                     Return DrawToolsLib.ToolType.Square
-                Case 7
+                Case DrawingGenerals.ToolTypes.Image
                     Return DrawToolsLib.ToolType.Image
-                Case 5
+                Case DrawingGenerals.ToolTypes.GradientFill
                     Return DrawToolsLib.ToolType.Gradient
-                Case 14
+                Case DrawingGenerals.ToolTypes.Shape_Polygon
                     Return DrawToolsLib.ToolType.Polygon
-                Case 15
-                    Return DrawToolsLib.ToolType.Pentagon
-                Case 16
+                Case DrawingGenerals.ToolTypes.Shape_RoundedSquare
                     Return DrawToolsLib.ToolType.Squiggle
-                Case 17
+                Case DrawingGenerals.ToolTypes.Shape_CheckMark
                     Return DrawToolsLib.ToolType.CheckMark
-                Case 18
+                Case DrawingGenerals.ToolTypes.Brush
                     Return DrawToolsLib.ToolType.Scribble
-                Case 19
+                Case DrawingGenerals.ToolTypes.Shape_NoSign
                     Return DrawToolsLib.ToolType.NoSign
-                Case 20
+                Case DrawingGenerals.ToolTypes.Shape_RegistrationTarget
                     Return DrawToolsLib.ToolType.RegistrationTarget
-                Case 8
+                Case DrawingGenerals.ToolTypes.Shape_Star
                     Return DrawToolsLib.ToolType.StarBurst
                 Case Else
                     Exit Select

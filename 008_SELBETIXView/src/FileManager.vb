@@ -639,7 +639,7 @@ Public Class FileManager
 
 
         'save opacity
-        Dim fileNameOpacity As String = filePath.Substring(0, filePath.Count - 4)
+        Dim fileNameOpacity As String = filePath.Substring(0, filePath.LastIndexOf("."))
         Dim di As New System.IO.DirectoryInfo(fileNameOpacity)
 
         di.Create()
@@ -725,7 +725,7 @@ Public Class FileManager
 
                 ' The layer folder is "<window folder>\<index>" and name is its last segment,
                 ' so the layer file is for example "...\Front\0\0.xml".
-                Dim fileName As String = filePath.Substring(0, filePath.Count - 4)
+                Dim fileName As String = filePath.Substring(0, filePath.LastIndexOf("."))
 
                 fileName = String.Format("{0}\{1}", fileName, index)
                 Dim name As String = fileName.Substring(fileName.LastIndexOf("\") + 1, fileName.Count - fileName.LastIndexOf("\") - 1)
@@ -890,14 +890,14 @@ Public Class FileManager
 
     End Function
     ''' <summary>
-    ''' The extracted folder is the path minus its 4-character extension. model.txt and
+    ''' The extracted folder is the path minus its extension. model.txt and
     ''' ModelSettings.xml are read first, the windows are built, each "&lt;WindowName&gt;.selbetix"
     ''' is loaded into its window, and the folder is then deleted.
     ''' </summary>
     Public Sub OpenModelByPath(ByRef visual As FrameworkElement, ByVal filePath As String)
 
         visual.Cursor = Cursors.Wait
-        Dim fileName As String = filePath.Substring(0, filePath.Count - 4)
+        Dim fileName As String = filePath.Substring(0, filePath.LastIndexOf("."))
         Me.InitialDirectory = filePath.Substring(0, filePath.LastIndexOf("\"))
 
         If (ExtractZip(filePath)) Then
@@ -983,7 +983,7 @@ Public Class FileManager
         If String.IsNullOrEmpty(dlg.FileName) = False Then
             Dim FilePath As String
             FilePath = dlg.FileName
-            fileName = FilePath.Substring(0, FilePath.Count - 4)
+            fileName = FilePath.Substring(0, FilePath.LastIndexOf("."))
             Dim currentModelName As String = fileName.Substring(fileName.LastIndexOf("\") + 1)
             Me.InitialDirectory = FilePath.Substring(0, FilePath.LastIndexOf("\"))
 
@@ -1037,7 +1037,7 @@ Public Class FileManager
     Public Sub OpenZip(ByRef visual As FrameworkElement, ByVal filePath As String)
         Dim win As EditorWindow = TryCast(visual, EditorWindow)
         If (ExtractZip(filePath)) Then
-            Dim fileName As String = filePath.Substring(0, filePath.Count - 4)
+            Dim fileName As String = filePath.Substring(0, filePath.LastIndexOf("."))
 
             'open opacity
             Dim dir As New System.IO.DirectoryInfo(fileName)
@@ -1072,10 +1072,10 @@ Public Class FileManager
 
             ElseIf (ExtractZip(filePath)) Then
 
-                ' This strips the folder and the 4-character extension. "...\Front\0.selbetix"
+                ' This strips the folder and the extension. "...\Front\0.selbetix"
                 ' gives "0", and the path becomes "...\Front\0\0.xml", matching the layout
                 ' written by SaveToZip.
-                Dim layerName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.Count - filePath.LastIndexOf("\") - 5)
+                Dim layerName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".") - filePath.LastIndexOf("\") - 1)
                 filePath = String.Format("{0}\{1}\{2}", filePath.Substring(0, filePath.LastIndexOf("\")), layerName, String.Format("{0}.xml", layerName))
                 Dim tempName As String = filePath.Substring(0, filePath.LastIndexOf("\"))
                 dc.Clear()

@@ -494,8 +494,8 @@ Public Class MainWindow
 
             StateParametersAdditionPanel(parameter)
 
-            ' The panel gets True only when the tool button's header text is exactly "Fill".
-            Dim userPanel As New Controls.PanelUserControls.ShapePanel(rbtnTools.Header = "Fill")
+            ' The panel gets True only when the tool button's header is the one the fill tool sets.
+            Dim userPanel As New Controls.PanelUserControls.ShapePanel(rbtnTools.Header = Core.DrawingGenerals.ToolTypes.FloodFill.ToString())
             parameter.State.UserPanel = userPanel
             previewModel.CurrentTool = GlobalDrawingState.ShapeModel
             userPanel.DataContext = previewModel.CurrentTool
@@ -1440,7 +1440,7 @@ Public Class MainWindow
     ''' Escape in frmMainWindow_KeyDown reuses whichever instance was last assigned here, rather
     ''' than creating one.
     ''' </summary>
-    Private factory As WindowActionFactoryCommand
+    Private factory As New WindowActionFactoryCommand
 
     ''' <summary>
     ''' A new factory is created for every change. The action receives dudOutlineWidth.Value through
@@ -1452,6 +1452,14 @@ Public Class MainWindow
         factory.Execute(New Core.CommandParameterObject("ValueChangedOutlineWidthActionName", CurrentInstance))
 
         RefreshAdditionalShapesOutlineWidth()
+    End Sub
+
+    ''' <summary>
+    ''' Tool and edit buttons: the button's CommandParameter is the router command name.
+    ''' </summary>
+    Private Sub rbtnCommand_Pressed(sender As Object, e As EventArgs)
+        factory = New WindowActionFactoryCommand
+        factory.Execute(New Core.CommandParameterObject(CType(sender, RibbonButton).CommandParameter, CurrentInstance))
     End Sub
 
     Public Sub RefreshAdditionalShapesOutlineWidth()
@@ -1823,7 +1831,7 @@ Public Class MainWindow
                 ew.LayersVM.SelectedLayer.DrawCanvas.SelectAll()
                 Dim graph As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(ew.LayersVM.SelectedLayer.DrawCanvas)
                 For Each item In graph
-                    item.IsSelected = False
+                    item.IsSelected = True
                 Next
             Else
                 ew.DrawCanvas.SelectAll()

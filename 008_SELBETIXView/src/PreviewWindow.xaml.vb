@@ -24,7 +24,7 @@ Public Class PreviewWindow
         Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
         MainArea.Clip = rectGeo
 
-        WindowStartupLocation = Windows.WindowStartupLocation.CenterScreen
+        WindowStartupLocation = System.Windows.WindowStartupLocation.CenterScreen
         _fileManager = New FileManager
         f_modelType = modelType
         f_modelSides = modelSides
@@ -189,7 +189,7 @@ Public Class PreviewWindow
         End Set
     End Property
 
-    Private Function GetPixelColor(imageSourse As ImageSource, point As Point) As Windows.Media.Color
+    Private Function GetPixelColor(imageSourse As ImageSource, point As Point) As System.Windows.Media.Color
         Dim bitmapImage = TryCast(imageSourse, BitmapSource)
 
         Dim width = bitmapImage.PixelWidth
@@ -491,7 +491,7 @@ Public Class PreviewWindow
         UpdateStatusBaRAngles()
     End Sub
 
-    Public Function GetBackground() As Windows.Media.Color
+    Public Function GetBackground() As System.Windows.Media.Color
         Return CurrentModelView.BackgroundColor
     End Function
 

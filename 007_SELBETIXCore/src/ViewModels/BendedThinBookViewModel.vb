@@ -4,6 +4,13 @@ Imports System.Windows.Media.Media3D
 Namespace ViewModels
 Partial Public Class BendedThinBookViewModel : Inherits Model3dViewModel
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal source As ThinBookViewModel)
+        CopyFaces(source)
+    End Sub
+
 
     Dim f_ShadowTransform As Double
     Dim y_offset As Double

@@ -8,6 +8,13 @@ Namespace ViewModels
 Public Class BoxViewModel
     Inherits Model3dViewModel
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal isHard As Boolean)
+        Me.IsHard = isHard
+    End Sub
+
     Private f_ShadowTransform As Double
 
     Public Overrides Property ShadowTransform As Double

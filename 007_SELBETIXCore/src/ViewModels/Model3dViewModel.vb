@@ -16,6 +16,22 @@ Namespace ViewModels
 Public Class Model3dViewModel
     Inherits BaseViewModel
 
+    ''' <summary>
+    ''' A new model starts at scale 1 with its camera at Camera_Start, and its shadow at the
+    ''' strength and fuzziness the shadow panel's reset buttons give, so the preview shows it
+    ''' before any settings are applied. The gated setters are passed with the field alone.
+    ''' </summary>
+    Public Sub New()
+        f_livePreview = True
+        XScaling = 1
+        YScaling = 1
+        ZScaling = 1
+        CameraPosition = Camera_Start
+        ShadowOpasity = 0.2
+        ShadowFuzziness = 20
+        f_livePreview = False
+    End Sub
+
     Private f_bfront As Material
     Public Property BendFront As Material
         Get
@@ -1356,6 +1372,23 @@ Public Class Model3dViewModel
             NotifyPropertyChanged("BooksCount")
         End Set
     End Property
+
+    ''' <summary>
+    ''' Takes over the faces, edge colours and cover kind that the preview gave another variant
+    ''' of the same model, when the preview switches between its flat and bent forms.
+    ''' </summary>
+    Protected Sub CopyFaces(ByVal source As Model3dViewModel)
+        Front = source.Front
+        FrontImage = source.FrontImage
+        Spine = source.Spine
+        Top = source.Top
+        Back = source.Back
+        TopColor = source.TopColor
+        BottomColor = source.BottomColor
+        SpineColor = source.SpineColor
+        SpineSecondColor = source.SpineSecondColor
+        IsHard = source.IsHard
+    End Sub
 
     ''' <summary>
     ''' Order matters here. LivePreview is forced on first because most setters below silently drop

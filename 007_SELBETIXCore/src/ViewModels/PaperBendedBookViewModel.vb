@@ -8,6 +8,13 @@ Namespace ViewModels
     ''' </summary>
     Public Class PaperBendedBookViewModel : Inherits Model3dViewModel
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal source As PaperBookViewModel)
+            CopyFaces(source)
+        End Sub
+
 #Region " Properties "
 
         Public ReadOnly Property FrontSource As System.Windows.Media.ImageSource

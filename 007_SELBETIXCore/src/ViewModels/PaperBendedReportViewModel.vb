@@ -7,6 +7,14 @@ Namespace ViewModels
     ''' </summary>
     Public Class PaperBendedReportViewModel : Inherits Model3dViewModel
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal source As PaperReportViewModel)
+            CopyFaces(source)
+            TorusCoor = source.TorusCoor
+        End Sub
+
 #Region " Properties "
 
         ''' <summary>

@@ -7,6 +7,13 @@ Namespace ViewModels
     ''' </summary>
     Public Class PaperBookViewModel : Inherits Model3dViewModel
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal source As PaperBendedBookViewModel)
+            CopyFaces(source)
+        End Sub
+
 #Region " Properties "
 
         Public ReadOnly Property Paper() As Material

@@ -6,6 +6,14 @@ Namespace ViewModels
     ''' </summary>
     Public Class PaperReportViewModel : Inherits Model3dViewModel
 
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal source As PaperBendedReportViewModel)
+            CopyFaces(source)
+            TorusCoor = source.TorusCoor
+        End Sub
+
 #Region " Properties "
 
         Public ReadOnly Property Paper() As Material

@@ -8,8 +8,8 @@ Namespace ViewModels
 Namespace ToolsModels
 
 ''' <summary>
-''' Text tool settings. Style setters notify and then raise ChangeValue. Position setters only
-''' notify, so ChangeValue listeners are not told about moves.
+''' Text tool settings. Style setters notify and then raise ChangeValue. Position setters notify
+''' and then raise Move, so ChangeValue listeners are not told about moves.
 ''' </summary>
 Public Class TextModel
     Inherits ToolModel
@@ -161,6 +161,7 @@ Public Class TextModel
         Set(value As Double)
             x = value
             NotifyPropertyChanged("XPositon")
+            RaiseEvent Move(Me, System.EventArgs.Empty)
         End Set
     End Property
 
@@ -171,6 +172,7 @@ Public Class TextModel
         Set(value As Double)
             y = value
             NotifyPropertyChanged("YPositon")
+            RaiseEvent Move(Me, System.EventArgs.Empty)
         End Set
     End Property
 

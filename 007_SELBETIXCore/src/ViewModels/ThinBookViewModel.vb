@@ -5,6 +5,13 @@ Namespace ViewModels
 Public Class ThinBookViewModel
     Inherits Model3dViewModel
 
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal source As BendedThinBookViewModel)
+        CopyFaces(source)
+    End Sub
+
     Public Overrides ReadOnly Property Camera_Start As System.Windows.Media.Media3D.Point3D
         Get
             Return New System.Windows.Media.Media3D.Point3D(0, -1.88709, -0.26890756302521)

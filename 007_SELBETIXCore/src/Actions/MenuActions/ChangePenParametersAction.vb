@@ -32,9 +32,20 @@ Namespace Actions.MenuActions
 
         Public Overrides Function ExecuteActionEvent(ByRef p_actionState As ActionState(Of GlobalDrawingActionState)) As ExecuteStatus
             With p_actionState.State
-                ' The effect type is stored on every run, even when no button is given. Only the
-                ' image update depends on UserButton.
-                GlobalDrawingState.BrushEffectType = .SelectedBrushEffectType
+                ' The tip the command chose is stored on every run, even when no button is given.
+                ' Only the image update depends on UserButton. Any other pen type gives the Point tip.
+                Select Case .PenType
+                    Case DrawingGenerals.PenType.BevelToLeft
+                        GlobalDrawingState.PensilShapeTip = DrawingGenerals.PensilShapeTips.BevelToLeft
+                    Case DrawingGenerals.PenType.BevelToRight
+                        GlobalDrawingState.PensilShapeTip = DrawingGenerals.PensilShapeTips.BevelToRight
+                    Case DrawingGenerals.PenType.Vertical
+                        GlobalDrawingState.PensilShapeTip = DrawingGenerals.PensilShapeTips.Vertical
+                    Case DrawingGenerals.PenType.Horizontal
+                        GlobalDrawingState.PensilShapeTip = DrawingGenerals.PensilShapeTips.Horizontal
+                    Case Else
+                        GlobalDrawingState.PensilShapeTip = DrawingGenerals.PensilShapeTips.Point
+                End Select
                 If .UserButton IsNot Nothing Then
                     .UserButton.Image = .Image
                 End If

@@ -21,9 +21,9 @@ Public Class PreviewModelSettingsViewAction
 
 #Region "Execute Action"
     Public Overrides Function ExecuteActionEvent(ByRef p_actionState As ActionState(Of ModelSidesSettings)) As ExecuteStatus
-        With p_actionState.State
-
-        End With
+        ' The preview was shown and closed while this action's parameter was built, so nothing is
+        ' left to run here.
+        Return ExecuteStatus.DoneSuccess
     End Function
 #End Region
 

@@ -144,7 +144,7 @@ Public Class BoxModel
     Dim is_Loaded As Boolean
 
     Public Sub AddReflection()
-        If reflectionViewPort.Visibility = Windows.Visibility.Visible AndAlso is_Loaded = True Then
+        If reflectionViewPort.Visibility = System.Windows.Visibility.Visible AndAlso is_Loaded = True Then
             Dim reflectionModel As New ReflectionEffect
             ' CloneCurrentValue copies the box as it is now and replaces the lights declared in
             ' XAML, so the reflection changes only when this method runs again.

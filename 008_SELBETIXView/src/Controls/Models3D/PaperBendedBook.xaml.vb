@@ -183,7 +183,7 @@ Namespace Controls.Models3D
                 frm = CType(VisualTreeHelper.GetParent(frm), UIElement)
             End While
             TryCast(frm, PreviewWindow).ChangePaperBook(False)
-            Me.Visibility = Windows.Visibility.Collapsed
+            Me.Visibility = System.Windows.Visibility.Collapsed
         End Sub
 
         Private Sub UserControl_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)

@@ -190,7 +190,12 @@ Public Class ThinBookModel
     End Sub
 
     Private Sub BendedCheckBox_Checked(sender As Object, e As RoutedEventArgs)
-
+        ' This control must sit inside a PreviewWindow, which swaps in the bent variant.
+        Dim parent As DependencyObject = Me
+        While TypeOf parent IsNot PreviewWindow
+            parent = VisualTreeHelper.GetParent(parent)
+        End While
+        DirectCast(parent, PreviewWindow).ChangeThinBook(True)
     End Sub
 End Class
 
@@ -209,6 +214,12 @@ Public Class UserTrackball
         'DO NOTHING
         'basicamente devemos fazer esta classe ficar "leves" na tarefa
 
+    End Sub
+
+    ''' <summary>
+    ''' Left out as well: the model views scale the model themselves on the wheel.
+    ''' </summary>
+    Protected Overrides Sub OnMouseWheel(e As MouseWheelEventArgs)
     End Sub
 End Class
 End Namespace

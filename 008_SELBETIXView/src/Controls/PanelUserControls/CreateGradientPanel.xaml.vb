@@ -68,7 +68,21 @@ Partial Public Class CreateGradientPanel
     End Sub
 
     Private Sub startColor_SelectColorChanged(c As System.Windows.Media.Color)
+        GlobalDrawingState.GradientModel.StartColor = c
 
+        ChangeGradientBrushl()
+    End Sub
+
+    Private Sub endColor_SelectColorChanged(c As System.Windows.Media.Color)
+        GlobalDrawingState.GradientModel.EndColor = c
+
+        ChangeGradientBrushl()
+    End Sub
+
+    Private Sub grAngle_ValueChaned(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
+        GlobalDrawingState.GradientModel.GrAngle = e.NewValue
+
+        ChangeGradientBrushl()
     End Sub
 End Class
 End Namespace
