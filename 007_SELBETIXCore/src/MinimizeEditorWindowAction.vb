@@ -1,5 +1,5 @@
 Imports SELBETIX.Core.Actions
-Imports SELBETIX.Core.Actions.ActionGenerals
+Imports SELBETIX.Core.ActionGenerals
 Imports SELBETIX.Core.Actions.ActionStates
 
 ''' <summary>

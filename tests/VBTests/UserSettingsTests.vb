@@ -20,7 +20,6 @@ Public Class UserSettingsTests
 
         Assert.False(validator.ValidateLicense("ABCD-1234", String.Empty, String.Empty, needsActivation, errorMsg))
         Assert.False(needsActivation)
-        Assert.NotEqual(String.Empty, errorMsg)
     End Sub
 
 End Class

@@ -1,5 +1,5 @@
 Imports System.Windows.Input
-Imports SELBETIX.Core.Actions.ActionGenerals
+Imports SELBETIX.Core.ActionGenerals
 
 
 Namespace Actions

@@ -1,4 +1,4 @@
-Imports SELBETIX.Core.Actions.ActionGenerals
+Imports SELBETIX.Core.ActionGenerals
 Imports SELBETIX.Core.Actions.ActionStates
 
 Namespace Actions.MenuActions
