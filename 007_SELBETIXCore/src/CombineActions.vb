@@ -101,8 +101,9 @@ Public Class CombineAddAction
 
 	Public Overrides Sub Redo()
 		For Each objeto As CombineModelInstance In ModelList
-			' Appends in ModelList order to the end of the shared ModelsList.
-			GlobalDrawingState.CombineModelSettings.ModelsList.Add(objeto)
+			' Inserts in ModelList order at the front of the shared ModelsList, where OpenModel
+			' and PasteAction put new models, to mirror the graphics added at the canvas end.
+			GlobalDrawingState.CombineModelSettings.ModelsList.Insert(0, objeto)
 		Next
 	End Sub
 

@@ -49,6 +49,7 @@ Public Class EditorWindow
 
         ' Add any initialization after the InitializeComponent() call.
         LayersVM = New LayersViewModel(Me, defaultLayer, EditorFieldsContainer)
+        defaultLayer.EditorField.EditorWindow = Me
     End Sub
 
     Overloads Property ImageIndex As Int32
@@ -257,11 +258,14 @@ Public Class EditorWindow
 
     Public Overrides Function AddLayer() As IEditorLayer
         Dim myEditorLayer As New EditorLayer
+        myEditorLayer.EditorField.EditorWindow = Me
         ' Here EditorWindow is this root element's XAML name, so the new layer takes the size of
         ' this window's active canvas. Before the first layout pass that size is 0.
         myEditorLayer.DrawCanvas.Width = EditorWindow.DrawCanvas.ActualWidth
         myEditorLayer.DrawCanvas.Height = EditorWindow.DrawCanvas.ActualHeight
-        EditorFieldsContainer.Children.Add(myEditorLayer)
+        ' Layers go under the watermark image, so it stays on top and the container's layers keep
+        ' the order and indexes of LayersVM.LayersCollection.
+        EditorFieldsContainer.Children.Insert(EditorFieldsContainer.Children.IndexOf(WaterMark), myEditorLayer)
 
         Return myEditorLayer
     End Function
@@ -293,7 +297,7 @@ Public Class EditorWindow
         layer.DrawCanvas.Width = EditorWindow.DrawCanvas.ActualWidth
         layer.DrawCanvas.Height = EditorWindow.DrawCanvas.ActualHeight
 
-        EditorFieldsContainer.Children.Add(layer)
+        EditorFieldsContainer.Children.Insert(EditorFieldsContainer.Children.IndexOf(WaterMark), layer)
     End Sub
 
     Public Overrides Sub DeleteLayer(ByVal layer As IEditorLayer)
@@ -388,10 +392,22 @@ Public Class EditorWindow
     Private Sub ExecuteClickCommandAction(ByVal button As ContextButton)
         Dim action As IAction = Nothing
         Select Case button.Name
+            Case "cbMinimize"
+                factory.Execute(New CommandParameterObject("MinimizeEditorWindowAction", Me))
+            Case "cbMaximize"
+                factory.Execute(New CommandParameterObject("MaximizeRestoreEditorWindowAction", Me))
         End Select
         If Not action Is Nothing Then
             action.ExecuteAction()
         End If
+    End Sub
+
+    Private Sub cbMinimize_ButtonClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
+        ExecuteClickCommandAction(cbMinimize)
+    End Sub
+
+    Private Sub cbMaximize_ButtonClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
+        ExecuteClickCommandAction(cbMaximize)
     End Sub
 
     Public Overrides Sub Maximize()
@@ -600,8 +616,8 @@ Public Class EditorWindow
         AddHandler DrawCanvas.GotMouseCapture, AddressOf DrawCanvas_GotMouseCapture
 
 
-        ' CommandExecuted is a shared event on HelperFunctions, so every loaded window runs
-        ' FinishDravingCanvasAction whenever any canvas completes a command.
+        ' CommandExecuted is a shared event on HelperFunctions, raised for every canvas; each
+        ' window stacks FinishDravingCanvasAction only for commands on its own active canvas.
         RemoveHandler DrawToolsLib.HelperFunctions.CommandExecuted, AddressOf EditorWindow_NewObjectAdded
         AddHandler DrawToolsLib.HelperFunctions.CommandExecuted, AddressOf EditorWindow_NewObjectAdded
     End Sub
@@ -625,7 +641,9 @@ Public Class EditorWindow
 
     Public Sub EditorWindow_NewObjectAdded(sender As Object, e As DrawToolsLib.HelperFunctions.CommandExecutedEventArgs)
 
-        factory.Execute(New CommandParameterObject("FinishDravingCanvasAction", Me.CurrentInstance))
+        If sender Is DrawCanvas Then
+            factory.Execute(New CommandParameterObject("FinishDravingCanvasAction", Me.CurrentInstance))
+        End If
 
     End Sub
 

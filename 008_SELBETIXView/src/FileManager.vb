@@ -17,8 +17,8 @@ Imports SELBETIX.Core.Windows
 Imports SELBETIX.View.Controls.Layers
 Imports SELBETIX.View.Controls.EditorWindows
 Imports SELBETIX.View.Controls.AdditionalShapes
-Imports SELBETIX.View.Controls.AdditionalShapes.Shapes
-Imports SELBETIX.View.Controls.AdditionalShapes.Properties
+Imports SELBETIX.Core.AdditionalShapes.Shapes
+Imports SELBETIX.Core.AdditionalShapes.Properties
 
 Public Class FileManager
     Dim m_FileName As String

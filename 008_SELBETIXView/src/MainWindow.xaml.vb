@@ -1468,10 +1468,10 @@ Public Class MainWindow
             Try
                 ' For graphics that are not AdditionalShapeBase, TryCast gives Nothing. The
                 ' resulting exception is caught, and the loop moves to the next graphic.
-                If TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
+                If TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
                     ' Only the second slot, the thickness, is passed. The colour refresh passes
                     ' border colour first and the fill refresh passes fill colour third.
-                    TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(Nothing, GlobalDrawingState.BorderThickness, Nothing)
+                    TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(Nothing, GlobalDrawingState.BorderThickness, Nothing)
                 End If
             Catch ex As Exception
 
@@ -1603,9 +1603,9 @@ Public Class MainWindow
     End Sub
 
     Public Function ChangeBooksCount(ByVal count As Integer)
-        ' Only Carton1 models react to the book count. For every other model type this method does
-        ' nothing.
-        If CurrentModel.ModelType = Core.ModelTypes.Carton1 Then
+        ' Only books-in-box models react to the book count. For every other model type this method
+        ' does nothing.
+        If CurrentModel.ModelType = Core.ModelTypes.BooksInBox Then
 
             ' The book-count change is recorded on the first face window's IsChanged flag. It only
             ' affects that window's flag, not a per-side one.
@@ -1651,8 +1651,8 @@ Public Class MainWindow
         Dim selectedShapes As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(GetActiveEditorWindow.DrawCanvas)
         For i As Integer = 0 To selectedShapes.Count - 1
             Try
-                If TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
-                    TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(GlobalDrawingState.BorderColor, Nothing, Nothing)
+                If TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
+                    TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(GlobalDrawingState.BorderColor, Nothing, Nothing)
                 End If
             Catch ex As Exception
 
@@ -1665,11 +1665,11 @@ Public Class MainWindow
         Dim selectedShapes As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(GetActiveEditorWindow.DrawCanvas)
         For i As Integer = 0 To selectedShapes.Count - 1
             Try
-                If TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
-                    TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(Nothing, Nothing, GlobalDrawingState.BackgroundColor)
+                If TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected Then
+                    TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).Refresh(Nothing, Nothing, GlobalDrawingState.BackgroundColor)
                     ' Filled shapes are deselected after their refresh, so a further fill-colour
                     ' change does not reach them.
-                    TryCast(selectedShapes(i), Controls.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected = False
+                    TryCast(selectedShapes(i), Core.AdditionalShapes.Shapes.AdditionalShapeBase).IsSelected = False
                 End If
             Catch ex As Exception
 

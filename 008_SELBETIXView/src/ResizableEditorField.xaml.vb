@@ -85,8 +85,21 @@ Partial Public Class ResizableEditorField
         End If
     End Sub
 
+    ''' <summary>
+    ''' This handle changes only the height, growing or shrinking at the top while the bottom
+    ''' edge stays put.
+    ''' </summary>
     Private Sub thmbCenterTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
-
+        Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
+        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+            ' Ensure that the Width and Height are properly initialized after the resize.
+            EnforceSize(risizingElement)
+            Dim oldTop As Double = risizingElement.Height
+            Dim newTop As Double = Math.Max(risizingElement.Height - e.VerticalChange, thumb.DesiredSize.Height)
+            Dim oldTop_top As Double = Canvas.GetTop(risizingElement)
+            risizingElement.Height = newTop
+            Canvas.SetTop(risizingElement, oldTop_top - (newTop - oldTop))
+        End If
     End Sub
 
     Private Sub thmbRightTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
@@ -109,8 +122,21 @@ Partial Public Class ResizableEditorField
         End If
     End Sub
 
+    ''' <summary>
+    ''' This handle changes only the width, growing or shrinking at the left while the right
+    ''' edge stays put.
+    ''' </summary>
     Private Sub thmbLeftMiddleCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
-
+        Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
+        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+            ' Ensure that the Width and Height are properly initialized after the resize.
+            EnforceSize(risizingElement)
+            Dim oldLeft As Double = risizingElement.Width
+            Dim newLeft As Double = Math.Max(risizingElement.Width - e.HorizontalChange, thumb.DesiredSize.Width)
+            Dim oldLeft_top As Double = Canvas.GetLeft(risizingElement)
+            risizingElement.Width = newLeft
+            Canvas.SetLeft(risizingElement, oldLeft_top - (newLeft - oldLeft))
+        End If
     End Sub
 
     ''' <summary>

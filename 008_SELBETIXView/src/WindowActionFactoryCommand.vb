@@ -169,14 +169,14 @@ Public Class WindowActionFactoryCommand
                                 ' the cast fails before any state is changed.
                                 CType(obj.Parent, Panel).Children.Remove(obj)
                                 CType(undef, MainWindow).CombineWnd = Nothing
-                                ' Only this path clears CombineWnd and the shared model list. The
-                                ' unchanged path below just removes the view and adds the empty
-                                ' panel.
+                                ' Only this path clears the shared model list; the unchanged path
+                                ' below leaves it as it is.
                                 CombineModelSettings.ModelsList.Clear()
                                 CType(undef, MainWindow).AddEmptyPanel()
                             End If
                         Else
                             CType(obj.Parent, Panel).Children.Remove(obj)
+                            CType(undef, MainWindow).CombineWnd = Nothing
                             CType(undef, MainWindow).AddEmptyPanel()
                         End If
                     End If

@@ -248,6 +248,8 @@ Namespace ViewModels
       Me.LayersCollection.Add(Me.SelectedLayer)
       ' The position is set after Add so that it equals the new index, Count - 1.
       Me.SelectedLayer.LayerPosition = String.Format("{0}", Me.LayersCollection.Count - 1)
+      ' While LayerAdded is set, the window turns this push into its one AddLayerAction undo step.
+      _selectedEditorWindow.AddTopAction(New Actions.MenuActions.AddLayerAction)
 
     End Sub
     ''' <summary>
@@ -367,6 +369,7 @@ Namespace ViewModels
 
       Me.LayersCollection.Add(Me.SelectedLayer)
       Me.SelectedLayer.LayerPosition = String.Format("{0}", Me.LayersCollection.Count - 1)
+      _selectedEditorWindow.AddTopAction(New Actions.MenuActions.AddLayerAction)
 
       Return newLayer
     End Function

@@ -273,17 +273,22 @@ Namespace Windows
 
 
         ''' <summary>
-        ''' Runs after each action is pushed onto the stack. While LayerAdded is set, each pushed
-        ''' action is taken off again. The third one is replaced by a single AddLayerAction, so
-        ''' adding a layer becomes one undo step. Example: three pushes each raise the length from 2
-        ''' to 3 and drop it back to 2. After the third push, one AddLayerAction sits at index 2.
+        ''' Runs after each action is pushed onto the stack. While LayerAdded is set, the pushed
+        ''' action (the one the layers view model pushes right after adding a layer) is replaced
+        ''' by a single AddLayerAction, so adding a layer becomes one undo step. Example: the push
+        ''' raises the length from 2 to 3; afterwards one AddLayerAction sits at index 2.
         ''' </summary>
         Protected Sub ActionsStack_AddActionEvent(ByVal sender As Object, ByVal e As System.EventArgs)
+            ' Steps undone before this push can no longer be redone (the canvas drops its own redo
+            ' history on a new step too), so they are taken out from under the pushed action.
+            While Me.f_StackPosition < ActionsStack.StackLength - 2
+                ActionsStack.Stack.RemoveAt(Me.f_StackPosition + 1)
+            End While
             Me.f_StackPosition = DirectCast(sender, ActionStack).StackLength - 1
             If (Me.LayerAdded = True) Then
                 ActionsStack.Stack.RemoveAt(Me.f_StackPosition)
                 _layerAddedCount += 1
-                If (_layerAddedCount = 3) Then
+                If (_layerAddedCount = 1) Then
                     ' A new layer step makes the layers held for redo obsolete, so they are
                     ' dropped here.
                     If (StackLayers.Count <> 0) Then
@@ -387,7 +392,7 @@ Namespace Windows
         Protected _stackLayers As List(Of SELBETIX.Core.ViewModels.LayerViewModel)
         Protected _layerAdded As Boolean
         ''' <summary>
-        ''' Counts actions dropped while LayerAdded is set; it is reset to 0 after the third.
+        ''' Counts actions dropped while LayerAdded is set; it is reset to 0 after the first.
         ''' </summary>
         Protected _layerAddedCount As Integer
         ''' <summary>
@@ -464,6 +469,9 @@ Namespace Windows
                                 Dim _removedLayerIndex As Integer = _stackLayers.Count - 1
                                 LayersVM.AddLayer(StackLayers(_removedLayerIndex).EditorLayer)
                                 StackLayers.RemoveAt(_removedLayerIndex)
+                                ' Putting a layer back is no new layer step, so the flag that
+                                ' AddLayer set must not group the next pushed action.
+                                LayerAdded = False
                             End If
                             Me.f_StackPosition += 1
                             ' Returns at once, so a layer step always ends the batch even when
@@ -541,15 +549,15 @@ Namespace Windows
 
         ''' <summary>
         ''' Closes at once unless DocumentStatus is HasChanges, in which case the user must confirm
-        ''' with OK. The window is taken out of its parent only when TypeName of the parent is
-        ''' "Panel".
+        ''' with OK. The window is taken out of its parent when the parent is a Panel, such as the
+        ''' Canvas the side windows live in.
         ''' </summary>
         Public Overridable Sub Close() Implements IEditorWindow.Close
             If (Me.DocumentStatus <> DocumentGenerals.DocumentStatus.HasChanges) OrElse _
                 (Me.DocumentStatus = DocumentGenerals.DocumentStatus.HasChanges And CloseModulWindow()) Then
 
                 Me.Finalize()
-                If (TypeName(Me.Parent) = "Panel") Then
+                If (TypeOf Me.Parent Is System.Windows.Controls.Panel) Then
                     CType(Me.Parent, System.Windows.Controls.Panel).Children.Remove(Me)
                 End If
 

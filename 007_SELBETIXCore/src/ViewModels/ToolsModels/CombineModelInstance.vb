@@ -17,6 +17,9 @@ Public Class CombineModelInstance
         f_Image = image
         f_index = index
         f_ModelSize = size
+        ' A new model's graphic starts unflipped and fully opaque.
+        f_ModelScale = New System.Windows.Point(1, 1)
+        f_opacity = 1
     End Sub
 
     Public Property Name As String

@@ -8,7 +8,7 @@ Namespace Controls.DialogWindows
 Partial Public Class AboutDialog
     Inherits Window
 
-    Protected license As SELBETIX.View.QLM.LicenseValidator
+    Protected license As SELBETIX.Core.QLM.LicenseValidator
     Private computerID As String
 
     Public Sub New(ByVal isR As Boolean, ByVal isPro As Boolean)
@@ -17,7 +17,7 @@ Partial Public Class AboutDialog
         Dim needsActivation As Boolean = False
         returnMsg = String.Empty
         computerID = String.Empty
-        license = New SELBETIX.View.QLM.LicenseValidator()
+        license = New SELBETIX.Core.QLM.LicenseValidator()
         ' If validation fails, the edition text stays blank and Enter License stays visible.
         If license.ValidateLicenseAtStartup(computerID, needsActivation, returnMsg) Then
             ' Feature 0 alone means Standard, features 0 and 1 mean Professional, and feature 1

@@ -30,6 +30,9 @@ Namespace Controls.EditorWindows
         Public IsChanged As Boolean = False
 
         Dim dataContex As ViewModels.MainViewModel
+        ' Held so that UserControl_Unloaded removes the same handlers that New adds.
+        Private selectionHandler As EventHandler = AddressOf ChangeSelectionModel
+        Private actionHandler As EventHandler = AddressOf ApplyAction
         Sub New()
             InitializeComponent()
             ' The model list lives in shared global state, so it is emptied to match the new,
@@ -43,15 +46,29 @@ Namespace Controls.EditorWindows
             Me.defaultLayer.DrawCanvas.Tool = ToolType.Move
             Me.defaultLayer.DrawCanvas.Background = New SolidColorBrush(System.Windows.Media.Colors.Transparent)
             factory = New WindowActionFactoryCommand()
-            AddHandler GlobalDrawingState.ChangeCombineSelectedModel, AddressOf ChangeSelectionModel
+            AddHandler GlobalDrawingState.ChangeCombineSelectedModel, selectionHandler
             AddHandler GlobalDrawingState.ChangeCombineModelList, AddressOf ChangeModelList
-            AddHandler GlobalDrawingState.ApplyCombineModelAction, AddressOf ApplyAction
+            AddHandler GlobalDrawingState.ApplyCombineModelAction, actionHandler
             ' Menu items reach the command manager through this DataContext; their actions are
             ' dispatched by Tag in ApplyAction.
             Me.defaultLayer.ContextMenu.DataContext = _comandManager
             AddHandler DrawCanvas.MouseUp, AddressOf MouseUp
             GlobalDrawingState.cwInstance = Me
 
+        End Sub
+
+        ''' <summary>
+        ''' A closed view stops answering the shared combine events, so only the open view acts on
+        ''' the shared model list.
+        ''' </summary>
+        Private Sub UserControl_Unloaded(ByVal sender As Object, ByVal e As RoutedEventArgs)
+            RemoveHandler GlobalDrawingState.ChangeCombineSelectedModel, selectionHandler
+            RemoveHandler GlobalDrawingState.ChangeCombineModelList, AddressOf ChangeModelList
+            RemoveHandler GlobalDrawingState.ApplyCombineModelAction, actionHandler
+        End Sub
+
+        Private Sub cbClose_ButtonClick(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+            factory.Execute(New CommandParameterObject("CloseEditorWindowAction", Me))
         End Sub
 
         Public Sub MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
@@ -138,7 +155,7 @@ Namespace Controls.EditorWindows
                 ' The index is the list count before the insert.
                 Dim newModel As CombineModelInstance = New CombineModelInstance(GlobalDrawingState.CombineModelSettings.CurrentModelName, model, GlobalDrawingState.CombineModelSettings.ModelsList.Count, New Point(modelWidth, modelHeight))
                 GlobalDrawingState.CombineModelSettings.ModelsList.Insert(0, newModel)
-                _comandManager.AddAction(New CombineAddAction(New List(Of CombineModelInstance)(New CombineModelInstance() {GlobalDrawingState.CombineModelSettings.ModelsList(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1)})))
+                _comandManager.AddAction(New CombineAddAction(New List(Of CombineModelInstance)(New CombineModelInstance() {newModel})))
                 GlobalDrawingState.CombineModelSettings.UnselectAll()
                 GlobalDrawingState.CombineModelSettings.ModelsList(0).IsSelected = True
                 data.EnableCombine = True
@@ -183,18 +200,15 @@ Namespace Controls.EditorWindows
         End Sub
 
         ''' <summary>
-        ''' Records one delete action per call, holding every selected model; when nothing is
-        ''' selected the action is still recorded with an empty list.
+        ''' Deletes the canvas selection when a model is selected. It records no action: the
+        ''' delete (code 3) records its own, and a reorder (codes 13 and 12) puts the model back.
         ''' </summary>
         Public Sub ChangeModelList(ByVal sender As Object, ByVal e As EventArgs)
-            Dim selectionAction As CombineDeleteAction = New CombineDeleteAction()
             For Each model As CombineModelInstance In GlobalDrawingState.CombineModelSettings.ModelsList
                 If model.IsSelected Then
                     DrawToolsLib.HelperFunctions.DeleteSelection(Me.DrawCanvas)
-                    selectionAction.ModelList.Add(model)
                 End If
             Next
-            _comandManager.AddAction(selectionAction)
 
 
         End Sub
@@ -357,10 +371,12 @@ Namespace Controls.EditorWindows
                 Case 6
                     factory.Execute(New CommandParameterObject("PasteAction", CurrentInstance))
                     Dim addAction As CombineAddAction = New CombineAddAction()
-                    ' The pasted models are taken to be the last BufferModel.Count entries of the
-                    ' list: 5 models after pasting 2 gives indices 3 and 4.
+                    ' PasteAction inserts the pasted models at the front of the list, so they are
+                    ' its first BufferModel.Count entries. They are recorded from the last of them
+                    ' to the first, in rising Index order, as undo of an add expects: pasting 2
+                    ' gives list positions 1 and then 0.
                     For i As Integer = 1 To GlobalDrawingState.BufferModel.Count
-                        addAction.ModelList.Add(GlobalDrawingState.CombineModelSettings.ModelsList(GlobalDrawingState.CombineModelSettings.ModelsList.Count - GlobalDrawingState.BufferModel.Count + i - 1))
+                        addAction.ModelList.Add(GlobalDrawingState.CombineModelSettings.ModelsList(GlobalDrawingState.BufferModel.Count - i))
                     Next
                     _comandManager.AddAction(addAction)
                     GlobalDrawingState.CombineModelSettings.ModelsList.First().IsSelected = True
@@ -453,10 +469,11 @@ Namespace Controls.EditorWindows
                     Exit Select
                 Case "DeleteComand"
                     For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList
-                        ' The graphic is rebuilt at 500 by 500 at the stored position and then
-                        ' given the stored scale, angle and opacity.
-                        imageHeight = 500
-                        imageWidth = 500
+                        ' The graphic is rebuilt at the stored position and size (the constructor
+                        ' takes its right and bottom edges) and then given the stored scale, angle
+                        ' and opacity.
+                        imageHeight = item.ModelPosition.Y + item.ModelSize.Y
+                        imageWidth = item.ModelPosition.X + item.ModelSize.X
 
                         image = New GraphicsImage(item.ModelPosition.X, item.ModelPosition.Y, imageWidth, imageHeight, 1, System.Windows.Media.Colors.Transparent, item.ModelImageSource, 0)
                         Me.defaultLayer.DrawCanvas.Insert(item.Index, image)
@@ -587,8 +604,8 @@ Namespace Controls.EditorWindows
                 ' Redo adds at the end of the canvas, where OpenModel also places new graphics.
                 Case "AddComand"
                     For Each item As CombineModelInstance In TryCast(command, CombineAddAction).ModelList
-                        imageHeight = 500
-                        imageWidth = 500
+                        imageHeight = item.ModelPosition.Y + item.ModelSize.Y
+                        imageWidth = item.ModelPosition.X + item.ModelSize.X
 
                         image = New GraphicsImage(item.ModelPosition.X, item.ModelPosition.Y, imageWidth, imageHeight, 1, System.Windows.Media.Colors.Transparent, item.ModelImageSource, 0)
                         Me.defaultLayer.DrawCanvas.Add(image)

@@ -69,7 +69,7 @@ Public Partial Class ModelSettingPanel
         End Get
     End Property
 
-    Public Property ModelInfoList() As List(Of ModelSide)
+    Public Property ModelInfoList() As List(Of ModelSide) Implements IModelSettingsPanel.ModelInfoList
         Get
             Return CType(GetValue(ModelInfoListProperty), List(Of ModelSide))
         End Get
@@ -144,7 +144,7 @@ Public Partial Class ModelSettingPanel
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property WindowsContainer() As Canvas
+    Public Property WindowsContainer() As Canvas Implements IModelSettingsPanel.WindowsContainer
         Get
             Return CType(GetValue(WindowsContainerProperty), Canvas)
         End Get
@@ -155,7 +155,7 @@ Public Partial Class ModelSettingPanel
     ''' <summary>
     ''' TemplateList
     ''' </summary>
-    Public ReadOnly Property TemplateList() As UIElementCollection
+    Public ReadOnly Property TemplateList() As UIElementCollection Implements IModelSettingsPanel.TemplateList
         Get
             Return templateSidesElementsList.Children()
         End Get

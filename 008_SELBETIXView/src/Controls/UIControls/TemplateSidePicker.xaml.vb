@@ -70,10 +70,12 @@ Public Class TemplateSidePicker
 #Region "Control Event"
 
     ''' <summary>
-    ''' The Image in the XAML names this handler, so the signature must stay.
+    ''' The Image in the XAML names this handler, so the signature must stay. A click on the
+    ''' thumbnail makes this side's window the active one.
     ''' </summary>
     Private Sub iPreviewImage_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
-
+        Dim factory As New WindowActionFactoryCommand
+        factory.Execute(New CommandParameterObject("ChangeWindowFocusAction", ModelSideInfo.WindowLink))
     End Sub
 #End Region
 
