@@ -63,6 +63,7 @@ Public Module GlobalDrawingState
         ' been created.
         AddHandler TextModel.ChangeValue, AddressOf textModel_ChnageValue
         AddHandler TextModel.Move, AddressOf textModel_Move
+        AddHandler ShapeModel.Move, AddressOf textModel_Move
         AddHandler PenModel.ChangeValue, AddressOf penModel_ChangeValue
         AddHandler ShapeModel.ChangeValue, AddressOf shapeModel_ChangeValue
         AddHandler GradientModel.ChangeValue, AddressOf gradientModel_ChangeValue
@@ -159,18 +160,26 @@ Public Module GlobalDrawingState
 
             ShapeModel.BorderColor = Color.FromArgb(tool1.ObjectColor.A, tool1.ObjectColor.R, tool1.ObjectColor.G, tool1.ObjectColor.B)
             ShapeModel.BackgroundColor = Color.FromArgb(tool1.ObjectFillColor.A, tool1.ObjectFillColor.R, tool1.ObjectFillColor.G, tool1.ObjectFillColor.B)
+            If TypeOf tool1 Is GraphicsRectangleBase Then
+                ' Takes over the shape's corner as the text branch does, so later Move deltas start there.
+                Dim shape As GraphicsRectangleBase = TryCast(tool1, GraphicsRectangleBase)
+                f_Position = New Point(0, 0)
+                ShapeModel.XPositon = Math.Round(shape.Left)
+                ShapeModel.YPositon = Math.Round(shape.Top)
+                f_Position = New Point(ShapeModel.XPositon, ShapeModel.YPositon)
+            End If
         End If
     End Sub
 
     ''' <summary>
-    ''' Turns a text model's absolute position into a drag delta. Example: Position (10, 20) and the
+    ''' Turns a text or shape model's absolute position into a drag delta. Example: Position (10, 20) and the
     ''' model at (15, 18) give MoveTo (5, -2).
     ''' </summary>
     Public Sub textModel_Move(ByVal sender As Object, ByVal e As EventArgs)
         ' A Position of exactly (0, 0) counts as unset, so no Move is raised until ChangeTool or
         ' an earlier move has set it.
         If Position <> New Point(0, 0) Then
-            Dim local_textmodel As TextModel = TryCast(sender, TextModel)
+            Dim local_textmodel As ToolModel = TryCast(sender, ToolModel)
 
             ' MoveTo is written before Move is raised, so handlers read the current delta from it.
             MoveTo = New Point(local_textmodel.XPositon - Position.X, local_textmodel.YPositon - Position.Y)

@@ -2143,7 +2143,7 @@ Public Class MainWindow
     ''' after saving. An Action value not listed here does nothing apart from the cleanup at the
     ''' end.
     ''' </summary>
-    Public Sub CreateNewModel(ByVal path As String, ByVal e As EventArgs)
+    Public Sub CreateNewModel(ByVal path As Object, ByVal e As EventArgs)
 
         Select Case Action
             Case "NewModel"

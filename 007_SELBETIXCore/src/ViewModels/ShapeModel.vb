@@ -15,6 +15,8 @@ Public Class ShapeModel
 
     Public Event ChangeValue As EventHandler
 
+    Public Event Move As EventHandler
+
 #End Region
 
 #Region " Fields "
@@ -69,6 +71,29 @@ Public Class ShapeModel
             f_BorderThickness = value
             NotifyPropertyChanged("BorderThickness")
             RaiseEvent ChangeValue(Me, System.EventArgs.Empty)
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The movement spinners set the selected shape's corner; each change raises Move.
+    ''' </summary>
+    Public Overrides Property XPositon As Double
+        Get
+            Return MyBase.XPositon
+        End Get
+        Set(value As Double)
+            MyBase.XPositon = value
+            RaiseEvent Move(Me, System.EventArgs.Empty)
+        End Set
+    End Property
+
+    Public Overrides Property YPositon As Double
+        Get
+            Return MyBase.YPositon
+        End Get
+        Set(value As Double)
+            MyBase.YPositon = value
+            RaiseEvent Move(Me, System.EventArgs.Empty)
         End Set
     End Property
 
