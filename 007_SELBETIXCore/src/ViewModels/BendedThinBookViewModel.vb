@@ -17,9 +17,9 @@ Partial Public Class BendedThinBookViewModel : Inherits Model3dViewModel
 
     Dim z_offset As Double
 
-    Dim f_firstAction As ModelAction
+    Dim f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
 
-    Dim f_actionList As List(Of ModelAction)
+    Dim f_actionList As New List(Of ModelAction) From {f_firstAction}
 
     Dim f_shadowPosition As Point3D
     Dim f_AngelX As Double

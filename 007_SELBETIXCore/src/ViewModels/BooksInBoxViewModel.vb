@@ -352,7 +352,7 @@ Public Class BooksInBoxViewModel
         End Set
     End Property
 
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction)
 
     Public Overrides Property ActionList As List(Of ModelAction)
         Get

@@ -79,7 +79,7 @@ Public Class CDAndDVDCaseViewModel
         End Get
     End Property
 
-    Private f_firstAction As ModelAction
+    Private f_firstAction As New ModelAction("CD Out/In", 0, 0, 0.5)
 
     Public Property FirstAction As ModelAction
         Get
@@ -109,7 +109,7 @@ Public Class CDAndDVDCaseViewModel
         End Set
     End Property
 
-    Private f_secondAction As ModelAction
+    Private f_secondAction As New ModelAction("Open/Close", 0, 0, 180)
 
     Public Property SecondAction As ModelAction
         Get
@@ -121,7 +121,7 @@ Public Class CDAndDVDCaseViewModel
         End Set
     End Property
 
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction) From {f_firstAction, f_secondAction}
 
     Public Overrides Property ActionList As List(Of ModelAction)
         Get

@@ -100,7 +100,7 @@ Public Class CDCoverViewModel
         End Get
     End Property
 
-    Private f_firstAction As ModelAction
+    Private f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
 
     Public Property FirstAction As ModelAction
         Get
@@ -112,7 +112,7 @@ Public Class CDCoverViewModel
         End Set
     End Property
 
-    Private f_secondAction As ModelAction
+    Private f_secondAction As New ModelAction("Tray Open/Close", 0, 0, 180)
 
     Public Property SecondAction As ModelAction
         Get
@@ -124,7 +124,7 @@ Public Class CDCoverViewModel
         End Set
     End Property
 
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction) From {f_firstAction, f_secondAction}
     Public Overrides Property ActionList As List(Of ModelAction)
         Get
             Return f_actionList

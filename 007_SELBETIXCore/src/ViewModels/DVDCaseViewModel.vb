@@ -28,7 +28,7 @@ Namespace ViewModels
 
         End Property
 
-        Private f_firstAction As ModelAction
+        Private f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
         Public Property FirstAction As ModelAction
             Get
                 Return f_firstAction
@@ -49,7 +49,7 @@ Namespace ViewModels
                 NotifyPropertyChanged("ShadowPosition")
             End Set
         End Property
-        Private f_actionList As List(Of ModelAction)
+        Private f_actionList As New List(Of ModelAction) From {f_firstAction}
         Public Overrides Property ActionList As List(Of ModelAction)
             Get
                 Return f_actionList

@@ -1282,7 +1282,7 @@ Public Class Model3dViewModel
     End Property
 
 
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction)
     Public Overridable Property ActionList As List(Of ModelAction)
         Get
             Return f_actionList

@@ -46,7 +46,7 @@ Public Class ReportViewModel
         End Set
     End Property
 #End Region
-    Private f_firstAction As ModelAction
+    Private f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
     Public Property FirstAction() As ModelAction
         Get
             Return f_firstAction
@@ -56,7 +56,7 @@ Public Class ReportViewModel
             NotifyPropertyChanged("FirstAction")
         End Set
     End Property
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction) From {f_firstAction}
     Public Overrides Property ActionList() As List(Of ModelAction)
         Get
             Return f_actionList

@@ -68,7 +68,7 @@ Public Class ThinBookViewModel
         End Set
     End Property
 #End Region
-    Private f_firstAction As ModelAction
+    Private f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
     Public Property FirstAction() As ModelAction
         Get
             Return f_firstAction
@@ -78,7 +78,7 @@ Public Class ThinBookViewModel
             NotifyPropertyChanged("FirstAction")
         End Set
     End Property
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction) From {f_firstAction}
     ''' <summary>
     ''' The list must hold at least one item. Item(0) throws on an empty list, and Nothing throws as
     ''' well. The field is assigned before that throw, and no ActionList notification follows it.

@@ -45,7 +45,7 @@ Public Class WideBoxViewModel
         End Set
     End Property
 #End Region
-    Private f_firstAction As ModelAction
+    Private f_firstAction As New ModelAction("Open/Close", 0, 0, 180)
     Public Property FirstAction() As ModelAction
         Get
             Return f_firstAction
@@ -55,7 +55,7 @@ Public Class WideBoxViewModel
             NotifyPropertyChanged("FirstAction")
         End Set
     End Property
-    Private f_actionList As List(Of ModelAction)
+    Private f_actionList As New List(Of ModelAction) From {f_firstAction}
     Public Overrides Property ActionList() As List(Of ModelAction)
         Get
             Return f_actionList
