@@ -515,8 +515,7 @@ Public Class BooksInBoxViewModel
             f_actionList.Clear()
 
 
-            ' BooksCount must be between 0 and 4, because actionArray has four entries. The action
-            ' list field must already hold a list, because it is cleared above.
+            ' BooksCount must be between 0 and 4, because actionArray has four entries.
             For i = 0 To value - 1
                 f_actionList.Add(actionArray(i))
 

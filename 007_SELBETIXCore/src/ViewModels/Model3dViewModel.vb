@@ -1331,8 +1331,8 @@ Public Class Model3dViewModel
     End Property
 
     ''' <summary>
-    ''' Each action in ActionList receives the same flag. ActionList must be set first; Nothing here
-    ''' throws when the loop starts. The change is raised once per action, so with an empty list no
+    ''' Each action in ActionList receives the same flag. A list replaced by Nothing throws when the
+    ''' loop starts. The change is raised once per action, so with an empty list no
     ''' LivePreview change is raised at all.
     ''' </summary>
     Private f_livePreview As Boolean
