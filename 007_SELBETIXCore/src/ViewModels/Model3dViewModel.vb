@@ -1194,7 +1194,8 @@ Public Class Model3dViewModel
     Private camera_light As Vector3D
     Public Overridable Property CameraLight As Vector3D
         Get
-            Return camera_light
+            ' Read from the components, which the X/Y/ZLightCamera setters write.
+            Return New Vector3D(x_light_camera, y_light_camera, z_light_camera)
         End Get
         Set(value As Vector3D)
             ' The components are written to the backing fields directly. This skips the

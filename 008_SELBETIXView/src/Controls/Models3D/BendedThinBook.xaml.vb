@@ -117,7 +117,7 @@ Partial Public Class BendedThinBook
     End Function
 
     Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Shadow.Checked
-        shadowModel = New ShadowEffect
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

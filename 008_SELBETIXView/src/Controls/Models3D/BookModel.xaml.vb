@@ -188,7 +188,7 @@ Namespace Controls.Models3D
         Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
 
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             ' Index 1 places the shadow after the scene visual declared in XAML. A new
             ' ShadowEffect is made on every check.
             ZAM3DViewport3D.Children.Insert(1, shadowModel)

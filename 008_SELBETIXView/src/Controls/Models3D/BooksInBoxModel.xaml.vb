@@ -146,7 +146,7 @@ Public Class BooksInBoxModel
     Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
 
         ' Each check adds a new ShadowEffect, and only the latest one is kept for removal.
-        shadowModel = New ShadowEffect
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
 
     End Sub

@@ -126,7 +126,7 @@ Public Class BoxModel
     End Function
 
     Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
-        shadowModel = New ShadowEffect()
+        shadowModel = New ShadowEffect(DataContext)
         ' Index 1 places the shadow after the first light visual, so the viewport must already
         ' have a child.
         ZAM3DViewport3D.Children.Insert(1, shadowModel)

@@ -126,7 +126,7 @@ Namespace Controls.Models3D
         Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
             ' Each Checked adds a new ShadowEffect; Unchecked removes only the one from the last
             ' Checked.
-            shadowModel = New ShadowEffect
+            shadowModel = New ShadowEffect(DataContext)
             ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 

@@ -122,7 +122,7 @@ Namespace Controls.Models3D
 
         Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
             ' Each check adds a new ShadowEffect; uncheck removes only the last one stored.
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 

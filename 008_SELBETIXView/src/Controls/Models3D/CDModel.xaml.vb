@@ -156,7 +156,7 @@ Partial Public Class CDModel
     ''' <param name="e">The <see cref="System.Windows.RoutedEventArgs" /> instance containing the event data.</param>
     Private Sub Shadow_Checked(sender As Object, e As System.Windows.RoutedEventArgs)
         ' Each check creates and adds a new shadow, and shadowModel tracks only the latest one.
-        Me.shadowModel = New ShadowEffect()
+        Me.shadowModel = New ShadowEffect(DataContext)
         Me.ZAM3DViewport3D.Children.Add(Me.shadowModel)
     End Sub
 

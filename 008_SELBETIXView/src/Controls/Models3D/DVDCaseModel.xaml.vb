@@ -171,7 +171,7 @@ Namespace Controls.Models3D
         ''' <param name="e">The e.</param>
         Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
             ' Each check creates a new ShadowEffect, and the field keeps only the latest one.
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 

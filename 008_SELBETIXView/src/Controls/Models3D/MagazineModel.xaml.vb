@@ -109,7 +109,7 @@ Public Partial Class MagazineModel
         End If
     End Function
     Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
-        shadowModel = New ShadowEffect()
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

@@ -148,7 +148,7 @@ Partial Public Class MemberCardModel
 #Region "Checkboxes handlers"
     Public shadowModel As ShadowEffect
     Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        shadowModel = New ShadowEffect
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

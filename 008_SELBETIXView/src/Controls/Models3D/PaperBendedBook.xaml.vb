@@ -135,7 +135,7 @@ Namespace Controls.Models3D
 #Region "Shadow"
 
         Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             Me.ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 

@@ -115,7 +115,7 @@ Namespace Controls.Models3D
 #Region "Shadow"
         Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
             ' Each check makes a new shadow; unchecking removes only the one stored last.
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
         Private Sub Shadow_Unchecked(sender As Object, e As RoutedEventArgs)

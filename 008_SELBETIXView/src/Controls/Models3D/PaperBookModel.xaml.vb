@@ -129,7 +129,7 @@ Namespace Controls.Models3D
 
         Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
             ' Every check adds a new ShadowEffect; unchecking removes only the latest one.
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             Me.ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 

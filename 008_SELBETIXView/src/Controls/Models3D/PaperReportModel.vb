@@ -96,7 +96,7 @@ Public Class PaperReportModel
     End Function
 
     Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        shadowModel = New ShadowEffect()
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

@@ -117,7 +117,7 @@ Partial Public Class ReportModel
 
 
     Private Sub Shadow_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs)
-        shadowModel = New ShadowEffect()
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

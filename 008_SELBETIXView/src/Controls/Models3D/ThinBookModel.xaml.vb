@@ -136,7 +136,7 @@ Public Class ThinBookModel
     End Sub
 
     Private Sub Shadow_Checked(sender As Object, e As RoutedEventArgs)
-        shadowModel = New ShadowEffect
+        shadowModel = New ShadowEffect(DataContext)
         ZAM3DViewport3D.Children.Add(shadowModel)
     End Sub
 

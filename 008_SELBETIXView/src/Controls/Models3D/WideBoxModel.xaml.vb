@@ -135,7 +135,7 @@ Namespace Controls.Models3D
         ''' Every check adds a new ShadowEffect. Uncheck removes only the one held in shadowModel.
         ''' </summary>
         Private Sub Shadow_Checked(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-            shadowModel = New ShadowEffect()
+            shadowModel = New ShadowEffect(DataContext)
             Me.ZAM3DViewport3D.Children.Add(shadowModel)
         End Sub
 
