@@ -436,6 +436,8 @@ Public Class EditorWindow
         MinWindowHeight = parentControl.ActualHeight
         MaxWindowWidth = parentControl.ActualWidth
         MaxWindowHeight = parentControl.ActualHeight
+        ctrlResizedWindow.MaxWidth = MaxWindowWidth
+        ctrlResizedWindow.MaxHeight = MaxWindowHeight
 
         Canvas.SetLeft(Me, 0)
         Canvas.SetTop(Me, 0)

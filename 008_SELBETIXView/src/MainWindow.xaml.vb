@@ -322,7 +322,7 @@ Public Class MainWindow
 
         Dim listEw As New List(Of EditorWindow)
 
-        If (modelIndex >= 0) And (modelIndex <= rcbModel.Items.Count) Then
+        If (modelIndex >= 0) And (modelIndex < rcbModel.Items.Count) Then
             CurrentModel = rcbModel.Items.Item(modelIndex)
             CurrentModel.ModelPath = ModelPath
             CurrentModel.HardCover = hard
@@ -1543,6 +1543,7 @@ Public Class MainWindow
                     End If
                 End If
             Else
+                If Not CloseCombineWindow() Then Return
                 OpenNewModel()
             End If
 
@@ -2058,7 +2059,9 @@ Public Class MainWindow
     End Sub
 
     Private Sub rbtnSaveImage_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        CombineWnd.SaveImage()
+        If Not CombineWnd Is Nothing Then
+            CombineWnd.SaveImage()
+        End If
     End Sub
 
     Private Sub rbtnToFront_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -159,9 +159,9 @@ Namespace Controls.Settings
         ''' is cleared, and then Model is Nothing.
         ''' </summary>
         Private Sub DataContex_Changed(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs)
-            ZAxisSlider.Value = Model.XAngleCamera
-            YAxisSlider.Value = Model.ZAngleCamera
-            XAxisSlider.Value = Model.YAngleCamera
+            ZAxisSlider.Value = Model.YAngleCamera
+            YAxisSlider.Value = Model.XAngleCamera
+            XAxisSlider.Value = Model.ZAngleCamera
         End Sub
 
     End Class

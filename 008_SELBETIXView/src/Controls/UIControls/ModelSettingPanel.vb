@@ -353,9 +353,9 @@ Public Partial Class ModelSettingPanel
     ''' <remarks></remarks>
     Private Sub previewButton_MouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         ' Lays out each side window on mouse down so the canvases are current when mouse up builds
-        ' the preview. Every side needs a non-null WindowLink.
+        ' the preview. The Special Report's added Torus side has no window and is skipped.
         For Each tempSide In ModelInfoList
-            tempSide.WindowLink.UpdateLayout()
+            If tempSide.WindowLink IsNot Nothing Then tempSide.WindowLink.UpdateLayout()
         Next
     End Sub
     ''' <summary>
