@@ -1182,7 +1182,7 @@ Public Class FileManager
                         Dim s As AdditionalShapeBase
                         If q(index1).AdditionalMark <> 0 Then
                             Select Case q(index1).AdditionalMark
-                                Case 7
+                                Case AdditionalMarks.ThumbTaask
                                     s = New ThumbTaskAdditionalShape(Double.Parse(q(index1).Left, cultureInfo), Double.Parse(q(index1).Top, cultureInfo), Double.Parse(q(index1).Right, cultureInfo), Double.Parse(q(index1).Bottom, cultureInfo),
                                                                      Double.Parse(q(index1).Thickness, cultureInfo), 1, tempImage, 0, Byte.Parse(q(index1).A), Byte.Parse(q(index1).R), Byte.Parse(q(index1).G), Byte.Parse(q(index1).B))
                             End Select

@@ -2066,13 +2066,13 @@ Public Class MainWindow
 
     Private Sub rbtnToFront_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(8, EventArgs.Empty)
+            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.ToFront, EventArgs.Empty)
         End If
     End Sub
 
     Private Sub rbtnToBack_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(9, EventArgs.Empty)
+            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.ToBack, EventArgs.Empty)
         End If
     End Sub
 
@@ -2328,13 +2328,13 @@ Public Class MainWindow
 
     Private Sub rbBtnCmbUndo_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(10, EventArgs.Empty)
+            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.Undo, EventArgs.Empty)
         End If
     End Sub
 
     Private Sub rbBtnCmbRedo_Pressed(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not CombineWnd Is Nothing Then
-            CombineWnd.ApplyAction(11, EventArgs.Empty)
+            CombineWnd.ApplyAction(Controls.EditorWindows.CombineWindow.WorkMode.Redo, EventArgs.Empty)
         End If
     End Sub
 

@@ -20,6 +20,15 @@ Namespace Controls.EditorWindows
     Partial Public Class CombineWindow
         Inherits EditorWindowUIControl
 
+        ''' <summary>
+        ''' The ApplyAction codes that the main window's buttons send.
+        ''' </summary>
+        Public Enum WorkMode As Integer
+            ToFront = 8
+            ToBack = 9
+            Undo = 10
+            Redo = 11
+        End Enum
 
         Private _fileManager As FileManager
         Private factory As WindowActionFactoryCommand
