@@ -942,7 +942,7 @@ Public Class FileManager
 
             ' The first line of model.txt must be an integer. When no .txt file was found,
             ' modelItemI is still "" and Parse throws.
-            Dim listWindows = TryCast(visual, MainWindow).GetModelList(Integer.Parse(modelItemI), modelBackground, modelHardcover, modelBookCount, modelBackgrounColor)
+            Dim listWindows = TryCast(visual, MainWindow).GetModelList(Integer.Parse(modelItemI), filePath, modelHardcover, modelBookCount, modelBackgrounColor)
 
             For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
 
@@ -1045,18 +1045,17 @@ Public Class FileManager
 
             Dim fileCount As Integer = fileInfo1.Count
 
-            'add new layer
-            Dim layer As EditorLayer = CType(win.LayersVM.AddLayer, EditorLayer)
+            ' The window's own first layer goes before the saved layers come in, so each one
+            ' added is selected in turn and every layer stays shown.
+            win.LayersVM.DeleteLayer(win.LayersVM.LayersCollection.Item(0))
+            win.EditorFieldsContainer.Children.RemoveAt(0)
 
+            ' The folder holds 0.selbetix to (fileCount - 2).selbetix and Opacity.txt. Each layer
+            ' archive is opened, in number order, into a layer of its own. Opacity.txt comes last
+            ' and sets the opacity of the last layer, the one then selected.
+            For fileIndex = 0 To fileCount - 1
+            filePath = If(fileIndex < fileCount - 1, String.Format("{0}\{1}.selbetix", fileName, fileIndex), String.Format("{0}\Opacity.txt", fileName))
 
-            'get editor fields and load them
-            Dim dc As DrawingCanvas = layer.DrawCanvas
-
-            ' Only the first entry returned by GetFiles is processed here. Opacity.txt sets
-            ' the selected layer's opacity; any other file is opened as a layer archive.
-            filePath = String.Format("{0}", fileInfo1(0).FullName)
-
-            dc.Uid = filePath
             If filePath.Substring(filePath.LastIndexOf(".")) = ".txt" Then
                 Dim path As String = filePath
 
@@ -1071,6 +1070,15 @@ Public Class FileManager
                 'finish open opacity
 
             ElseIf (ExtractZip(filePath)) Then
+                'add new layer
+                Dim layer As EditorLayer = CType(win.LayersVM.AddLayer, EditorLayer)
+                ' Lays the new layer out, so the next one added takes its size.
+                win.UpdateLayout()
+
+                'get editor fields and load them
+                Dim dc As DrawingCanvas = layer.DrawCanvas
+
+                dc.Uid = filePath
 
                 ' This strips the folder and the extension. "...\Front\0.selbetix"
                 ' gives "0", and the path becomes "...\Front\0\0.xml", matching the layout
@@ -1214,11 +1222,7 @@ Public Class FileManager
                 Next
 
             End If
-
-            ' This removes the layer at position 0 and the first container child, which leaves
-            ' the layer added above when the window had a single layer beforehand.
-            win.LayersVM.DeleteLayer(win.LayersVM.LayersCollection.Item(0))
-            win.EditorFieldsContainer.Children.RemoveAt(0)
+            Next
         End If
 
     End Sub

@@ -84,6 +84,10 @@ Public Class MainWindow
             Action = "ExitModel"
             If CurrentModel Is Nothing And CloseCombineWindow() Then
                 CreateNewModel(Nothing, Nothing)
+            ElseIf Not CurrentModel.IsChanged Then
+                ' As with Exit, an unchanged model closes without asking.
+                MyBase.OnClosing(e)
+                Return
             ElseIf Not CurrentModel Is Nothing Then
                 Dim res As MessageBoxResult = MessageBox.Show((String.Format("Save changes in ""{0}""?", CurrentModel.ModelTitle)), "Close", MessageBoxButton.YesNoCancel)
                 If res = MessageBoxResult.Yes Then
@@ -97,7 +101,7 @@ Public Class MainWindow
                     Return
                 End If
             End If
-            ' With a model open, closing is always cancelled here unless the user answered No. On
+            ' With a changed model open, closing is cancelled here unless the user answered No. On
             ' Yes, the HideLoderAfterSave handler runs CreateNewModel with "ExitModel" after the
             ' save and closes the window from there. On Cancel, the window stays open.
             e.Cancel = True
@@ -1331,7 +1335,7 @@ Public Class MainWindow
     End Sub
     ''' <summary>
     ''' Uses the cached settings for this model type, or Nothing when there are none. Change flags
-    ''' are reset after the call whatever the dialog outcome.
+    ''' are reset by the save only when the project is written.
     ''' </summary>
     Private Sub rbtnQatSaveAs_Pressed(sender As Object, e As EventArgs)
         If Not CurrentModel Is Nothing Then
@@ -1341,7 +1345,6 @@ Public Class MainWindow
                 settings = PreviewDictionary.ModelSettingsDictionary(CurrentModel.ModelType.ToString)
             End If
             _fileManager.SaveFileAs(CurrentInstance, Nothing, settings)
-            IsChangedReset()
         End If
     End Sub
 
@@ -1417,6 +1420,7 @@ Public Class MainWindow
 
     Private Sub rbtnQatOpenTemplate_Pressed(sender As Object, e As EventArgs)
         Action = "OpenNewModel"
+        f_recentPath = Nothing
         ' VB's And does not short-circuit. CloseCombineWindow runs, and may prompt, even when a
         ' model is open; only the combined result picks the branch.
         If CurrentModel Is Nothing And CloseCombineWindow() Then
@@ -1884,7 +1888,7 @@ Public Class MainWindow
 
     ''' <summary>
     ''' Unregistered users get the watermark made visible before the print dialog opens. It is
-    ''' collapsed again only on the confirmed-print path.
+    ''' collapsed again whether the print is confirmed or cancelled.
     ''' </summary>
     Public Sub PrintActiveWindow()
         If Not GetActiveEditorWindow Is Nothing Then
@@ -1908,8 +1912,8 @@ Public Class MainWindow
                 Catch ex As Exception
 
                 End Try
-                GetActiveEditorWindow.WaterMark.Visibility = Visibility.Collapsed
             End If
+            GetActiveEditorWindow.WaterMark.Visibility = Visibility.Collapsed
         End If
     End Sub
 
@@ -2176,7 +2180,7 @@ Public Class MainWindow
                 ' A template is loaded only when no model and no combine window is open. The Close
                 ' call above has already cleared CurrentModel.
                 If CurrentModel Is Nothing And CombineWnd Is Nothing Then
-                    OpenTemplate(path)
+                    OpenTemplate(If(path, f_recentPath))
                     ' If the template did not load, CurrentModel is still Nothing. Exit Sub then
                     ' also skips the handler removal and the Action reset at the end of this
                     ' method.
@@ -2281,7 +2285,8 @@ Public Class MainWindow
     End Sub
     ''' <summary>
     ''' A save is written only when the model reports changes. With no path, Save As is used, so a
-    ''' new model asks for a file name. Per-window change flags are cleared in every case.
+    ''' new model asks for a file name. Per-window change flags are cleared by the save only when
+    ''' the project is written.
     ''' </summary>
     Public Sub SaveModel()
         Dim settings As Core.ViewModels.PreviewModel.ModelSettingsProperty = Nothing
@@ -2293,11 +2298,11 @@ Public Class MainWindow
 
             If Not CurrentModel.ModelPath Is Nothing Then
                 _fileManager.SaveFile(CurrentInstance, settings)
-            Else
-                _fileManager.SaveFileAs(CurrentInstance, Nothing, settings)
+            ElseIf Not _fileManager.SaveFileAs(CurrentInstance, Nothing, settings) Then
+                ' Nothing is saved, so the step waiting for the save is dropped.
+                RemoveHandler _fileManager.HideLoderAfterSave, AddressOf CreateNewModel
             End If
         End If
-        IsChangedReset()
     End Sub
 
     ''' <summary>
@@ -2339,9 +2344,18 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' The chosen recent entry's text is passed on as the template path.
+    ''' The recent entry to open once the save asked for first has finished.
+    ''' </summary>
+    Private f_recentPath As String
+
+    ''' <summary>
+    ''' The chosen recent entry's text is passed on as the template path. The selection is cleared
+    ''' at once, so the same entry can be chosen again.
     ''' </summary>
     Private Sub ListBox_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+        ' Clearing the selection raises this again with nothing chosen.
+        If e.AddedItems.Count = 0 Then Return
+        CType(sender, ListBox).SelectedIndex = -1
         Action = "OpenNewModel"
 
         If CurrentModel Is Nothing And CloseCombineWindow() Then
@@ -2350,6 +2364,7 @@ Public Class MainWindow
             If CurrentModel.IsChanged Then
                 Dim res As MessageBoxResult = MessageBox.Show((String.Format("Save changes in ""{0}""?", CurrentModel.ModelTitle)), "Close", MessageBoxButton.YesNoCancel)
                 If res = MessageBoxResult.Yes Then
+                    f_recentPath = e.AddedItems(0).ToString()
                     AddHandler _fileManager.HideLoderAfterSave, AddressOf CreateNewModel
                     SaveModel()
                 End If

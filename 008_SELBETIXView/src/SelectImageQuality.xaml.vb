@@ -1,10 +1,11 @@
 Partial Public Class SelectImageQuality
     ''' <summary>
-    ''' Stays 0 unless OK is clicked. Closing the window any other way leaves it unset.
+    ''' Starts at the value the dialog shows. Only OK takes the value picked.
     ''' </summary>
     Public Quality As Integer
     Public Sub New()
         Me.InitializeComponent()
+        Me.Quality = CInt(dudOutlineWidth.Value)
         Me.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterScreen
         Me.WindowStyle = System.Windows.WindowStyle.ToolWindow
         Me.Title = "Select image quality"
