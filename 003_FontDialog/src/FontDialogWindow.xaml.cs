@@ -12,7 +12,7 @@ namespace FontDialog
 	{
 		/// <summary>
 		/// The state last loaded; values the dialog does not edit (the colour) and values it cannot
-		/// show (a family not installed, a weight not listed, a size that is not a positive number)
+		/// show (a family not installed, a weight not listed, a size that is not a positive whole number)
 		/// come back from it unchanged.
 		/// </summary>
 		private FontState state = new FontState();
@@ -52,8 +52,8 @@ namespace FontDialog
 			fs.FontStyle = (this.lbStyle.SelectedItem as FontStyle?) ?? this.state.FontStyle;
 			fs.FontWeight = (this.lbWeight.SelectedItem as FontWeight?) ?? this.state.FontWeight;
 			fs.FontStretch = (this.lbStretch.SelectedItem as FontStretch?) ?? this.state.FontStretch;
-			double size;
-			fs.FontSize = (double.TryParse(this.tbSize.Text, out size) && size > 0) ? size : this.state.FontSize;
+			int size;
+			fs.FontSize = (int.TryParse(this.tbSize.Text, out size) && size > 0) ? size : this.state.FontSize;
 			fs.FontDecorations = new TextDecorationCollection();
 			if (this.cbUnderline.IsChecked == true)
 			{

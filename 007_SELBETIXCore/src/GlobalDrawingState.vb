@@ -488,7 +488,7 @@ Public Module GlobalDrawingState
         End Set
     End Property
 
-    Private f_Sides As Integer = 1
+    Private f_Sides As Integer = 5
 
     ''' <summary>
     ''' BrushEffects
@@ -705,6 +705,11 @@ Public Module GlobalDrawingState
         Set(ByVal value As System.Windows.Media.FontFamily)
             Dim oldValue As FontFamily = Helper.CloneObject(Of FontFamily)(f_Font)
             f_Font = value
+            ' Handed on to TextModel as FontSize is, so TextModel's next change reports this family
+            ' back rather than its old one.
+            If TextModel.Font IsNot value Then
+                TextModel.Font = value
+            End If
             f_propertiesData(DrawingStatePropertiesNames.Font) = value
             OnDrawingStateChanged("Font", oldValue, value)
         End Set
