@@ -116,11 +116,25 @@ Public Module GlobalDrawingState
 #End Region 'For IsCurrentlyDrawing property
 
     ''' <summary>
+    ''' True while ChangeTool reads a drawn object: the state's changes then reach the canvases but
+    ''' not their selected objects.
+    ''' </summary>
+    Public ReadOnly Property IsReadingTool As Boolean
+        Get
+            Return f_isReadingTool
+        End Get
+    End Property
+
+    Private f_isReadingTool As Boolean
+
+    ''' <summary>
     ''' Copies the settings of a drawing object into the tool models so that the tool settings match
-    ''' it. Widths go through BorderThickness, which files them under the active ToolType, not under
-    ''' the object's kind.
+    ''' it. Widths go into the model of the object's kind, whose change handler hands them to the
+    ''' state with the model's other values.
     ''' </summary>
     Public Sub ChangeTool(ByVal NewTool As GraphicsBase)
+        f_isReadingTool = True
+        Try
         If TypeOf NewTool Is GraphicsText Then
             Dim tool As GraphicsText = TryCast(NewTool, GraphicsText)
             TextModel.FontSize = Integer.Parse(tool.TextFontSize.ToString())
@@ -132,31 +146,36 @@ Public Module GlobalDrawingState
             ' Records the text's corner so that later Move deltas are measured from it.
             f_Position.X = tool.Left
             f_Position.Y = tool.Top
-            ' Goes through the setters, so FontStyle and FontWeight events fire here.
-            FontStyle = tool.TextFontStyle
-            FontWeight = tool.TextFontWeight
+            TextModel.Bold = tool.TextFontWeight = FontWeights.Bold
+            TextModel.Italic = tool.TextFontStyle = FontStyles.Italic
+            TextModel.StrokeColor = tool.StrokeColor
+            TextModel.StrokeThickness = tool.StrokeThickness
             TextModel.ForegroundColor = Color.FromArgb(tool.ObjectColor.A, tool.ObjectColor.R, tool.ObjectColor.G, tool.ObjectColor.B)
             TextModel.BackgroundColor = Color.FromArgb(tool.ObjectFillColor.A, tool.ObjectFillColor.R, tool.ObjectFillColor.G, tool.ObjectFillColor.B)
+            ' Goes through the setters, so FontStyle and FontWeight events fire here. Set after
+            ' TextModel, whose handler knows only bold and italic.
+            FontStyle = tool.TextFontStyle
+            FontWeight = tool.TextFontWeight
         End If
 
         If TypeOf NewTool Is GraphicsBrush Then
 
             Dim tool As GraphicsBrush = TryCast(NewTool, GraphicsBrush)
 
-            BorderThickness = tool.LineWidth
+            PenModel.BorderThickness = tool.LineWidth
 
             PenModel.BackgroundColor = Color.FromArgb(tool.ObjectColor.A, tool.ObjectColor.R, tool.ObjectColor.G, tool.ObjectColor.B)
         End If
 
         If TypeOf NewTool Is GraphicsPolyLine Then
             Dim tool As GraphicsPolyLine = TryCast(NewTool, GraphicsPolyLine)
-            BorderThickness = tool.LineWidth
+            PenModel.BorderThickness = tool.LineWidth
 
             PenModel.BackgroundColor = Color.FromArgb(tool.ObjectColor.A, tool.ObjectColor.R, tool.ObjectColor.G, tool.ObjectColor.B)
         End If
         Dim tool1 As GraphicsBase = TryCast(NewTool, GraphicsBase)
         If TypeOf tool1 Is GraphicsEllipse OrElse TypeOf tool1 Is GraphicsPolygon OrElse TypeOf tool1 Is GraphicsLine OrElse TypeOf tool1 Is GraphicsRectangle OrElse TypeOf tool1 Is GraphicsArrow OrElse TypeOf tool1 Is GraphicsCheckMark OrElse TypeOf tool1 Is GraphicsRoundedSquare OrElse TypeOf tool1 Is GraphicsStar OrElse TypeOf tool1 Is GraphicsNoSign OrElse TypeOf tool1 Is GraphicsRegistrationTarget OrElse TypeOf tool1 Is AdditionalShapes.Shapes.ThumbTaskAdditionalShape Then
-            BorderThickness = tool1.LineWidth
+            ShapeModel.BorderThickness = tool1.LineWidth
 
             ShapeModel.BorderColor = Color.FromArgb(tool1.ObjectColor.A, tool1.ObjectColor.R, tool1.ObjectColor.G, tool1.ObjectColor.B)
             ShapeModel.BackgroundColor = Color.FromArgb(tool1.ObjectFillColor.A, tool1.ObjectFillColor.R, tool1.ObjectFillColor.G, tool1.ObjectFillColor.B)
@@ -169,6 +188,9 @@ Public Module GlobalDrawingState
                 f_Position = New Point(ShapeModel.XPositon, ShapeModel.YPositon)
             End If
         End If
+        Finally
+            f_isReadingTool = False
+        End Try
     End Sub
 
     ''' <summary>

@@ -678,8 +678,11 @@ Public Class MainWindow
             Dim userPanel As New Controls.PanelUserControls.PenPanel
             previewModel.CurrentTool = GlobalDrawingState.PenModel
             ' Copies the pen's own width into the global border thickness, so the outline control
-            ' shows the pen width.
-            GlobalDrawingState.BorderThickness = GlobalDrawingState.PenModel.BorderThickness
+            ' shows the pen width. With the pointer the state already holds the selected stroke's
+            ' width, and the panel is only shown.
+            If GlobalDrawingState.ToolType <> DrawingGenerals.ToolTypes.Pointer Then
+                GlobalDrawingState.BorderThickness = GlobalDrawingState.PenModel.BorderThickness
+            End If
             userPanel.DataContext = previewModel.CurrentTool
             parameter.State.UserPanel = userPanel
             Return parameter
@@ -715,9 +718,11 @@ Public Class MainWindow
             Dim userPanel As New Controls.PanelUserControls.BrushPanel
             parameter.State.UserPanel = userPanel
 
-            'default vale for brush
-            GlobalDrawingState.BrushBorderThickness = 5
-            GlobalDrawingState.PenModel.BorderThickness = 5
+            'default vale for brush; with the pointer the panel shows the selected stroke as it is
+            If GlobalDrawingState.ToolType <> DrawingGenerals.ToolTypes.Pointer Then
+                GlobalDrawingState.BrushBorderThickness = 5
+                GlobalDrawingState.PenModel.BorderThickness = 5
+            End If
 
             previewModel.CurrentTool = GlobalDrawingState.PenModel
             userPanel.DataContext = previewModel.CurrentTool

@@ -647,7 +647,18 @@ Partial Public Class ResizableEditorField
         End If
     End Sub
 
+    ''' <summary>
+    ''' While a selected object is read into the tool models, the canvas takes the state with its
+    ''' selection set aside, so no drawn object changes.
+    ''' </summary>
     Public Sub GlobalDrawingState_DrawingStateChanged(ByVal sender As Object, ByVal e As DrawingStateChangedEventArgs)
+        If GlobalDrawingState.IsReadingTool Then
+            Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
+            dcPaintingField.UnselectAll()
+            SetStateValuesToControls()
+            selected.ForEach(Sub(g) g.IsSelected = True)
+            Return
+        End If
         SetStateValuesToControls()
     End Sub
 
@@ -658,6 +669,11 @@ Partial Public Class ResizableEditorField
     ''' </summary>
     Public Sub SetStateValuesToControls()
         Try
+            ' Choosing another tool drops the selection first, so the tool's settings below reach no
+            ' drawn object.
+            If CType(New ShapeToToolConverter().Convert(GlobalDrawingState.ToolType, Me.dcPaintingField.Tool.GetType, Nothing, System.Globalization.CultureInfo.CurrentCulture), Integer) <> Me.dcPaintingField.Tool Then
+                Me.dcPaintingField.UnselectAll()
+            End If
             Me.dcPaintingField.ObjectColor = BorderColor
             Me.dcPaintingField.ObjectFillColor = BackgroundColor
 
