@@ -50,6 +50,7 @@ Public Class EditorWindow
         ' Add any initialization after the InitializeComponent() call.
         LayersVM = New LayersViewModel(Me, defaultLayer, EditorFieldsContainer)
         defaultLayer.EditorField.EditorWindow = Me
+        AddHandler defaultLayer.DrawCanvas.ContextMenuClicked, AddressOf DrawCanvas_ContextMenuClicked
     End Sub
 
     Overloads Property ImageIndex As Int32
@@ -259,6 +260,9 @@ Public Class EditorWindow
     Public Overrides Function AddLayer() As IEditorLayer
         Dim myEditorLayer As New EditorLayer
         myEditorLayer.EditorField.EditorWindow = Me
+        ' Every new layer answers the context menu and the selection click like the default layer.
+        AddHandler myEditorLayer.DrawCanvas.ContextMenuClicked, AddressOf DrawCanvas_ContextMenuClicked
+        AddHandler myEditorLayer.DrawCanvas.MouseLeftButtonDown, AddressOf MainWindowParent.drawCanvas_MouseLeftButtonDown
         ' Here EditorWindow is this root element's XAML name, so the new layer takes the size of
         ' this window's active canvas. Before the first layout pass that size is 0.
         myEditorLayer.DrawCanvas.Width = EditorWindow.DrawCanvas.ActualWidth
@@ -611,8 +615,6 @@ Public Class EditorWindow
         ' after re-parenting) leaves exactly one subscription.
         RemoveHandler Me.FocusWindowChanged, AddressOf EditorWindow_FocusWindowChanged
         AddHandler Me.FocusWindowChanged, AddressOf EditorWindow_FocusWindowChanged
-
-        AddHandler DrawCanvas.ContextMenuClicked, AddressOf DrawCanvas_ContextMenuClicked
 
         RemoveHandler DrawCanvas.GotMouseCapture, AddressOf DrawCanvas_GotMouseCapture
         AddHandler DrawCanvas.GotMouseCapture, AddressOf DrawCanvas_GotMouseCapture

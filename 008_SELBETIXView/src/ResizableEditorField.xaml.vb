@@ -16,7 +16,7 @@ Partial Public Class ResizableEditorField
     Inherits UserControl
 
 #Region " Resize Fields"
-    Private risizingElement As FrameworkElement = Me
+    Private risizingElement As FrameworkElement
     Private parentElement As FrameworkElement = TryCast(Me.Parent, FrameworkElement)
 
     Public ReadOnly Property DrawCanvas() As DrawingCanvas
@@ -621,6 +621,27 @@ Partial Public Class ResizableEditorField
     End Sub
 
     ''' <summary>
+    ''' Runs after the dragged handle's own handler has resized this canvas. Every layer of the
+    ''' window takes its size, in whole pixels, and so does the window's model side, whose size the
+    ''' preview crops to. The combine field has no editor window and keeps its size to itself.
+    ''' </summary>
+    Private Sub ResizingGrid_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
+        If EditorWindow Is Nothing Then Return
+        Dim width As Double = Math.Round(dcPaintingField.Width)
+        Dim height As Double = Math.Round(dcPaintingField.Height)
+        For Each layer As ViewModels.LayerViewModel In EditorWindow.LayersVM.LayersCollection
+            layer.DrawCanvas.Width = width
+            layer.DrawCanvas.Height = height
+        Next
+        For Each side As ModelSide In EditorWindow.MainWindowParent.CurrentModel.ModelSides
+            If side.WindowLink Is EditorWindow Then
+                side.Width = width
+                side.Height = height
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The disc outlines are shown only for the "Model3D_CD" model with exactly one side. When
     ''' Model is Nothing, nothing here runs and the outlines keep the XAML default, which is
     ''' visible.
@@ -631,6 +652,8 @@ Partial Public Class ResizableEditorField
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        ' The handles resize the drawing canvas; DrawingCanvas_SizeChanged then fits the grid to it.
+        risizingElement = dcPaintingField
         If GlobalDrawingState.Model IsNot Nothing Then
             If GlobalDrawingState.Model.ModelName = "Model3D_CD" Then
                 If GlobalDrawingState.Model.ModelSides.Count = 1 Then

@@ -355,8 +355,6 @@ namespace DrawToolsLib
                 : new SolidColorBrush(PropertiesDrawCanvas.ObjectFillColor);
         }
 
-        public void Zoom(double scale) => LayoutTransform = new ScaleTransform(scale, scale);
-
         public void RefreshClip() => Clip = new RectangleGeometry(new Rect(0, 0, ActualWidth, ActualHeight));
 
         void MenuItem_Click(object sender, RoutedEventArgs e)

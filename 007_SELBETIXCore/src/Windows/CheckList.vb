@@ -644,11 +644,12 @@ Namespace Windows
         ''' </summary>
         ''' <param name="scaleValue">New zoom value</param>
         Public Overridable Sub ScaleDrawField(ByVal scaleValue As Double) Implements IEditorWindow.ScaleDrawField
-            ' Values outside MinScaleValue..MaxScaleValue are ignored silently. DrawCanvas must be
-            ' overridden to return a canvas, because the base returns Nothing.
+            ' Values outside MinScaleValue..MaxScaleValue are ignored silently. View must be
+            ' overridden to return the element that holds every layer, because the base returns
+            ' Nothing; its layout grows with the scale, so the side window scrolls over it.
             If scaleValue <= Me.MaxScaleValue And scaleValue >= Me.MinScaleValue Then
                 f_ScaleValue = scaleValue
-                DrawCanvas.Zoom(f_ScaleValue)
+                CType(View, System.Windows.FrameworkElement).LayoutTransform = New System.Windows.Media.ScaleTransform(f_ScaleValue, f_ScaleValue)
             End If
         End Sub
 

@@ -376,11 +376,11 @@ Public Class ResizingAdonerBase
             ' The thumb's DesiredSize is the smallest width allowed. The Left shift uses the
             ' clamped width, so the right edge still holds.
             newWidth = Math.Max(element.Width - args.HorizontalChange, hitThumb.DesiredSize.Width)
-            ' Canvas.Left must be set on the element. GetLeft returns NaN otherwise, and the new
-            ' Left becomes NaN.
-            origLeft = Canvas.GetLeft(element)
+            ' The resizing control, which sits in the Canvas, moves. Its Canvas.Left must be set.
+            ' GetLeft returns NaN otherwise, and the new Left becomes NaN.
+            origLeft = Canvas.GetLeft(f_ResizingElementControl)
             element.Width = newWidth
-            Canvas.SetLeft(element, origLeft - (newWidth - origWidth))
+            Canvas.SetLeft(f_ResizingElementControl, origLeft - (newWidth - origWidth))
 
         End If
     End Sub 'HandleBottomLeft
@@ -469,16 +469,16 @@ Public Class ResizingAdonerBase
             origWidth = element.Width
 
             newWidth = Math.Max(element.Width - args.HorizontalChange, hitThumb.DesiredSize.Width)
-            origLeft = Canvas.GetLeft(element)
+            origLeft = Canvas.GetLeft(f_ResizingElementControl)
             element.Width = newWidth
-            Canvas.SetLeft(element, origLeft - (newWidth - origWidth))
+            Canvas.SetLeft(f_ResizingElementControl, origLeft - (newWidth - origWidth))
 
             origHeight = element.Height
 
             newHeight = Math.Max(element.Height - args.VerticalChange, hitThumb.DesiredSize.Height)
-            origTop = Canvas.GetTop(element)
+            origTop = Canvas.GetTop(f_ResizingElementControl)
             element.Height = newHeight
-            Canvas.SetTop(element, origTop - (newHeight - origHeight))
+            Canvas.SetTop(f_ResizingElementControl, origTop - (newHeight - origHeight))
         End If
     End Sub 'HandleTopLeft
 
@@ -510,9 +510,9 @@ Public Class ResizingAdonerBase
             Dim newHeight As Double
             newHeight = Math.Max(element.Height - args.VerticalChange, hitThumb.DesiredSize.Height)
 
-            origTop = Canvas.GetTop(element)
+            origTop = Canvas.GetTop(f_ResizingElementControl)
             element.Height = newHeight
-            Canvas.SetTop(element, origTop - (newHeight - origHeight))
+            Canvas.SetTop(f_ResizingElementControl, origTop - (newHeight - origHeight))
         End If
     End Sub 'HandleTopRight
 
