@@ -186,10 +186,10 @@ Public Class BooksInBoxModel
 
                 binding.Source = DataContext
                 binding.Mode = BindingMode.OneWay
-                ' Child 3 of each book's Transform3DGroup must be a TranslateTransform3D. Its
+                ' Each book's Transform is its TranslateTransform3D (BookActionTransform). Its
                 ' OffsetY follows the view-model property named in ActionsNameList at the same
                 ' index.
-                BindingOperations.SetBinding(CType(g.Transform, Transform3DGroup).Children(3), TranslateTransform3D.OffsetYProperty, binding)
+                BindingOperations.SetBinding(CType(g.Transform, TranslateTransform3D), TranslateTransform3D.OffsetYProperty, binding)
                 i += 1
                 ' Stops once the names run out, so extra books keep no binding.
                 If (i >= Me.Model.ActionsNameList.Count) Then Exit For
