@@ -166,7 +166,7 @@ Public Class PreviewWindow
             Canvas.SetLeft(ResizingGrid, previewViewModel.CurrentModelSettings.Location.X)
             GridLeft = previewViewModel.CurrentModelSettings.Location.X
             GridTop = previewViewModel.CurrentModelSettings.Location.Y
-            rectGeo = New RectangleGeometry(New Rect(New Point(previewViewModel.CurrentModelSettings.Location.X + 5, previewViewModel.CurrentModelSettings.Location.Y + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            rectGeo = New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
         ' The status bar is bound last, after the model and the grid are set up.
@@ -279,9 +279,9 @@ Public Class PreviewWindow
                 ResizingGrid.Height = newHeight
             End If
 
-            ' Every resize handler rebuilds the clip from GridLeft and GridTop, inset 5 on each
+            ' Every resize handler rebuilds the clip in MainArea's own coordinates, inset 5 on each
             ' side so that the 5-wide thumb strips are left out; hence width and height minus 10.
-            Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
     End Sub
@@ -310,7 +310,7 @@ Public Class PreviewWindow
                 Canvas.SetTop(ResizingGrid, GridTop)
                 ResizingGrid.Height = Math.Max(ResizingGrid.Height - e.VerticalChange, thumb.DesiredSize.Height)
             End If
-            Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
     End Sub
@@ -326,7 +326,7 @@ Public Class PreviewWindow
             ' Determine new width and height
             If GridLeft + Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width) <= 540 And Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width) > 10 Then
                 ResizingGrid.Width = Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width)
-                Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+                Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
                 MainArea.Clip = rectGeo
             End If
         End If
@@ -356,7 +356,7 @@ Public Class PreviewWindow
             If GridTop + Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) <= 550 And Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) > 10 Then
                 ResizingGrid.Height = Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height)
             End If
-            Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
     End Sub
@@ -373,7 +373,7 @@ Public Class PreviewWindow
             If GridTop + Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) <= 550 And Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) > 10 Then
                 ResizingGrid.Height = Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height)
             End If
-            Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
     End Sub
@@ -394,7 +394,7 @@ Public Class PreviewWindow
                 GridTop += e.VerticalChange
                 Canvas.SetTop(ResizingGrid, GridTop)
                 ResizingGrid.Height = Math.Max(ResizingGrid.Height - e.VerticalChange, thumb.DesiredSize.Height)
-                Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+                Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
                 MainArea.Clip = rectGeo
             End If
         End If
@@ -416,7 +416,7 @@ Public Class PreviewWindow
                 GridLeft += e.HorizontalChange
                 Canvas.SetLeft(ResizingGrid, GridLeft)
                 ResizingGrid.Width = Math.Max(ResizingGrid.Width - e.HorizontalChange, thumb.DesiredSize.Width)
-                Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+                Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
                 MainArea.Clip = rectGeo
             End If
         End If
@@ -437,7 +437,7 @@ Public Class PreviewWindow
             If GridTop + Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) <= 550 And Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height) > 10 Then
                 ResizingGrid.Height = Math.Max(e.VerticalChange + ResizingGrid.Height, thumb.DesiredSize.Height)
             End If
-            Dim rectGeo As New RectangleGeometry(New Rect(New Point(GridLeft + 5, GridTop + 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
+            Dim rectGeo As New RectangleGeometry(New Rect(New Point(5, 5), New Size(ResizingGrid.Width - 10, ResizingGrid.Height - 10)))
             MainArea.Clip = rectGeo
         End If
     End Sub

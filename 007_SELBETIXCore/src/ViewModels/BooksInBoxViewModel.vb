@@ -362,7 +362,7 @@ Public Class BooksInBoxViewModel
             f_actionList = value
              
             Dim newlist = New List(Of ModelAction)
-            newlist = value
+            newlist.AddRange({f_firstAction, f_secondAction, f_thirdAction, f_forthAction})
             If f_actionList.Count > BooksCount Then
                 f_actionList.Clear()
                 For i = 1 To BooksCount

@@ -213,7 +213,7 @@ Public Class BooksInBoxModel
             binding.Source = DataContext
             binding.Mode = BindingMode.OneWay
             BindingOperations.SetBinding(list(j).BookActionTransform, TranslateTransform3D.OffsetYProperty, binding)
-            ZAM3DViewport3D.Children.Add(list(j))
+            Cover.Children.Add(list(j).BookModel)
         Next
     End Sub
 End Class
