@@ -739,6 +739,8 @@ Public Class Model3dViewModel
                 End If
                 f_reflectionmaskendpoint = value
                 NotifyPropertyChanged("ReflectionMaskEndPoint")
+                NotifyPropertyChanged("ReflectionMaskEndPointX")
+                NotifyPropertyChanged("ReflectionMaskEndPointY")
             End If
         End Set
     End Property
@@ -801,6 +803,8 @@ Public Class Model3dViewModel
                 End If
                 f_reflectionmaskstartpoint = value
                 NotifyPropertyChanged("ReflectionMaskStartPoint")
+                NotifyPropertyChanged("ReflectionMaskStartPointX")
+                NotifyPropertyChanged("ReflectionMaskStartPointY")
             End If
         End Set
     End Property

@@ -127,7 +127,7 @@ Namespace Controls.Settings
         End Sub
 
         ''' <summary>
-        ''' This runs on mouse release, so dragging sends nothing until the button comes up. With
+        ''' This runs on mouse release; with live preview off, dragging sends nothing until then. With
         ''' live preview on, nothing is sent from here.
         ''' </summary>
         Private Sub XAxisSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)

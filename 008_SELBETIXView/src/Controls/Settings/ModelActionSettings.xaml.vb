@@ -49,8 +49,8 @@ Partial Public Class ModelActionSettings
     End Sub
 
     ''' <summary>
-    ''' Both row bindings are OneWay, so ActionValue is written only here or on Enter. Each row's
-    ''' DataContext is its ModelAction item. The write is skipped while LivePreview is already
+    ''' With LivePreview off, ActionValue drops what the slider writes, so it is written here or on
+    ''' Enter. Each row's DataContext is its ModelAction item. The write is skipped while LivePreview is already
     ''' raised.
     ''' </summary>
     Private Sub ListSlider_MouseUp(sender As Object, e As EventArgs)

@@ -147,7 +147,7 @@ Partial Public Class ModelPositionSettings
     End Sub
 
     ''' <summary>
-    ''' The sliders hold no binding to the model and are seeded from it only here.
+    ''' The sliders are also seeded from the model here.
     ''' </summary>
     Private Sub DataContex_Changed(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs)
         Me.XAxisSlider.Value = Model.XOffset

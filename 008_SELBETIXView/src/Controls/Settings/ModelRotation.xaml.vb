@@ -142,7 +142,7 @@ Partial Public Class ModelRotation
     End Sub
 
     ''' <summary>
-    ''' The sliders hold no binding to the model and are seeded only here, using the crosswise
+    ''' The sliders are also seeded here, using the crosswise
     ''' mapping.
     ''' </summary>
     Private Sub DataContex_Changed(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs)

@@ -186,7 +186,7 @@ Partial Public Class ScaleSettings
     End Sub
 
     ''' <summary>
-    ''' The axis sliders have no bindings and are loaded only here, whenever the view model changes.
+    ''' The axis sliders are also loaded here, whenever the view model changes.
     ''' </summary>
     Private Sub DataContex_Changed(ByVal sender As Object, ByVal e As System.Windows.DependencyPropertyChangedEventArgs)
         XAxisSlider.Value = Model.XScaling

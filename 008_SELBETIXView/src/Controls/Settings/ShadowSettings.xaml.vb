@@ -40,7 +40,7 @@ Partial Public Class ShadowSettings
 
 
     ''' <summary>
-    ''' Resets strength to 0.2. The slider binding is OneWay, so the new value reaches the slider
+    ''' Resets strength to 0.2. The slider binding carries the new value to the slider
     ''' from the model.
     ''' </summary>
     Private Sub XScale_Click(sender As Object, e As System.Windows.RoutedEventArgs)
@@ -102,8 +102,8 @@ Partial Public Class ShadowSettings
     End Sub
 
     ''' <summary>
-    ''' Dragging does not write back through the OneWay binding. The value reaches the model only
-    ''' here on mouse-up, and only while LivePreview is off.
+    ''' With LivePreview off, the model drops what the binding writes while dragging. The value
+    ''' reaches the model here on mouse-up, and only while LivePreview is off.
     ''' </summary>
     Private Sub XAxisSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
         If Not Model.LivePreview Then

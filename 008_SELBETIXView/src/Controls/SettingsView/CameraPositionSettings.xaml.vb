@@ -129,7 +129,7 @@ Partial Public Class CameraPositionSettings
     End Sub
 
     ''' <summary>
-    ''' The model is written once, on button release, not on every move while dragging.
+    ''' With live preview off, the model is written once, on button release, not on every move.
     ''' </summary>
     Private Sub XAxisSlider_MouseLeftButtonUp(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If Not Model.LivePreview Then

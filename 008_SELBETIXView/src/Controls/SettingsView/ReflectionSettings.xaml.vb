@@ -9,8 +9,9 @@ Imports SELBETIX.Core.ViewModels
 
 Namespace Controls.SettingsView
 ''' <summary>
-''' Reflection section of the settings panel. Sliders only display the model values, and the model
-''' changes only on slider release, on Enter in a text box, or on a reset click.
+''' Reflection section of the settings panel. With live preview on, the sliders write the model as
+''' they move; with it off, the model changes only on slider release, on Enter in a text box, or on
+''' a reset click.
 ''' </summary>
 Public Class ReflectionSettings
 
