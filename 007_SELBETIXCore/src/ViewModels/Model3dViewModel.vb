@@ -1452,15 +1452,13 @@ Public Class Model3dViewModel
         ShadowVisible = settings.ShadowVisible
         AllowCombine = settings.AllowCombine
 
-        ' LivePreview is pushed to the actions of the list held before the next lines replace it.
-        ' The new ActionList's actions do not receive this value here.
-        LivePreview = settings.LivePreview
-
         ' ReflectionVisible is applied after all reflection values. The toggles inside those
         ' setters therefore depend on the visibility held before this call, not the saved one.
         ReflectionVisible = settings.ReflectionVisible
         ActionList = settings.ActionList
         BooksCount = settings.BooksCount
+        ' LivePreview comes after ActionList and BooksCount, so it reaches the actions they leave.
+        LivePreview = settings.LivePreview
         ' This is kept last because its setter hides and re-shows the reflection once more when it
         ' is visible.
         BackgroundColor = settings.BackgroundColor
