@@ -739,6 +739,8 @@ Public Class Model3dViewModel
                 End If
                 f_reflectionmaskendpoint = value
                 NotifyPropertyChanged("ReflectionMaskEndPoint")
+                NotifyPropertyChanged("ReflectionMaskEndPointX")
+                NotifyPropertyChanged("ReflectionMaskEndPointY")
             End If
         End Set
     End Property
@@ -801,6 +803,8 @@ Public Class Model3dViewModel
                 End If
                 f_reflectionmaskstartpoint = value
                 NotifyPropertyChanged("ReflectionMaskStartPoint")
+                NotifyPropertyChanged("ReflectionMaskStartPointX")
+                NotifyPropertyChanged("ReflectionMaskStartPointY")
             End If
         End Set
     End Property
@@ -1448,15 +1452,13 @@ Public Class Model3dViewModel
         ShadowVisible = settings.ShadowVisible
         AllowCombine = settings.AllowCombine
 
-        ' LivePreview is pushed to the actions of the list held before the next lines replace it.
-        ' The new ActionList's actions do not receive this value here.
-        LivePreview = settings.LivePreview
-
         ' ReflectionVisible is applied after all reflection values. The toggles inside those
         ' setters therefore depend on the visibility held before this call, not the saved one.
         ReflectionVisible = settings.ReflectionVisible
         ActionList = settings.ActionList
         BooksCount = settings.BooksCount
+        ' LivePreview comes after ActionList and BooksCount, so it reaches the actions they leave.
+        LivePreview = settings.LivePreview
         ' This is kept last because its setter hides and re-shows the reflection once more when it
         ' is visible.
         BackgroundColor = settings.BackgroundColor
