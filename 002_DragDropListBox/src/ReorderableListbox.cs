@@ -71,18 +71,19 @@ namespace DragDropListBox
 				IsDragging = false;
 				dragItemSelected = false;
 
-				// Nothing is raised unless a preview adorner exists. Clearing the flag makes the
-				// next drag build a new one.
+				// Nothing is raised unless this drag built a preview adorner. Clearing the adorner
+				// and the flag makes the next drag build a new one.
 				if (overlayElement != null)
 				{
 					adornerLayer.Remove(overlayElement);
+					overlayElement = null;
 
 					var item = Items[originalItemIndex];
 
 					RoutedEventArgs eventArgs = new RoutedEventArgs(ItemsReorderedEvent, this);
 					RaiseEvent(eventArgs);
-					IsDragThumbnailCreated = false;
 				}
+				IsDragThumbnailCreated = false;
 			}
 		}
 

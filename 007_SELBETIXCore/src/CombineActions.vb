@@ -126,6 +126,11 @@ Public Class CombineDeleteAction
 
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
+		' Each model keeps its canvas position from before the delete (the list runs in reverse
+		' canvas order), where Undo puts it back and Redo takes it away again.
+		For Each objeto As CombineModelInstance In ModelList
+			objeto.Index = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+		Next
 	End Sub
 
 	Public Overrides ReadOnly Property Name As String
@@ -141,9 +146,9 @@ Public Class CombineDeleteAction
 	End Sub
 
 	Public Overrides Sub Undo()
-		For Each objeto As CombineModelInstance In ModelList
+		For Each objeto As CombineModelInstance In ModelList.OrderBy(Function(m) m.Index)
 			' Position counts from the end of the list: with 5 models and Index 2 the item
-			' goes in at position 3. The result must lie between 0 and Count.
+			' goes in at position 3. Rising Index keeps the result between 0 and Count.
 			GlobalDrawingState.CombineModelSettings.ModelsList.Insert(GlobalDrawingState.CombineModelSettings.ModelsList.Count - objeto.Index, objeto)
 			' Restored models come back selected.
 			objeto.IsSelected = True

@@ -648,7 +648,11 @@ Partial Public Class ResizableEditorField
     End Sub
 
     Public Sub GlobalDrawingState_DrawingStateChanged(ByVal sender As Object, ByVal e As DrawingStateChangedEventArgs)
-        SetStateValuesToControls()
+        ' The combine view's canvas, whose selection is set from its model list, keeps its own
+        ' Move tool and colours.
+        If Not Me.dcPaintingField.DisableSelectItems Then
+            SetStateValuesToControls()
+        End If
     End Sub
 
     ''' <summary>

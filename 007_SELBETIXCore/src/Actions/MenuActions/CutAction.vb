@@ -52,10 +52,8 @@ Public Class CutAction
                 For Each Item As CombineModelInstance In GlobalDrawingState.BufferModel
 
 
-                    ' Positions are counted back from the end of the list. With Count 5,
-                    ' Item.Index 1 and itemIndex 0, position 3 is removed. itemIndex grows by one
-                    ' for each model removed.
-                    GlobalDrawingState.CombineModelSettings.ModelsList.RemoveAt(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - Item.Index - itemIndex)
+                    ' Each buffered model is removed as itself, wherever it stands in the list.
+                    GlobalDrawingState.CombineModelSettings.ModelsList.Remove(Item)
                     itemIndex += 1
                 Next
 

@@ -75,13 +75,13 @@ Public Class PasteAction
 
                 Dim index As Integer = GlobalDrawingState.BufferModel.Count - 1
 
-                ' Buffered models are read from last to first by index, and each copy is inserted
-                ' at position 0. For a buffer [A,B], the list starts with A then B. All copies in
-                ' one paste share the same counter.
+                ' Buffered models are read in order, and each copy is inserted at position 0. For a
+                ' buffer [A,B], the list starts with B then A, mirroring the shapes, which are added
+                ' to the canvas end in the same order. All copies in one paste share the same counter.
                 For Each item In GlobalDrawingState.BufferModel
 
                     ' The index argument is the list count before this copy is inserted.
-                    Dim NewCombineModelInstance = New CombineModelInstance(GlobalDrawingState.BufferModel(index).Name + "Copy" + counter.ToString, GlobalDrawingState.BufferModel(index).ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, GlobalDrawingState.BufferModel(index).ModelSize)
+                    Dim NewCombineModelInstance = New CombineModelInstance(item.Name + "Copy" + counter.ToString, item.ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, item.ModelSize)
 
                     NewCombineModelInstance.ModelAngle = item.ModelAngle
                     NewCombineModelInstance.OpacityModel = item.OpacityModel

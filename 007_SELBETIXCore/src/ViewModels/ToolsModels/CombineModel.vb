@@ -33,16 +33,16 @@ Public Class CombineModel : Inherits BaseViewModel
         ModelsList.Clear()
     End Sub
     ''' <summary>
-    ''' Moves each selected item one index lower. The item at index 0 can't move lower, so the loop
-    ''' starts at 1.
+    ''' Moves the selected items to the start of the list, in their order, as the canvas moves the
+    ''' selection to the front.
     ''' </summary>
     Public Sub MoveFront()
         Dim NewSelected As New List(Of CombineModelInstance)
-        For i As Integer = 1 To ModelsList.Count - 1
+        For i As Integer = 0 To ModelsList.Count - 1
             If ModelsList(i).IsSelected Then
                 Dim temp As CombineModelInstance = ModelsList(i)
                 ModelsList.RemoveAt(i)
-                ModelsList.Insert(i - 1, temp)
+                ModelsList.Insert(NewSelected.Count, temp)
                 ' Cleared during the loop so the moved item is not taken as selected again. All
                 ' moved items are selected again after the loop.
                 temp.IsSelected = False
@@ -54,18 +54,17 @@ Public Class CombineModel : Inherits BaseViewModel
         Next
     End Sub
     ''' <summary>
-    ''' Moves each selected item one index higher. The last item can't move higher, so the loop
-    ''' stops one short of it.
+    ''' Moves the selected items to the end of the list, in their order, as the canvas moves the
+    ''' selection to the back. The loop runs downward, so each item goes in before those already moved.
     ''' </summary>
     Public Sub MoveBack()
         Dim NewSelected As New List(Of CombineModelInstance)
-        For i As Integer = 0 To ModelsList.Count - 2
+        For i As Integer = ModelsList.Count - 1 To 0 Step -1
             If ModelsList(i).IsSelected Then
                 Dim temp As CombineModelInstance = ModelsList(i)
                 ModelsList.RemoveAt(i)
-                ModelsList.Insert(i + 1, temp)
-                ' The loop runs upward, so without this the item would be met again at i + 1 and
-                ' pushed on toward the end.
+                ModelsList.Insert(ModelsList.Count - NewSelected.Count, temp)
+                ' Cleared during the loop; all moved items are selected again after the loop.
                 temp.IsSelected = False
                 NewSelected.Add(temp)
             End If

@@ -96,12 +96,12 @@ Namespace Controls.EditorWindows
                 For Each i As CombineModelInstance In List
                     Dim graph As GraphicsImage = TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(j), GraphicsImage)
                     ' An action is recorded for each model whose stored position differs from its
-                    ' graphic, and each action carries the whole selection. Delta is old minus
+                    ' graphic, and each action carries that model alone. Delta is old minus
                     ' new: stored (10,20) with the graphic now at (40,25) gives (-30,-5), which
                     ' undo applies with Move and redo applies negated.
                     If i.ModelPosition <> CType(graph, GraphicsRectangleBase).Position Then
                         Dim old As Point = CType(graph, GraphicsRectangleBase).Position
-                        _comandManager.AddAction(New CombineMoveAction(List, New Point(i.ModelPosition.X - CDbl(old.X), i.ModelPosition.Y - CDbl(old.Y))))
+                        _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - CDbl(old.X), i.ModelPosition.Y - CDbl(old.Y))))
                         i.ModelPosition = old
 
                     End If
@@ -123,7 +123,7 @@ Namespace Controls.EditorWindows
                         If CType(graph, GraphicsRectangleBase).HandleNumber <= 3 Then
                             delta.Y = delta.Y * (-1)
                         End If
-                        _comandManager.AddAction(New CombineResizeAction(List, CType(graph, GraphicsRectangleBase).MoveTo, delta, CType(graph, GraphicsRectangleBase).HandleNumber))
+                        _comandManager.AddAction(New CombineResizeAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), CType(graph, GraphicsRectangleBase).MoveTo, delta, CType(graph, GraphicsRectangleBase).HandleNumber))
                         ' The model is brought up to the graphic's new size only after the delta
                         ' is taken from the stored size.
                         i.ModelSize = old
@@ -194,7 +194,9 @@ Namespace Controls.EditorWindows
             For Each model As CombineModelInstance In GlobalDrawingState.CombineModelSettings.ModelsList
                 If model.IsSelected Then
                     If DrawToolsLib.HelperFunctions.SelectAtIndex(Me.DrawCanvas, GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - i) Then
-                        model.ModelPosition = (TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas).FirstOrDefault(), GraphicsImage)).Position
+                        ' The selection lists the topmost graphic first, so the one just selected
+                        ' (below all selected before it) is the last.
+                        model.ModelPosition = (TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas).LastOrDefault(), GraphicsImage)).Position
                         If control IsNot Nothing Then
                             ' With several models selected, the slider ends on the opacity of the
                             ' last selected one in list order.
@@ -464,20 +466,25 @@ Namespace Controls.EditorWindows
             Dim imageHeight As Integer
             Dim imageWidth As Integer
             Dim i As Integer = 0
+            ' Only the models the action recorded are selected and changed.
+            GlobalDrawingState.CombineModelSettings.UnselectAll()
             Select Case mode
 
                 Case "AddComand"
                     i = 0
-                    For Each item As CombineModelInstance In TryCast(command, CombineAddAction).ModelList
+                    ' The canvas positions are read from the list, which still holds the models
+                    ' here, and taken rising.
+                    For Each item As CombineModelInstance In TryCast(command, CombineAddAction).ModelList.OrderByDescending(Function(m) GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(m))
                         ' Each deletion shifts later graphics down by one, so the offset i is
                         ' subtracted: indices 2 and 3 are removed as 2 and then 2 again.
-                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(item.Index - i)
+                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(item) - i)
                         i += 1
                     Next
 
                     Exit Select
                 Case "DeleteComand"
-                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList
+                    ' Rising Index, so each graphic goes back where it stood (see CombineDeleteAction).
+                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList.OrderBy(Function(m) m.Index)
                         ' The graphic is rebuilt at the stored position and size (the constructor
                         ' takes its right and bottom edges) and then given the stored scale, angle
                         ' and opacity.
@@ -607,6 +614,7 @@ Namespace Controls.EditorWindows
             Dim image As GraphicsImage
             Dim imageHeight As Integer
             Dim imageWidth As Integer
+            GlobalDrawingState.CombineModelSettings.UnselectAll()
             Select Case mode
 
 
