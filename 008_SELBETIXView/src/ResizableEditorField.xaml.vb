@@ -675,6 +675,9 @@ Partial Public Class ResizableEditorField
     ''' selection set aside, so no drawn object changes.
     ''' </summary>
     Public Sub GlobalDrawingState_DrawingStateChanged(ByVal sender As Object, ByVal e As DrawingStateChangedEventArgs)
+        ' The combine view's canvas, whose selection is set from its model list, keeps its own
+        ' Move tool and colours.
+        If Me.dcPaintingField.DisableSelectItems Then Return
         If GlobalDrawingState.IsReadingTool Then
             Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
             dcPaintingField.UnselectAll()
