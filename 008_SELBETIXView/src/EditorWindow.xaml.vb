@@ -263,6 +263,8 @@ Public Class EditorWindow
         ' Every new layer answers the context menu and the selection click like the default layer.
         AddHandler myEditorLayer.DrawCanvas.ContextMenuClicked, AddressOf DrawCanvas_ContextMenuClicked
         AddHandler myEditorLayer.DrawCanvas.MouseLeftButtonDown, AddressOf MainWindowParent.drawCanvas_MouseLeftButtonDown
+        ' Work on any layer, such as each layer an opened project brings back, marks the side changed.
+        AddHandler myEditorLayer.DrawCanvas.GotMouseCapture, AddressOf DrawCanvas_GotMouseCapture
         ' Here EditorWindow is this root element's XAML name, so the new layer takes the size of
         ' this window's active canvas. Before the first layout pass that size is 0.
         myEditorLayer.DrawCanvas.Width = EditorWindow.DrawCanvas.ActualWidth
