@@ -127,7 +127,7 @@ Public Class CombineDeleteAction
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
 		' Each model keeps its canvas position from before the delete (the list runs in reverse
-		' canvas order), where Undo puts it back and Redo takes it away again.
+		' canvas order), where Undo puts it back.
 		For Each objeto As CombineModelInstance In ModelList
 			objeto.Index = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
 		Next
@@ -162,12 +162,17 @@ Public Class CombineMoveBackAction
 	Inherits BaseCombineAction
 
 	Public Property ModelList As New List(Of CombineModelInstance)
+	' The canvas position of each model before the move, where Undo puts it back.
+	Public Property Positions As New Dictionary(Of CombineModelInstance, Integer)
 	Public Sub New()
 
 	End Sub
 
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
+		For Each objeto As CombineModelInstance In ModelList
+			Positions(objeto) = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+		Next
 	End Sub
 
 	Public Overrides ReadOnly Property Name As String
@@ -183,12 +188,17 @@ Public Class CombineMoveFrontAction
 	Inherits BaseCombineAction
 
 	Public Property ModelList As New List(Of CombineModelInstance)
+	' The canvas position of each model before the move, where Undo puts it back.
+	Public Property Positions As New Dictionary(Of CombineModelInstance, Integer)
 	Public Sub New()
 
 	End Sub
 
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
+		For Each objeto As CombineModelInstance In ModelList
+			Positions(objeto) = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+		Next
 	End Sub
 
 	Public Overrides ReadOnly Property Name As String

@@ -33,8 +33,8 @@ Public Class CutAction
             For Each element In selectedElementCollection
                 serializedGraphicsPrimitivesList.Add(element.CreateSerializedObject())
             Next
-            ' Models are buffered and the canvas selection is deleted only when at least one shape
-            ' is selected. With no shape selected, BufferModel keeps its previous contents.
+            ' Models are buffered and removed, and the canvas selection is deleted, only when at least
+            ' one shape is selected. With no shape selected, BufferModel keeps its previous contents.
             If serializedGraphicsPrimitivesList.Count > 0 Then
 
                 GlobalDrawingState.PushBufferGraphsElements(serializedGraphicsPrimitivesList)
@@ -47,7 +47,7 @@ Public Class CutAction
 
             End If
 
-            If (GlobalDrawingState.CombineModelSettings.ModelsList.Count <> 0) Then
+            If (GlobalDrawingState.CombineModelSettings.ModelsList.Count <> 0) AndAlso serializedGraphicsPrimitivesList.Count > 0 Then
                 Dim itemIndex As Integer = 0
                 For Each Item As CombineModelInstance In GlobalDrawingState.BufferModel
 

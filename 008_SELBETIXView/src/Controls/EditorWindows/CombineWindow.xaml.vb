@@ -421,14 +421,14 @@ Namespace Controls.EditorWindows
                     Exit Select
 
                 Case 8
-                    ' The move is done first; the action then records the selection captured
-                    ' above.
-                    MoveFront()
+                    ' The action records the selection captured above, with its canvas positions,
+                    ' before the move.
                     _comandManager.AddAction(New CombineMoveFrontAction(List))
+                    MoveFront()
                     Exit Select
                 Case 9
-                    MoveBack()
                     _comandManager.AddAction(New CombineMoveBackAction(List))
+                    MoveBack()
                     Exit Select
                 Case 10
                     If _comandManager.CanExecuteUndo Then
@@ -504,18 +504,17 @@ Namespace Controls.EditorWindows
                     Exit Select
                 Case "MoveBackComand"
                     For Each item As CombineModelInstance In TryCast(command, CombineMoveBackAction).ModelList
-                        ' The recorded models are marked selected before the selection-based calls
-                        ' below. Send to back is undone by bringing to front, and the other way
-                        ' round.
+                        ' The recorded models are marked selected before the selection-based call
+                        ' below, which puts them back where they stood before the move.
                         item.IsSelected = True
                     Next
-                    MoveFront()
+                    RestorePositions(TryCast(command, CombineMoveBackAction).Positions)
                     Exit Select
                 Case "MoveFrontComand"
                     For Each item As CombineModelInstance In TryCast(command, CombineMoveFrontAction).ModelList
                         item.IsSelected = True
                     Next
-                    MoveBack()
+                    RestorePositions(TryCast(command, CombineMoveFrontAction).Positions)
                     Exit Select
                 Case "RotateComand"
                     For Each item As CombineModelInstance In TryCast(command, CombineRotateAction).ModelList
@@ -637,9 +636,10 @@ Namespace Controls.EditorWindows
 
                 Case "DeleteComand"
 
-                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList
-                        ' Unlike undo of an add, no offset is taken for earlier deletions.
-                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(item.Index)
+                    ' Live canvas positions, from the top down, so no offset is taken for earlier
+                    ' deletions.
+                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList.OrderBy(Function(m) GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(m))
+                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(item))
                     Next
 
                     Exit Select
@@ -775,6 +775,21 @@ Namespace Controls.EditorWindows
 
         Public Sub UnselectAll()
             defaultLayer.DrawCanvas.UnselectAll()
+        End Sub
+
+        ''' <summary>
+        ''' Undoes a move to front or back: the selected models and their graphics are taken out and
+        ''' put back at their recorded canvas positions, rising, in the canvas and mirrored in the list.
+        ''' </summary>
+        Private Sub RestorePositions(ByVal positions As Dictionary(Of CombineModelInstance, Integer))
+            Dim graphs As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+            Dim models As List(Of CombineModelInstance) = GlobalDrawingState.CombineModelSettings.ModelsList.Where(Function(k) k.IsSelected).ToList()
+            GlobalDrawingState.DeleteCombineModel()
+            For Each n As Integer In Enumerable.Range(0, models.Count).OrderBy(Function(k) positions(models(k)))
+                Me.DrawCanvas.Insert(positions(models(n)), graphs(n))
+                GlobalDrawingState.CombineModelSettings.ModelsList.Insert(GlobalDrawingState.CombineModelSettings.ModelsList.Count - positions(models(n)), models(n))
+                models(n).IsSelected = True
+            Next
         End Sub
 
 
