@@ -107,6 +107,9 @@ Public Class ChangeWindowFocusAction
             ' Unselect graphics in inactive windows
             ' and take styles from selected graphics in the active window
             Dim wnd As EditorWindowUIControl
+            ' Styles are read as ChangeTool reads them, so the clicked graphics keep theirs.
+            GlobalDrawingState.f_isReadingTool = True
+            Try
             ' This is a second pass over the same children, made after the z-order change.
             ' Every child must again be an EditorWindowUIControl.
             For Each wnd In .FieldContainer.Children
@@ -149,6 +152,9 @@ Public Class ChangeWindowFocusAction
                     Next
                 End If
             Next
+            Finally
+                GlobalDrawingState.f_isReadingTool = False
+            End Try
         End With
         ' Success is always returned, because no step above returns early.
         Return ExecuteStatus.DoneSuccess

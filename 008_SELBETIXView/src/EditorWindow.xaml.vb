@@ -260,9 +260,11 @@ Public Class EditorWindow
     Public Overrides Function AddLayer() As IEditorLayer
         Dim myEditorLayer As New EditorLayer
         myEditorLayer.EditorField.EditorWindow = Me
-        ' Every new layer answers the context menu and the selection click like the default layer.
+        ' Every new layer answers the context menu and the selection click like the default layer,
+        ' and drawing on it marks the window changed.
         AddHandler myEditorLayer.DrawCanvas.ContextMenuClicked, AddressOf DrawCanvas_ContextMenuClicked
         AddHandler myEditorLayer.DrawCanvas.MouseLeftButtonDown, AddressOf MainWindowParent.drawCanvas_MouseLeftButtonDown
+        AddHandler myEditorLayer.DrawCanvas.GotMouseCapture, AddressOf DrawCanvas_GotMouseCapture
         ' Here EditorWindow is this root element's XAML name, so the new layer takes the size of
         ' this window's active canvas. Before the first layout pass that size is 0.
         myEditorLayer.DrawCanvas.Width = EditorWindow.DrawCanvas.ActualWidth
