@@ -130,11 +130,11 @@ Public Class ModelSide : Inherits BaseModelSide
             Dim editorCanvas = WindowLink.LayersVM.SelectedLayer.DrawCanvas
             Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), selectedobj)
 
-            ' Integer.Parse needs the offsets and sizes to print as whole numbers. A fractional
-            ' value such as 12.5 throws FormatException.
+            ' A centred canvas can sit at a half pixel, such as 12.5, so the offsets are rounded.
+            ' Integer.Parse needs the sizes to print as whole numbers.
             Dim croppedBitmap = New CroppedBitmap(TryCast(PreviewImageSource, BitmapSource), 
-                                                  New Int32Rect(Integer.Parse(locPoint.X.ToString()),
-                                                                Integer.Parse(locPoint.Y.ToString()),
+                                                  New Int32Rect(CInt(locPoint.X),
+                                                                CInt(locPoint.Y),
                                                                 Integer.Parse(Width.ToString()),
                                                                 Integer.Parse(Height.ToString())))
 
@@ -194,8 +194,8 @@ Public Class ModelSide : Inherits BaseModelSide
             ' Uses the same crop rule as ImageSourseUpdate: the canvas offset in the view, and
             ' this side's Width and Height.
             Dim croppedBitmap = New CroppedBitmap(TryCast(value, BitmapSource), 
-                                                  New Int32Rect(Integer.Parse(locPoint.X.ToString()),
-                                                                Integer.Parse(locPoint.Y.ToString()),
+                                                  New Int32Rect(CInt(locPoint.X),
+                                                                CInt(locPoint.Y),
                                                                 Integer.Parse(Width.ToString()),
                                                                 Integer.Parse(Height.ToString())))
 

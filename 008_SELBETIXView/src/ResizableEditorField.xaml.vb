@@ -612,12 +612,13 @@ Partial Public Class ResizableEditorField
 
     ''' <summary>
     ''' The canvas clip is refreshed after a size change. The outer grid is kept at the canvas
-    ''' size so the edge thumbs track the canvas edges.
+    ''' size plus the inner grid's margin of 4 on each side, so the whole canvas shows and the
+    ''' 8-wide edge thumbs sit centred on its edges.
     ''' </summary>
     Private Sub DrawingCanvas_SizeChanged(ByVal sender As Object, ByVal e As System.Windows.SizeChangedEventArgs)
         DirectCast(sender, DrawToolsLib.DrawingCanvas).RefreshClip()
-        ResizingGrid.Width = dcPaintingField.Width
-        ResizingGrid.Height = dcPaintingField.Height
+        ResizingGrid.Width = dcPaintingField.Width + 8
+        ResizingGrid.Height = dcPaintingField.Height + 8
     End Sub
 
     ''' <summary>
