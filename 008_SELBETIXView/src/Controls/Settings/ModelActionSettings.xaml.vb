@@ -49,7 +49,7 @@ Partial Public Class ModelActionSettings
     End Sub
 
     ''' <summary>
-    ''' With LivePreview off, ActionValue drops what the slider writes, so it is written here or on
+    ''' With LivePreview off, the slider's binding writes nothing, so ActionValue is written here or on
     ''' Enter. Each row's DataContext is its ModelAction item. The write is skipped while LivePreview is already
     ''' raised.
     ''' </summary>
@@ -70,6 +70,17 @@ Partial Public Class ModelActionSettings
                 CType(CType(sender, System.Windows.Controls.TextBox).DataContext, ModelAction).ActionValue = value
                 Model.LivePreview = False
             End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' With live preview on, a slider moved by the mouse writes its bound model value as it moves;
+    ''' with it off, the binding writes nothing and the mouse-up handler writes the value.
+    ''' </summary>
+    Private Sub Slider_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
+        Dim moved As System.Windows.Controls.Slider = CType(sender, System.Windows.Controls.Slider)
+        If Model IsNot Nothing AndAlso Model.LivePreview AndAlso moved.IsMouseCaptureWithin Then
+            moved.GetBindingExpression(System.Windows.Controls.Slider.ValueProperty).UpdateSource()
         End If
     End Sub
 

@@ -147,13 +147,25 @@ Partial Public Class ModelPositionSettings
     End Sub
 
     ''' <summary>
-    ''' The sliders are also seeded from the model here.
+    ''' The sliders hold no binding to the model and are seeded from it only here.
     ''' </summary>
     Private Sub DataContex_Changed(sender As Object, e As System.Windows.DependencyPropertyChangedEventArgs)
         Me.XAxisSlider.Value = Model.XOffset
         Me.YAxisSlider.Value = Model.YOffset
         Me.ZAxisSlider.Value = Model.ZOffset
 
+    End Sub
+
+    ''' <summary>
+    ''' With live preview on, a slider moved by the mouse writes its offset as it moves. The sliders
+    ''' stay unbound, because some models read an offset back negated or scaled.
+    ''' </summary>
+    Private Sub Slider_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
+        If Model IsNot Nothing AndAlso Model.LivePreview AndAlso CType(sender, System.Windows.Controls.Slider).IsMouseCaptureWithin Then
+            If sender Is XAxisSlider Then Model.XOffset = e.NewValue
+            If sender Is YAxisSlider Then Model.YOffset = e.NewValue
+            If sender Is ZAxisSlider Then Model.ZOffset = e.NewValue
+        End If
     End Sub
 
 End Class

@@ -102,7 +102,7 @@ Partial Public Class ShadowSettings
     End Sub
 
     ''' <summary>
-    ''' With LivePreview off, the model drops what the binding writes while dragging. The value
+    ''' With LivePreview off, the binding writes nothing while dragging. The value
     ''' reaches the model here on mouse-up, and only while LivePreview is off.
     ''' </summary>
     Private Sub XAxisSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
@@ -122,6 +122,17 @@ Partial Public Class ShadowSettings
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' With live preview on, a slider moved by the mouse writes its bound model value as it moves;
+    ''' with it off, the binding writes nothing and the mouse-up handler writes the value.
+    ''' </summary>
+    Private Sub Slider_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
+        Dim moved As System.Windows.Controls.Slider = CType(sender, System.Windows.Controls.Slider)
+        If Model IsNot Nothing AndAlso Model.LivePreview AndAlso moved.IsMouseCaptureWithin Then
+            moved.GetBindingExpression(System.Windows.Controls.Slider.ValueProperty).UpdateSource()
+        End If
+    End Sub
 
 End Class
 End Namespace
