@@ -174,6 +174,8 @@ Public Class BooksInBoxModel
             Me.BoxOpacityRef.Children = BoxOpacityModel.Children.CloneCurrentValue()
             Me.BoxNoOpacityRef.Children = Me.BoxNoOpacityModel.Children.CloneCurrentValue()
 
+            ' The copies of the books are rebuilt each time, like the box's.
+            Me.BooksListRef.Children.Clear()
             ' BooksCount must stay within the four entries of BooksList.
             For j = 0 To Me.Model.BooksCount - 1
                 Dim book As BookView = Me.BooksList(j)
