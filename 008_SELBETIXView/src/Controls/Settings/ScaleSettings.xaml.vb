@@ -197,15 +197,8 @@ Partial Public Class ScaleSettings
 
 #End Region
 
-    ''' <summary>
-    ''' With live preview on, a slider moved by the mouse writes its bound model value as it moves;
-    ''' with it off, the binding writes nothing and the mouse-up handler writes the value.
-    ''' </summary>
     Private Sub Slider_ValueChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Double))
-        Dim moved As System.Windows.Controls.Slider = CType(sender, System.Windows.Controls.Slider)
-        If Model IsNot Nothing AndAlso Model.LivePreview AndAlso moved.IsMouseCaptureWithin Then
-            moved.GetBindingExpression(System.Windows.Controls.Slider.ValueProperty).UpdateSource()
-        End If
+        UpdateWhileDragged(sender, Model)
     End Sub
 
 End Class
