@@ -1223,6 +1223,8 @@ Public Class FileManager
 
             End If
             Next
+            ' Restoring the layers leaves no step to undo, so Undo can't take them away again.
+            win.ActionsStack.Stack.Clear()
         End If
 
     End Sub
