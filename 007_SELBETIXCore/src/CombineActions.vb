@@ -129,7 +129,7 @@ Public Class CombineDeleteAction
 		' Each model keeps its canvas position from before the delete (the list runs in reverse
 		' canvas order), where Undo puts it back.
 		For Each objeto As CombineModelInstance In ModelList
-			objeto.Index = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+			objeto.Index = GlobalDrawingState.CombineModelSettings.CanvasIndexOf(objeto)
 		Next
 	End Sub
 
@@ -171,7 +171,7 @@ Public Class CombineMoveBackAction
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
 		For Each objeto As CombineModelInstance In ModelList
-			Positions(objeto) = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+			Positions(objeto) = GlobalDrawingState.CombineModelSettings.CanvasIndexOf(objeto)
 		Next
 	End Sub
 
@@ -197,7 +197,7 @@ Public Class CombineMoveFrontAction
 	Public Sub New(newModel As List(Of CombineModelInstance))
 		ModelList = newModel
 		For Each objeto As CombineModelInstance In ModelList
-			Positions(objeto) = GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(objeto)
+			Positions(objeto) = GlobalDrawingState.CombineModelSettings.CanvasIndexOf(objeto)
 		Next
 	End Sub
 

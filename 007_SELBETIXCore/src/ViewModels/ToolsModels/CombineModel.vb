@@ -33,6 +33,13 @@ Public Class CombineModel : Inherits BaseViewModel
         ModelsList.Clear()
     End Sub
     ''' <summary>
+    ''' The position of the model's graphic on the combine canvas, which holds the models in the
+    ''' reverse of the list's order: the first of three models is graphic 2.
+    ''' </summary>
+    Public Function CanvasIndexOf(ByVal model As CombineModelInstance) As Integer
+        Return ModelsList.Count - 1 - ModelsList.IndexOf(model)
+    End Function
+    ''' <summary>
     ''' Moves the selected items to the start of the list, in their order, as the canvas moves the
     ''' selection to the front.
     ''' </summary>

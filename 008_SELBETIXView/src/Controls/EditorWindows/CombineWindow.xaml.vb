@@ -474,10 +474,10 @@ Namespace Controls.EditorWindows
                     i = 0
                     ' The canvas positions are read from the list, which still holds the models
                     ' here, and taken rising.
-                    For Each item As CombineModelInstance In TryCast(command, CombineAddAction).ModelList.OrderByDescending(Function(m) GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(m))
+                    For Each item As CombineModelInstance In TryCast(command, CombineAddAction).ModelList.OrderBy(Function(m) GlobalDrawingState.CombineModelSettings.CanvasIndexOf(m))
                         ' Each deletion shifts later graphics down by one, so the offset i is
                         ' subtracted: indices 2 and 3 are removed as 2 and then 2 again.
-                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(item) - i)
+                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.CanvasIndexOf(item) - i)
                         i += 1
                     Next
 
@@ -638,8 +638,8 @@ Namespace Controls.EditorWindows
 
                     ' Live canvas positions, from the top down, so no offset is taken for earlier
                     ' deletions.
-                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList.OrderBy(Function(m) GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(m))
-                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.ModelsList.IndexOf(item))
+                    For Each item As CombineModelInstance In TryCast(command, CombineDeleteAction).ModelList.OrderByDescending(Function(m) GlobalDrawingState.CombineModelSettings.CanvasIndexOf(m))
+                        Me.defaultLayer.DrawCanvas.DeleteAtIndex(GlobalDrawingState.CombineModelSettings.CanvasIndexOf(item))
                     Next
 
                     Exit Select
