@@ -1253,19 +1253,6 @@ Public Class MainWindow
         End If
     End Sub
 
-    ''' <summary>
-    ''' Clears the change flag of each side's window. Sides without a window are skipped.
-    ''' </summary>
-    Private Sub IsChangedReset()
-        For Each ms As ModelSide In CurrentModel.ModelSides
-            If Not ms.WindowLink Is Nothing Then
-                If ms.WindowLink.IsChanged Then
-                    ms.WindowLink.IsChanged = False
-                End If
-            End If
-        Next
-    End Sub
-
     Public Sub UpdateModelSides()
 
         Dim index As Integer = 0
