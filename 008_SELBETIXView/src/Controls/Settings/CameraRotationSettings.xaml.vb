@@ -116,13 +116,12 @@ Namespace Controls.Settings
 
                 ' All three angles are sent, not only the edited one, using the same crossed
                 ' mapping.
-                If Not Model.LivePreview Then
-                    Model.LivePreview = True
-                    Model.ZAngleCamera = XAxisSlider.Value
-                    Model.XAngleCamera = YAxisSlider.Value
-                    Model.YAngleCamera = ZAxisSlider.Value
-                    Model.LivePreview = False
-                End If
+                Dim live As Boolean = Model.LivePreview
+                Model.LivePreview = True
+                Model.ZAngleCamera = XAxisSlider.Value
+                Model.XAngleCamera = YAxisSlider.Value
+                Model.YAngleCamera = ZAxisSlider.Value
+                Model.LivePreview = live
             End If
         End Sub
 

@@ -62,13 +62,14 @@ Partial Public Class ModelActionSettings
     End Sub
 
     Private Sub txtTemplateName_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
-        If e.Key = System.Windows.Input.Key.Enter AndAlso Not Model.LivePreview Then
+        If e.Key = System.Windows.Input.Key.Enter Then
             Dim value As Double
             ' Text that fails to parse is ignored and ActionValue keeps its value.
             If Double.TryParse(CType(sender, System.Windows.Controls.TextBox).Text, value) Then
+                Dim live As Boolean = Model.LivePreview
                 Model.LivePreview = True
                 CType(CType(sender, System.Windows.Controls.TextBox).DataContext, ModelAction).ActionValue = value
-                Model.LivePreview = False
+                Model.LivePreview = live
             End If
         End If
     End Sub

@@ -91,14 +91,13 @@ Partial Public Class ModelPositionSettings
                 Me.XText.Focusable = True
                 Me.XText.Focus()
             End If
-            If Not Model.LivePreview Then
-                Model.LivePreview = True
-                ' Slider Value is clamped to -10..10, so typing 25 and pressing Enter sets 10.
-                Model.XOffset = Me.XAxisSlider.Value
-                Model.YOffset = Me.YAxisSlider.Value
-                Model.ZOffset = Me.ZAxisSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            ' Slider Value is clamped to -10..10, so typing 25 and pressing Enter sets 10.
+            Model.XOffset = Me.XAxisSlider.Value
+            Model.YOffset = Me.YAxisSlider.Value
+            Model.ZOffset = Me.ZAxisSlider.Value
+            Model.LivePreview = live
         End If
 
     End Sub

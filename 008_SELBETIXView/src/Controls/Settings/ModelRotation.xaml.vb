@@ -130,13 +130,12 @@ Partial Public Class ModelRotation
                 Me.XText.Focusable = True
                 Me.XText.Focus()
             End If
-            If Not Model.LivePreview Then
-                Model.LivePreview = True
-                Model.ZAngleModel = Me.XAxisSlider.Value
-                Model.XAngleModel = Me.YAxisSlider.Value
-                Model.YAngleModel = Me.ZAxisSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ZAngleModel = Me.XAxisSlider.Value
+            Model.XAngleModel = Me.YAxisSlider.Value
+            Model.YAngleModel = Me.ZAxisSlider.Value
+            Model.LivePreview = live
         End If
 
     End Sub

@@ -117,14 +117,13 @@ Partial Public Class ScaleSettings
                 XText.Focus()
             End If
 
-            If Not Model.LivePreview Then
-                Model.LivePreview = True
-                Model.XScaling = Me.XAxisSlider.Value
-                ' In this panel the Y slider always maps to ZScaling and the Z slider to YScaling.
-                Model.ZScaling = Me.YAxisSlider.Value
-                Model.YScaling = Me.ZAxisSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.XScaling = Me.XAxisSlider.Value
+            ' In this panel the Y slider always maps to ZScaling and the Z slider to YScaling.
+            Model.ZScaling = Me.YAxisSlider.Value
+            Model.YScaling = Me.ZAxisSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
 

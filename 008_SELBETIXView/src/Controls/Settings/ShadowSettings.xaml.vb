@@ -92,12 +92,11 @@ Partial Public Class ShadowSettings
                 StrengthText.Focus()
             End If
 
-            If Not Model.LivePreview Then
-                Model.LivePreview = True
-                Model.ShadowOpasity = Me.StrengthSlider.Value
-                Model.ShadowFuzziness = Me.FuzzinessSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ShadowOpasity = Me.StrengthSlider.Value
+            Model.ShadowFuzziness = Me.FuzzinessSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
 

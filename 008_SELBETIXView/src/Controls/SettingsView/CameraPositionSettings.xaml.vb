@@ -114,15 +114,14 @@ Partial Public Class CameraPositionSettings
                 XText.Focus()
             End If
 
-            ' Values are written only while live preview is off; with it on, this handler writes
-            ' nothing.
-            If Not Model.LivePreview Then
-                Model.LivePreview = True
-                Model.XCameraPositon = XAxisSlider.Value
-                Model.ZCameraPositon = YAxisSlider.Value
-                Model.YCameraPositon = ZAxisSlider.Value
-                Model.LivePreview = False
-            End If
+            ' The model takes the values only while live preview is on, so it is raised for the
+            ' writes and then put back as it was.
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.XCameraPositon = XAxisSlider.Value
+            Model.ZCameraPositon = YAxisSlider.Value
+            Model.YCameraPositon = ZAxisSlider.Value
+            Model.LivePreview = live
 
         End If
 

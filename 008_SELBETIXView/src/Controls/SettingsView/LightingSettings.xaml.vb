@@ -90,13 +90,12 @@ Namespace Controls.SettingsView
 
                 ' All three axes are written, Z first. Sliders map straight to the matching light
                 ' axes here.
-                If Not Model.LivePreview Then
-                    Model.LivePreview = True
-                    Model.ZLightCamera = ZLightSlider.Value
-                    Model.YLightCamera = YLightSlider.Value
-                    Model.XLightCamera = XLightSlider.Value
-                    Model.LivePreview = False
-                End If
+                Dim live As Boolean = Model.LivePreview
+                Model.LivePreview = True
+                Model.ZLightCamera = ZLightSlider.Value
+                Model.YLightCamera = YLightSlider.Value
+                Model.XLightCamera = XLightSlider.Value
+                Model.LivePreview = live
             End If
         End Sub
 

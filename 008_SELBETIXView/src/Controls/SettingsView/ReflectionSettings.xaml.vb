@@ -42,13 +42,12 @@ Public Class ReflectionSettings
             ' typing 5 for strength sends 1.
             ReflectionStrength.Focusable = True
             ReflectionStrength.Focus()
-            ' The model is written only while LivePreview is True, and the flag is set back to
-            ' False afterwards. If LivePreview is already True, Enter writes nothing here.
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionStrength = RStrengthSlider.Value
-                Model.LivePreview = False
-            End If
+            ' The model is written only while LivePreview is True, so the flag is raised for the
+            ' write and then put back as it was, on or off.
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionStrength = RStrengthSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
     ''' <summary>
@@ -59,55 +58,50 @@ Public Class ReflectionSettings
         If e.Key = System.Windows.Input.Key.Enter Then
             ReflectionMaskStartPoint.Focusable = True
             ReflectionMaskStartPoint.Focus()
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionMaskStartPoint = New Point(ReflectionMaskStartPointSliderX.Value, ReflectionMaskStartPointSliderY.Value)
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionMaskStartPoint = New Point(ReflectionMaskStartPointSliderX.Value, ReflectionMaskStartPointSliderY.Value)
+            Model.LivePreview = live
         End If
     End Sub
     Private Sub ReflectionMaskEndPoint_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             ReflectionMaskEndPoint.Focusable = True
             ReflectionMaskEndPoint.Focus()
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionMaskEndPoint = New Point(ReflectionMaskEndPointSliderX.Value, ReflectionMaskEndPointSliderY.Value)
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionMaskEndPoint = New Point(ReflectionMaskEndPointSliderX.Value, ReflectionMaskEndPointSliderY.Value)
+            Model.LivePreview = live
         End If
     End Sub
     Private Sub ReflectionMaskVisibleOffset_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             ReflectionMaskVisibleOffset.Focusable = True
             ReflectionMaskVisibleOffset.Focus()
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionMaskVisibleOffset = ReflectionMaskVisibleOffsetSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionMaskVisibleOffset = ReflectionMaskVisibleOffsetSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
     Private Sub ReflectionMaskInvisibleOffset_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             ReflectionMaskInvisibleOffset.Focusable = True
             ReflectionMaskInvisibleOffset.Focus()
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionMaskInvisibleOffset = ReflectionMaskInvisibleOffsetSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionMaskInvisibleOffset = ReflectionMaskInvisibleOffsetSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
     Private Sub ReflectionMaskRotate_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             ReflectionMaskRotate.Focusable = True
             ReflectionMaskRotate.Focus()
-            If Model.LivePreview = False Then
-                Model.LivePreview = True
-                Model.ReflectionMaskRotate = ReflectionMaskRotateSlider.Value
-                Model.LivePreview = False
-            End If
+            Dim live As Boolean = Model.LivePreview
+            Model.LivePreview = True
+            Model.ReflectionMaskRotate = ReflectionMaskRotateSlider.Value
+            Model.LivePreview = live
         End If
     End Sub
 
@@ -124,8 +118,7 @@ Public Class ReflectionSettings
 
     ''' <summary>
     ''' Fires when the mouse button is released, so a drag changes only the slider and the model
-    ''' gets one write at the end. As with Enter, nothing is written while LivePreview is already
-    ''' True.
+    ''' gets one write at the end. Nothing is written while LivePreview is already True.
     ''' </summary>
     Private Sub RStrengthSlider_PreviewMouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
         If Model.LivePreview = False Then
