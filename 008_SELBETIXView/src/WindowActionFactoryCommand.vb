@@ -551,16 +551,20 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectPenActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                        ' The tool is changed before the panel's getter writes its widths, so that
+                        ' change has dropped any selection first.
+                        Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPenToolActionParameter()).ExecuteAction()
                         changeWindowFocusActions = New IAction() {
-                                                   New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPenToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddPenPanelIntoAdditionalPanelActionParameter())
                                         }
                     End If
 
                 Case "SelectBrushActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                        ' The tool is changed before the panel's getter writes its widths, so that
+                        ' change has dropped any selection first.
+                        Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectBrushToolActionParameter()).ExecuteAction()
                         changeWindowFocusActions = New IAction() {
-                                                   New ChangeShapeParametersAction(CType(obj, MainWindow).SelectBrushToolActionParameter()),
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddBrushPanelIntoAdditionalPanelActionParameter())
                                         }
                     End If
