@@ -116,8 +116,9 @@ Public Module GlobalDrawingState
 #End Region 'For IsCurrentlyDrawing property
 
     ''' <summary>
-    ''' True while ChangeTool or the window focus action reads a drawn object: the state's changes
-    ''' then reach the canvases but not their selected objects.
+    ''' True while ChangeTool or the window focus action reads a drawn object, or the brush panel
+    ''' sets the brush's starting width: the state's changes then reach the canvases but not their
+    ''' selected objects.
     ''' </summary>
     Public ReadOnly Property IsReadingTool As Boolean
         Get
@@ -125,7 +126,7 @@ Public Module GlobalDrawingState
         End Get
     End Property
 
-    Friend f_isReadingTool As Boolean
+    Public f_isReadingTool As Boolean
 
     ''' <summary>
     ''' Copies the settings of a drawing object into the tool models so that the tool settings match
