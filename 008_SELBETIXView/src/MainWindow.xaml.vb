@@ -727,8 +727,8 @@ Public Class MainWindow
                 ' Chosen again while the brush is active, the selection held under it keeps its widths.
                 GlobalDrawingState.f_isReadingTool = True
                 Try
-                GlobalDrawingState.BrushBorderThickness = 5
-                GlobalDrawingState.PenModel.BorderThickness = 5
+                    GlobalDrawingState.BrushBorderThickness = 5
+                    GlobalDrawingState.PenModel.BorderThickness = 5
                 Finally
                     GlobalDrawingState.f_isReadingTool = False
                 End Try
