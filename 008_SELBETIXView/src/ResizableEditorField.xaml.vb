@@ -505,6 +505,14 @@ Partial Public Class ResizableEditorField
     Private Sub ResizableEditorField_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         AddHandlers()
         HelperFunctions.ApplyFillTool(DrawCanvas, True)
+        ' A new layer, or one an opened project restores, draws at once with the tool, colours and
+        ' width already chosen; objects it holds selected keep their own. The combine view's canvas
+        ' keeps its own Move tool and colours.
+        If Me.dcPaintingField.DisableSelectItems Then Return
+        Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
+        dcPaintingField.UnselectAll()
+        SetStateValuesToControls()
+        selected.ForEach(Sub(g) g.IsSelected = True)
     End Sub
 
     Public Property EditorWindow As EditorWindow
