@@ -25,6 +25,29 @@ Partial Public Class ResizableEditorField
         End Get
     End Property
 
+    Private dragStartSize As Size
+    Private dragStartPoint As Point
+
+    ''' <summary>
+    ''' A handle's drag starts from the canvas size and the mouse position of the press.
+    ''' </summary>
+    Private Sub ResizingGrid_DragStarted(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragStartedEventArgs)
+        EnforceSize(risizingElement)
+        dragStartSize = New Size(risizingElement.Width, risizingElement.Height)
+        dragStartPoint = Mouse.GetPosition(Me)
+    End Sub
+
+    ''' <summary>
+    ''' The distance the mouse has moved since the drag began, in this field's own units. A
+    ''' thumb's DragDelta measures from the thumb itself, which the grid leaves in place or moves
+    ''' by half the size change as it places the canvas, so its changes are not used.
+    ''' </summary>
+    Private ReadOnly Property DragOffset() As Vector
+        Get
+            Return Mouse.GetPosition(Me) - dragStartPoint
+        End Get
+    End Property
+
     Private Sub thmbLeftTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
         If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
@@ -32,28 +55,10 @@ Partial Public Class ResizableEditorField
             EnforceSize(risizingElement)
 
             ' Change the size by the amount the user drags the mouse, as long as it's larger
-            ' than the width or height of an adorner, respectively.
-            Dim oldLeft As Double = risizingElement.Width
-            ' The left edge moves while the right edge stays put. Example: Width 200, Left 50,
-            ' drag 10 px left (HorizontalChange -10) gives a width of 210 and a Left of 40, so
-            ' the right edge stays at 250. The width never drops below the thumb's desired
-            ' size (8 by the style).
-            Dim newLeft As Double = Math.Max(risizingElement.Width - e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim oldLeft_top As Double = Canvas.GetLeft(risizingElement)
-            risizingElement.Width = newLeft
-            ' The old width and Left must be read before Width is assigned, because the Left
-            ' shift equals the growth (newLeft - oldLeft). Canvas.Left only moves the control
-            ' when its parent is a Canvas.
-            Canvas.SetLeft(risizingElement, oldLeft_top - (newLeft - oldLeft))
-
-
-            Dim oldTop As Double = risizingElement.Height
-            ' This mirrors the horizontal case, so the bottom edge stays anchored while the
-            ' top edge follows the mouse.
-            Dim newTop As Double = Math.Max(risizingElement.Height - e.VerticalChange, thumb.DesiredSize.Height)
-            Dim oldTop_top As Double = Canvas.GetTop(risizingElement)
-            risizingElement.Height = newTop
-            Canvas.SetTop(risizingElement, oldTop_top - (newTop - oldTop))
+            ' than the width or height of an adorner, respectively. Dragging left or up grows
+            ' the canvas; the grid places it, so the far edges are not held in place.
+            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
+            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -64,9 +69,9 @@ Partial Public Class ResizableEditorField
             EnforceSize(risizingElement)
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
-            risizingElement.Width = Math.Max(risizingElement.Width + e.HorizontalChange, thumb.DesiredSize.Width)
+            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
             ' Only the size changes, so the top-left corner stays where it is.
-            risizingElement.Height = Math.Max(e.VerticalChange + risizingElement.Height, thumb.DesiredSize.Height)
+            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -86,19 +91,14 @@ Partial Public Class ResizableEditorField
     End Sub
 
     ''' <summary>
-    ''' This handle changes only the height, growing or shrinking at the top while the bottom
-    ''' edge stays put.
+    ''' This handle changes only the height: dragging up grows it, dragging down shrinks it.
     ''' </summary>
     Private Sub thmbCenterTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
         If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
             EnforceSize(risizingElement)
-            Dim oldTop As Double = risizingElement.Height
-            Dim newTop As Double = Math.Max(risizingElement.Height - e.VerticalChange, thumb.DesiredSize.Height)
-            Dim oldTop_top As Double = Canvas.GetTop(risizingElement)
-            risizingElement.Height = newTop
-            Canvas.SetTop(risizingElement, oldTop_top - (newTop - oldTop))
+            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -110,32 +110,22 @@ Partial Public Class ResizableEditorField
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
 
-            risizingElement.Width = Math.Max(risizingElement.Width + e.HorizontalChange, thumb.DesiredSize.Width)
+            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
 
-            ' Width grows to the right, but height grows upward. Top is moved by the height
-            ' growth so the bottom edge stays fixed.
-            Dim oldTop As Double = risizingElement.Height
-            Dim newTop As Double = Math.Max(risizingElement.Height - e.VerticalChange, thumb.DesiredSize.Height)
-            Dim oldTop_top As Double = Canvas.GetTop(risizingElement)
-            risizingElement.Height = newTop
-            Canvas.SetTop(risizingElement, oldTop_top - (newTop - oldTop))
+            ' Width grows with a drag to the right, but height with a drag upward.
+            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
     ''' <summary>
-    ''' This handle changes only the width, growing or shrinking at the left while the right
-    ''' edge stays put.
+    ''' This handle changes only the width: dragging left grows it, dragging right shrinks it.
     ''' </summary>
     Private Sub thmbLeftMiddleCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
         If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
             EnforceSize(risizingElement)
-            Dim oldLeft As Double = risizingElement.Width
-            Dim newLeft As Double = Math.Max(risizingElement.Width - e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim oldLeft_top As Double = Canvas.GetLeft(risizingElement)
-            risizingElement.Width = newLeft
-            Canvas.SetLeft(risizingElement, oldLeft_top - (newLeft - oldLeft))
+            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
         End If
     End Sub
 
@@ -149,7 +139,7 @@ Partial Public Class ResizableEditorField
             EnforceSize(risizingElement)
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
-            risizingElement.Width = Math.Max(risizingElement.Width + e.HorizontalChange, thumb.DesiredSize.Width)
+            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
 
         End If
     End Sub
@@ -159,15 +149,10 @@ Partial Public Class ResizableEditorField
         If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
             EnforceSize(risizingElement)
-            ' Height grows downward with no Top change, while width grows leftward with Left
-            ' shifted so the right edge stays fixed.
-            risizingElement.Height = Math.Max(e.VerticalChange + risizingElement.Height, thumb.DesiredSize.Height)
+            ' Height grows with a drag downward, while width grows with a drag to the left.
+            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
 
-            Dim oldLeft As Double = risizingElement.Width
-            Dim newLeft As Double = Math.Max(risizingElement.Width - e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim oldLeft_top As Double = Canvas.GetLeft(risizingElement)
-            risizingElement.Width = newLeft
-            Canvas.SetLeft(risizingElement, oldLeft_top - (newLeft - oldLeft))
+            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
         End If
     End Sub
 
@@ -182,7 +167,7 @@ Partial Public Class ResizableEditorField
             EnforceSize(risizingElement)
             ' Change the height by the amount the user drags the mouse, as long as it's larger 
             ' than the height of an adorner.
-            risizingElement.Height = Math.Max(e.VerticalChange + risizingElement.Height, thumb.DesiredSize.Height)
+            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
         End If
     End Sub
 
