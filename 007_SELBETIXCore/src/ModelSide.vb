@@ -30,8 +30,7 @@ Public Class ModelSide : Inherits BaseModelSide
 #Region "Constructor"
 
     Public Sub New()
-        ' Width and height are 0 here. A size must be set before a preview can be cropped, because
-        ' the crop rectangle takes its size from Width and Height.
+        ' Width and height are 0 here.
         MyClass.New(0, 0, String.Empty, SideTypes.No, Nothing, Nothing)
     End Sub
 
@@ -118,8 +117,9 @@ Public Class ModelSide : Inherits BaseModelSide
     ''' <remarks></remarks>
     Public Sub ImageSourseUpdate()
         ' Renders the whole editor view, then crops it to the selected layer's canvas. The crop
-        ' starts at the canvas offset inside the view and has this side's Width and Height. For
-        ' example, a canvas at (25, 40) and a 350 x 400 side give the rectangle 25, 40, 350, 400.
+        ' starts at the canvas offset inside the view and has the canvas's laid-out size, which
+        ' the handles may have changed from this side's Width and Height. For example, a 350 x 400
+        ' canvas at (25, 40) gives the rectangle 25, 40, 350, 400.
         If WindowLink IsNot Nothing Then
             ' With no selected layer there is no canvas to crop from, so the previous preview is
             ' kept.
@@ -131,12 +131,12 @@ Public Class ModelSide : Inherits BaseModelSide
             Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), selectedobj)
 
             ' A centred canvas can sit at a half pixel, such as 12.5, so the offsets are rounded.
-            ' Integer.Parse needs the sizes to print as whole numbers.
+            ' The laid-out size matches the render even in a drag, before the next layout pass.
             Dim croppedBitmap = New CroppedBitmap(TryCast(PreviewImageSource, BitmapSource), 
                                                   New Int32Rect(CInt(locPoint.X),
                                                                 CInt(locPoint.Y),
-                                                                Integer.Parse(Width.ToString()),
-                                                                Integer.Parse(Height.ToString())))
+                                                                CInt(editorCanvas.ActualWidth),
+                                                                CInt(editorCanvas.ActualHeight)))
 
             PreviewImageSource = croppedBitmap
 
@@ -192,12 +192,12 @@ Public Class ModelSide : Inherits BaseModelSide
             Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), selectedobj)
 
             ' Uses the same crop rule as ImageSourseUpdate: the canvas offset in the view, and
-            ' this side's Width and Height.
+            ' the canvas's laid-out size.
             Dim croppedBitmap = New CroppedBitmap(TryCast(value, BitmapSource), 
                                                   New Int32Rect(CInt(locPoint.X),
                                                                 CInt(locPoint.Y),
-                                                                Integer.Parse(Width.ToString()),
-                                                                Integer.Parse(Height.ToString())))
+                                                                CInt(editorCanvas.ActualWidth),
+                                                                CInt(editorCanvas.ActualHeight)))
 
             f_preview3DImageSource = croppedBitmap
             NotifyPropertyChanged("Preview3DImageSource")

@@ -112,11 +112,11 @@ Public Class PreviewWindow
                     ' The four edge colours are sampled from the front image: top centre (row 1),
                     ' bottom centre (last row), right edge middle for the spine, and left edge
                     ' middle for the second spine colour. The front side must therefore have an
-                    ' image.
-                    newModelView.TopColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Width / 2, 1))
-                    newModelView.BottomColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Width / 2, singleSide.Height - 1))
-                    newModelView.SpineColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Width - 1, singleSide.Height / 2))
-                    newModelView.SpineSecondColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(1, singleSide.Height / 2))
+                    ' image. The points follow the image's size, the side's canvas as last resized.
+                    newModelView.TopColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Preview3DImageSource.Width / 2, 1))
+                    newModelView.BottomColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Preview3DImageSource.Width / 2, singleSide.Preview3DImageSource.Height - 1))
+                    newModelView.SpineColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(singleSide.Preview3DImageSource.Width - 1, singleSide.Preview3DImageSource.Height / 2))
+                    newModelView.SpineSecondColor = GetPixelColor(singleSide.Preview3DImageSource, New Point(1, singleSide.Preview3DImageSource.Height / 2))
                     newModelView.FrontImage = singleSide.Preview3DImageSource
                 Case SideTypes.Spine
                     newModelView.Spine = imageBrush3D

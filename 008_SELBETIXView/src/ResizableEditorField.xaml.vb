@@ -616,8 +616,9 @@ Partial Public Class ResizableEditorField
 
     ''' <summary>
     ''' Runs after the dragged handle's own handler has resized this canvas. Every layer of the
-    ''' window takes its size, in whole pixels, and so does the window's model side, whose size the
-    ''' preview crops to. The combine field has no editor window and keeps its size to itself.
+    ''' window takes its size, in whole pixels, which the side preview crops to. The model side
+    ''' keeps its type's size, which every model of that type shares and the window's saved name
+    ''' holds. The combine field has no editor window and keeps its size to itself.
     ''' </summary>
     Private Sub ResizingGrid_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         If EditorWindow Is Nothing Then Return
@@ -626,12 +627,6 @@ Partial Public Class ResizableEditorField
         For Each layer As ViewModels.LayerViewModel In EditorWindow.LayersVM.LayersCollection
             layer.DrawCanvas.Width = width
             layer.DrawCanvas.Height = height
-        Next
-        For Each side As ModelSide In EditorWindow.MainWindowParent.CurrentModel.ModelSides
-            If side.WindowLink Is EditorWindow Then
-                side.Width = width
-                side.Height = height
-            End If
         Next
     End Sub
 
