@@ -494,10 +494,7 @@ Partial Public Class ResizableEditorField
         ' width already chosen; objects it holds selected keep their own. The combine view's canvas
         ' keeps its own Move tool and colours.
         If Me.dcPaintingField.DisableSelectItems Then Return
-        Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
-        dcPaintingField.UnselectAll()
-        SetStateValuesToControls()
-        selected.ForEach(Sub(g) g.IsSelected = True)
+        SetStateValuesAside()
     End Sub
 
     Public Property EditorWindow As EditorWindow
@@ -668,13 +665,20 @@ Partial Public Class ResizableEditorField
         ' Move tool and colours.
         If Me.dcPaintingField.DisableSelectItems Then Return
         If GlobalDrawingState.IsReadingTool Then
-            Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
-            dcPaintingField.UnselectAll()
-            SetStateValuesToControls()
-            selected.ForEach(Sub(g) g.IsSelected = True)
+            SetStateValuesAside()
             Return
         End If
         SetStateValuesToControls()
+    End Sub
+
+    ''' <summary>
+    ''' The canvas takes the state with its selection set aside, so no drawn object changes.
+    ''' </summary>
+    Private Sub SetStateValuesAside()
+        Dim selected As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dcPaintingField)
+        dcPaintingField.UnselectAll()
+        SetStateValuesToControls()
+        selected.ForEach(Sub(g) g.IsSelected = True)
     End Sub
 
     ''' <summary>
