@@ -220,11 +220,13 @@ Public Class CombineCommandManager
 	Public Property RedoCommanStack As New List(Of BaseCombineAction)
 
 	''' <summary>
-	''' Pushes the action without running it; the redo stack is left unchanged.
+	''' Pushes the action without running it and empties the redo stack.
 	''' </summary>
 	Public Sub AddAction(action As BaseCombineAction)
 		UndoCommanStack.Add(action)
+		RedoCommanStack.Clear()
 		NotifyPropertyChanged("CanExecuteUndo")
+		NotifyPropertyChanged("CanExecuteRedo")
 		GlobalDrawingState.CombineModelSettings.CanExecuteRedo = CanExecuteRedo
 		GlobalDrawingState.CombineModelSettings.CanExecuteUndo = CanExecuteUndo
 	End Sub
