@@ -354,10 +354,11 @@ Namespace Controls.EditorWindows
 
         Private Sub Escape_KeyDown()
             ' Order: finish any drawing in progress, clear the main window's selection, then clear
-            ' the canvas selection.
+            ' the canvas and list selections, as Ctrl+D does.
             factory.Execute(New CommandParameterObject("FinishDravingCanvasAction", Me))
             factory.Execute(New CommandParameterObject("SelectNoneActionName", WindowActionFactoryCommand.MainWindow))
             Me.defaultLayer.DrawCanvas.UnselectAll()
+            GlobalDrawingState.CombineModelSettings.UnselectAll()
 
 
         End Sub
