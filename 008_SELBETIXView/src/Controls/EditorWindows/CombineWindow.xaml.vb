@@ -96,10 +96,12 @@ Namespace Controls.EditorWindows
                 For Each i As CombineModelInstance In List
                     Dim graph As GraphicsImage = TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(j), GraphicsImage)
                     ' An action is recorded for each model whose stored position differs from its
-                    ' graphic, and each action carries that model alone. Delta is old minus
-                    ' new: stored (10,20) with the graphic now at (40,25) gives (-30,-5), which
-                    ' undo applies with Move and redo applies negated.
-                    If i.ModelPosition <> CType(graph, GraphicsRectangleBase).Position Then
+                    ' graphic while its size does not (a resize from a top or left handle shifts the
+                    ' position too, and its resize step alone puts both back), and each action
+                    ' carries that model alone. Delta is old minus new: stored (10,20) with the
+                    ' graphic now at (40,25) gives (-30,-5), which undo applies with Move and redo
+                    ' applies negated.
+                    If i.ModelPosition <> CType(graph, GraphicsRectangleBase).Position AndAlso i.ModelSize = New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height) Then
                         Dim old As Point = CType(graph, GraphicsRectangleBase).Position
                         _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - CDbl(old.X), i.ModelPosition.Y - CDbl(old.Y))))
                         i.ModelPosition = old
@@ -124,9 +126,10 @@ Namespace Controls.EditorWindows
                             delta.Y = delta.Y * (-1)
                         End If
                         _comandManager.AddAction(New CombineResizeAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), CType(graph, GraphicsRectangleBase).MoveTo, delta, CType(graph, GraphicsRectangleBase).HandleNumber))
-                        ' The model is brought up to the graphic's new size only after the delta
-                        ' is taken from the stored size.
+                        ' The model is brought up to the graphic's new size and position only after
+                        ' the delta is taken from the stored size.
                         i.ModelSize = old
+                        i.ModelPosition = CType(graph, GraphicsRectangleBase).Position
                     End If
                     j += 1
                 Next
@@ -600,6 +603,7 @@ Namespace Controls.EditorWindows
                     Dim count As Integer = 0
                     For Each item As CombineModelInstance In TryCast(command, CombineResizeAction).ModelList
                         item.ModelSize = New Point(TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Rectangle.Width, TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Rectangle.Height)
+                        item.ModelPosition = TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Position
                         count += 1
                     Next
                     Exit Select
@@ -731,6 +735,7 @@ Namespace Controls.EditorWindows
                     Dim count As Integer = 0
                     For Each item As CombineModelInstance In TryCast(command, CombineResizeAction).ModelList
                         item.ModelSize = New Point(TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Rectangle.Width, (TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Rectangle.Height))
+                        item.ModelPosition = TryCast(HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)(count), GraphicsImage).Position
                         count += 1
                     Next
                     Exit Select
