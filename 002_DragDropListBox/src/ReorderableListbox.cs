@@ -104,7 +104,7 @@ namespace DragDropListBox
 						// before the clicked item becomes selected.
 						originalItemIndex = SelectedIndex;
 
-						var selectedItem = (ListBoxItem)ItemContainerGenerator.ContainerFromIndex(SelectedIndex);
+						var selectedItem = SelectedIndex < 0 ? null : (ListBoxItem)ItemContainerGenerator.ContainerFromIndex(SelectedIndex);
 
 						// With no selection or no generated container, the drag goes on without a
 						// preview.
