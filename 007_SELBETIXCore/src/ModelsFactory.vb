@@ -63,9 +63,8 @@ Public Class ModelsFactory : Inherits MarkupExtension
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Overrides Function GetModelSides() As System.Collections.Generic.List(Of ModelSide)
-            ' Sizes are width by height. Later they are the pixel size of the preview crop, so
-            ' they must be whole numbers. Both sides are 400 high; the spine is 100 wide against
-            ' the front's 350.
+            ' Sizes are width by height, the pixel size each side's canvas starts at. Both sides
+            ' are 400 high; the spine is 100 wide against the front's 350.
             Dim model As New System.Collections.Generic.List(Of ModelSide)()
             model.Add(New ModelSide(350, 400, "Front", SideTypes.Front))
             model.Add(New ModelSide(100, 400, "Spine", SideTypes.Spine))
@@ -207,8 +206,7 @@ Public Class ModelsFactory : Inherits MarkupExtension
         ''' <remarks></remarks>
         Public Overrides Function GetModelSides() As List(Of ModelSide)
             Dim model As New List(Of ModelSide)
-            ' Front and back are both 350 x 400. The spine is only 6 wide but is still a whole
-            ' number, as the crop needs.
+            ' Front and back are both 350 x 400. The spine is only 6 wide.
             model.Add(New ModelSide(350, 400, "Front", SideTypes.Front))
             model.Add(New ModelSide(350, 400, "Back", SideTypes.Back))
             model.Add(New ModelSide(6, 400, "Spine", SideTypes.Spine))

@@ -34,17 +34,29 @@ Partial Public Class ResizableEditorField
     Private Sub ResizingGrid_DragStarted(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragStartedEventArgs)
         EnforceSize(risizingElement)
         dragStartSize = New Size(risizingElement.Width, risizingElement.Height)
-        dragStartPoint = Mouse.GetPosition(Me)
+        dragStartPoint = Mouse.GetPosition(DragReference)
     End Sub
 
     ''' <summary>
-    ''' The distance the mouse has moved since the drag began, in this field's own units. A
+    ''' The distance the mouse has moved since the drag began, in the canvas's own units. A
     ''' thumb's DragDelta measures from the thumb itself, which the grid leaves in place or moves
     ''' by half the size change as it places the canvas, so its changes are not used.
     ''' </summary>
     Private ReadOnly Property DragOffset() As Vector
         Get
-            Return Mouse.GetPosition(Me) - dragStartPoint
+            Return Mouse.GetPosition(DragReference) - dragStartPoint
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The mouse is measured in the grid that holds the side window's layers, which stays in place
+    ''' while a centred layer (a Top side's) moves by half the size change. The combine view's field
+    ''' fills its grid and so stays in place itself.
+    ''' </summary>
+    Private ReadOnly Property DragReference() As IInputElement
+        Get
+            If EditorWindow Is Nothing Then Return Me
+            Return EditorWindow.View
         End Get
     End Property
 
