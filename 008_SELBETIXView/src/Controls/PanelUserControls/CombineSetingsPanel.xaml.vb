@@ -91,6 +91,8 @@ Partial Public Class CombineSettinsPanel
                 index = 10
             Case Key.Y And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
                 index = 11
+            Case Key.Escape
+                index = 2
             Case Key.A And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
                 index = 1
             Case Key.D And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
