@@ -467,8 +467,8 @@ Namespace Controls.EditorWindows
 
             Dim mode As String = command.Name
             Dim image As GraphicsImage
-            Dim imageHeight As Integer
-            Dim imageWidth As Integer
+            Dim imageHeight As Double
+            Dim imageWidth As Double
             Dim i As Integer = 0
             ' Only the models the action recorded are selected and changed.
             GlobalDrawingState.CombineModelSettings.UnselectAll()
@@ -616,8 +616,8 @@ Namespace Controls.EditorWindows
 
             Dim mode As String = command.Name
             Dim image As GraphicsImage
-            Dim imageHeight As Integer
-            Dim imageWidth As Integer
+            Dim imageHeight As Double
+            Dim imageWidth As Double
             GlobalDrawingState.CombineModelSettings.UnselectAll()
             Select Case mode
 
