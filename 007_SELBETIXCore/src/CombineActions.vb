@@ -224,11 +224,18 @@ Public Class CombineCommandManager
 	''' </summary>
 	Public Sub AddAction(action As BaseCombineAction)
 		UndoCommanStack.Add(action)
-		RedoCommanStack.Clear()
+		ClearRedo()
 		NotifyPropertyChanged("CanExecuteUndo")
+		GlobalDrawingState.CombineModelSettings.CanExecuteUndo = CanExecuteUndo
+	End Sub
+
+	''' <summary>
+	''' Empties the redo stack, as any new step does, so nothing undone before it can be redone.
+	''' </summary>
+	Public Sub ClearRedo()
+		RedoCommanStack.Clear()
 		NotifyPropertyChanged("CanExecuteRedo")
 		GlobalDrawingState.CombineModelSettings.CanExecuteRedo = CanExecuteRedo
-		GlobalDrawingState.CombineModelSettings.CanExecuteUndo = CanExecuteUndo
 	End Sub
 
 	''' <summary>

@@ -450,9 +450,8 @@ Namespace Controls.EditorWindows
                     ' mirrored canvas index, Count - 1 - Index, computed after the list insert.
                     GlobalDrawingState.CombineModelSettings.ModelsList.Insert(GlobalDrawingState.CombineModelSettings.PastleModel.Index, GlobalDrawingState.CombineModelSettings.PastleModel)
                     Me.DrawCanvas.Insert(GlobalDrawingState.CombineModelSettings.ModelsList.Count - 1 - GlobalDrawingState.CombineModelSettings.PastleModel.Index, GlobalDrawingState.CombineModelSettings.PastleGraphic)
-                    ' The list reorder that ends here is a new step, so nothing undone before it can be redone.
-                    _comandManager.RedoCommanStack.Clear()
-                    GlobalDrawingState.CombineModelSettings.CanExecuteRedo = False
+                    ' The list reorder that ends here is a new step too.
+                    _comandManager.ClearRedo()
 
                 Case 13
                     ' The graphic is kept before the delete so that code 12 can put it back.
