@@ -120,13 +120,16 @@ Public Module GlobalDrawingState
     ''' sets the brush's starting width: the state's changes then reach the canvases but not their
     ''' selected objects.
     ''' </summary>
-    Public ReadOnly Property IsReadingTool As Boolean
+    Public Property IsReadingTool As Boolean
         Get
             Return f_isReadingTool
         End Get
+        Set(ByVal value As Boolean)
+            f_isReadingTool = value
+        End Set
     End Property
 
-    Public f_isReadingTool As Boolean
+    Friend f_isReadingTool As Boolean
 
     ''' <summary>
     ''' Copies the settings of a drawing object into the tool models so that the tool settings match

@@ -725,12 +725,12 @@ Public Class MainWindow
             'default vale for brush; with the pointer the panel shows the selected stroke as it is
             If GlobalDrawingState.ToolType <> DrawingGenerals.ToolTypes.Pointer Then
                 ' Chosen again while the brush is active, the selection held under it keeps its widths.
-                GlobalDrawingState.f_isReadingTool = True
+                GlobalDrawingState.IsReadingTool = True
                 Try
                     GlobalDrawingState.BrushBorderThickness = 5
                     GlobalDrawingState.PenModel.BorderThickness = 5
                 Finally
-                    GlobalDrawingState.f_isReadingTool = False
+                    GlobalDrawingState.IsReadingTool = False
                 End Try
             End If
 
