@@ -38,6 +38,8 @@ namespace VELDATIX.Ribbon
         {
             this.mainButtonToggleButton = null;
             this.mruItemsHost = null;
+            SetValue(MruItemsProperty, new ObservableCollection<FrameworkElement>());
+            SetValue(ApplicationItemsProperty, new ObservableCollection<FrameworkElement>());
         }
 
 
