@@ -44,6 +44,8 @@ namespace VELDATIX.Ribbon
             {
                 // hook up
                 popup.PreviewMouseUp += new System.Windows.Input.MouseButtonEventHandler(popup_MouseUp);
+                popup.Loaded += new RoutedEventHandler(popup_Loaded);
+                popup.Unloaded += new RoutedEventHandler(popup_Unloaded);
 
                 FrameworkElement ancestor = GetAncestor(popup);
                 Link link = new Link(popup, ancestor);
@@ -53,7 +55,28 @@ namespace VELDATIX.Ribbon
             {
                 // unhook
                 popup.PreviewMouseUp -= new System.Windows.Input.MouseButtonEventHandler(popup_MouseUp);
-                UpdatedPopupLinks[popup].Unhook();
+                popup.Loaded -= new RoutedEventHandler(popup_Loaded);
+                popup.Unloaded -= new RoutedEventHandler(popup_Unloaded);
+                popup_Unloaded(popup, null);
+            }
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static void popup_Loaded(object sender, RoutedEventArgs e)
+        {
+            Popup popup = (Popup)sender;
+            if (!UpdatedPopupLinks.ContainsKey(popup))
+                UpdatedPopupLinks[popup] = new Link(popup, GetAncestor(popup));
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        private static void popup_Unloaded(object sender, RoutedEventArgs e)
+        {
+            Popup popup = (Popup)sender;
+            Link link;
+            if (UpdatedPopupLinks.TryGetValue(popup, out link))
+            {
+                link.Unhook();
                 UpdatedPopupLinks.Remove(popup);
             }
         }
