@@ -87,6 +87,7 @@ namespace VELDATIX.Ribbon
             _TabControl = null;
             SelectedTabIndex = -1;
             _Helper = new Helper();
+            SetValue(ContextGroupsProperty, new ObservableCollection<ContextGroup>());
 
             Loaded += (d, e) => _Helper.Validate(this);
         }
@@ -137,9 +138,9 @@ namespace VELDATIX.Ribbon
 
         protected override void OnItemsChanged(NotifyCollectionChangedEventArgs e)
         {
-            var tab = e.NewItems as RibbonTab;
+            var tab = e.NewItems != null && e.NewItems.Count > 0 ? e.NewItems[0] as RibbonTab : null;
 
-            if (tab != null)
+            if (tab != null && _TabControl != null)
             {
                 Items.Remove(tab);
                 _TabControl.Items.Add(tab);
@@ -204,12 +205,13 @@ namespace VELDATIX.Ribbon
             // then one entry per tab in tab order.
             var ret = new KeyTip("", this);
 
-            KeyTip itemKeyTips = QuickAccessToolbar.GetKeyTips();
+            KeyTip itemKeyTips = QuickAccessToolbar != null ? QuickAccessToolbar.GetKeyTips() : null;
 
             if (itemKeyTips != null)
                 ret.Items.AddRange(itemKeyTips.Items);
 
-            ret.Items.Add(ApplicationMenu.GetKeyTips());
+            if (ApplicationMenu != null)
+                ret.Items.Add(ApplicationMenu.GetKeyTips());
 
             foreach (var item in _TabControl.Items)
             {
@@ -292,6 +294,9 @@ namespace VELDATIX.Ribbon
         /// </summary>
         private static void MinimizeRibbonChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
+            if ((d as Ribbon)._TabControl == null)
+                return;
+
             if ((d as Ribbon).IsOpenPopup)
             {
                 (d as Ribbon).IsOpenPopup = false;
