@@ -21,10 +21,13 @@ namespace VELDATIX.Ribbon
         /// </summary>
         protected void OnAligmentsChanged()
         {
-            // The foreach casts each item to DependencyObject, so an item of any other type makes
-            // it throw.
-            foreach (DependencyObject item in Items)
+            // Items that are not DependencyObjects are reached through their generated containers;
+            // items without a container yet are skipped.
+            foreach (object entry in Items)
             {
+                DependencyObject item = entry as DependencyObject ?? ItemContainerGenerator.ContainerFromItem(entry);
+                if (item == null)
+                    continue;
                 item.SetValue(FrameworkElement.HorizontalAlignmentProperty, ItemsHorizontalAlignment);
                 item.SetValue(FrameworkElement.VerticalAlignmentProperty, ItemsVerticalAlignment);
             }
