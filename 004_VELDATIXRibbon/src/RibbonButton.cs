@@ -256,6 +256,7 @@ namespace VELDATIX.Ribbon
             base.OnMouseLeave(e);
             // Leaving the button always closes its drop-down, whatever opened it.
             IsOpenPopup = false;
+            IsPressed = false;
         }
 
         /// <summary>
@@ -283,12 +284,13 @@ namespace VELDATIX.Ribbon
                 // The first run stores this button as CommandTarget permanently, so later reads of
                 // the property return the button rather than null.
                 if (CommandTarget == null) CommandTarget = this;
-                // A routed command that can execute runs against CommandTarget. Every other case,
-                // including a non-routed command, goes through ICommand.Execute with only the
-                // parameter, with no CanExecute check.
-                if (command != null && command.CanExecute(CommandParameter, CommandTarget))
+                // A routed command runs against CommandTarget only when it can execute. A
+                // non-routed command goes through ICommand.Execute with only the parameter, with
+                // no CanExecute check.
+                if (command != null)
                 {
-                    command.Execute(CommandParameter, CommandTarget);
+                    if (command.CanExecute(CommandParameter, CommandTarget))
+                        command.Execute(CommandParameter, CommandTarget);
                 }
                 else
                 {
