@@ -73,8 +73,8 @@ namespace VELDATIX.Ribbon
                                                                                                  typeof (RibbonGallery));
 
         /// <summary>
-        /// This default collection is one instance shared by every gallery that never assigns its
-        /// own MenyItems.
+        /// This default collection is one shared instance; each gallery assigns its own in the
+        /// constructor.
         /// </summary>
         public static readonly DependencyProperty MenyItemsProperty =
             DependencyProperty.Register("MenyItems",
@@ -152,6 +152,7 @@ namespace VELDATIX.Ribbon
             PopupBorder = null;
             CanAnimateContainer = true;
             ReSizeMode = false;
+            SetValue(MenyItemsProperty, new ObservableCollection<UIElement>());
         }
 
         /// <summary>
@@ -242,11 +243,11 @@ namespace VELDATIX.Ribbon
 
         private void GotoUp()
         {
-            // Scrolls up by one visible height only when at least that much content lies above.
+            // Scrolls up by one visible height, or by the remainder when less content lies above.
             // With Canvas.Top -200 and height 100, top is -100 and the move is 100. With -50, top
-            // is 50, newValue is -50, and nothing moves.
+            // is 50 and the move is 50.
             double top = (double) ListContainer.GetValue(Canvas.TopProperty) + ActualHeight;
-            double newValue = top < 0 ? ActualHeight : top - ActualHeight;
+            double newValue = top < 0 ? ActualHeight : ActualHeight - top;
             bool test = newValue > 0;
 
             if (IsOpenPopup)
