@@ -383,14 +383,14 @@ namespace VELDATIX.Ribbon
            break;
          }
         // Example: expanded widths 300, 200 and 250 (750) with a width of 500. Bar 1 is chosen
-        // first, and its collapsed width is subtracted. The loop stops once the total is at most
-        // 500, and the bar that got it there is not added to the list.
-        normWidth -= normWidthPanel[i];
+        // first, and the width saved by collapsing it is subtracted. The loop stops once the total
+        // is at most 500, and the bar that got it there is added to the list too.
+        normWidth -= minWidthPanel[i] - normWidthPanel[i];
+        minimizedParnels.Add(i);
         if (normWidth <= s.Width)
         {
           break;
         }
-        minimizedParnels.Add(i);
       }
       }
       // Only the listed bars are collapsed; all others stay expanded from the second pass.
