@@ -81,7 +81,11 @@ namespace VELDATIX.Ribbon
                     oldGroup.Visibility = Visibility.Hidden;
                 // Skipped when a new group was also set, so the colour copied from the new group
                 // is kept instead of being reset to transparent.
-                ContextColor = Colors.Transparent;
+                if (newGroup == null)
+                {
+                    ContextColor = Colors.Transparent;
+                    HasContextGroup = false;
+                }
             }
         }
 
