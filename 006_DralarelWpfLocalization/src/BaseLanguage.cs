@@ -14,8 +14,8 @@ namespace Dralarel.Wpf.Localization
             // The dictionary must be read from the plugin's own assembly, so each language names
             // where its file lives.
             Assembly resourceAssembly = GetPluginAssembly();
-            // The full assembly name is used as the component prefix in the resource path.
-            ResourceDictionary resourceDictionary = ResourceUtils.GetResourceObject<ResourceDictionary>(resourceAssembly.FullName, LanguageResourceDictionaryFileName);
+            // The short assembly name is used as the component prefix in the resource path.
+            ResourceDictionary resourceDictionary = ResourceUtils.GetResourceObject<ResourceDictionary>(resourceAssembly.GetName().Name, LanguageResourceDictionaryFileName);
             return resourceDictionary;
         }
 
