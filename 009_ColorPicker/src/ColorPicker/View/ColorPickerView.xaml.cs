@@ -897,6 +897,7 @@ namespace ColorPicker.View
             // "No Color" goes through the OK path with Transparent, so it is recorded, reported
             // and closes the popup like any other color.
             m_selectedColor = Colors.Transparent;
+            HexValue.Text = (m_colorSpace.GetHexCode(m_selectedColor)).Replace("#", string.Empty);
             this.btOk_Click(sender, e);
         }
         #endregion
