@@ -154,19 +154,21 @@ namespace UpDownControl
 		private void btnUp_Click(object sender, EventArgs e)
 		{
 			// Steps only while below MaxValue, so with a 0..10 range the value 10 stays 10.
-			// Non-numeric text makes int.Parse throw.
-			if (int.Parse(this.txtNumber.Text) < this.MaxValue)
+			// Non-numeric or empty text is left as it is.
+			int num;
+			if (int.TryParse(this.txtNumber.Text, out num) && num < this.MaxValue)
 			{
-				this.txtNumber.Text = (int.Parse(this.txtNumber.Text) + 1).ToString();
+				this.txtNumber.Text = (num + 1).ToString();
 			}
             this.UpdateValue();
 		}
 
 		private void btnDown_Click(object sender, EventArgs e)
 		{
-			if (int.Parse(this.txtNumber.Text) > this.MinValue)
+			int num;
+			if (int.TryParse(this.txtNumber.Text, out num) && num > this.MinValue)
 			{
-				this.txtNumber.Text = (int.Parse(this.txtNumber.Text) - 1).ToString();
+				this.txtNumber.Text = (num - 1).ToString();
 			}
             this.UpdateValue();
 		}
