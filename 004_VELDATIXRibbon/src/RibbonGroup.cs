@@ -322,8 +322,8 @@ namespace VELDATIX.Ribbon
     /// <param name="minimize">Минимизировать</param>
     private void MinimizeItems(Size s, bool minimize)
     {
-      Dictionary<int, double> normWidthPanel = new Dictionary<int, double>();
-      Dictionary<int, double> minWidthPanel = new Dictionary<int, double>();
+      Dictionary<int, double> collapsedWidthPanel = new Dictionary<int, double>();
+      Dictionary<int, double> expandedWidthPanel = new Dictionary<int, double>();
       List<int> minimizedParnels = new List<int>();
       double normWidth = 0.0;
       double totalNormWidth = 0.0;
@@ -347,14 +347,14 @@ namespace VELDATIX.Ribbon
         if (ribbonBar != null)
         {
           // Each bar is measured collapsed, then expanded. The collapsed width goes into
-          // normWidthPanel and the expanded width into minWidthPanel, and every bar is left with
+          // collapsedWidthPanel and the expanded width into expandedWidthPanel, and every bar is left with
           // Minimize false.
           ribbonBar.Minimize = true;
           ribbonBar.Measure(new Size(double.PositiveInfinity, double.PositiveInfinity));
-          normWidthPanel.Add(i, ribbonBar.DesiredSize.Width);
+          collapsedWidthPanel.Add(i, ribbonBar.DesiredSize.Width);
           ribbonBar.Minimize = false;
           ribbonBar.Measure(new Size(double.PositiveInfinity, double.PositiveInfinity));
-          minWidthPanel.Add(i, ribbonBar.DesiredSize.Width);
+          expandedWidthPanel.Add(i, ribbonBar.DesiredSize.Width);
           normWidth += ribbonBar.DesiredSize.Width;
         }
       }
@@ -369,12 +369,12 @@ namespace VELDATIX.Ribbon
         double k = double.MaxValue;
         // This picks the narrowest expanded bar not yet chosen. Because the comparison is <=, a
         // tie goes to the later index.
-        foreach (int j in minWidthPanel.Keys)
+        foreach (int j in expandedWidthPanel.Keys)
         {
           int p = j;
-          if ((minWidthPanel[p] <= k) && (!minimizedParnels.Contains(p)))
+          if ((expandedWidthPanel[p] <= k) && (!minimizedParnels.Contains(p)))
           {
-            k = minWidthPanel[p];
+            k = expandedWidthPanel[p];
             i = p;
           }
         }
@@ -385,7 +385,7 @@ namespace VELDATIX.Ribbon
         // Example: expanded widths 300, 200 and 250 (750) with a width of 500. Bar 1 is chosen
         // first, and the width saved by collapsing it is subtracted. The loop stops once the total
         // is at most 500, and the bar that got it there is added to the list too.
-        normWidth -= minWidthPanel[i] - normWidthPanel[i];
+        normWidth -= expandedWidthPanel[i] - collapsedWidthPanel[i];
         minimizedParnels.Add(i);
         if (normWidth <= s.Width)
         {
