@@ -54,7 +54,7 @@ namespace VELDATIX.Ribbon
         /// True only while an edge resize holds mouse capture; set on mouse-down, cleared on
         /// button-up or lost capture.
         /// </summary>
-        private bool _disposed;
+        private bool _isResizing;
         /// <summary>
         /// Dependency property registration
         /// </summary>
@@ -170,7 +170,7 @@ namespace VELDATIX.Ribbon
                     {
                         // Width and Height are pinned to their actual values because the resize
                         // arithmetic adds to them, and an unset Width would be NaN.
-                        _disposed = true;
+                        _isResizing = true;
 
                         Width = ActualWidth;
                         Height = ActualHeight;
@@ -191,9 +191,9 @@ namespace VELDATIX.Ribbon
         {
             base.OnMouseLeftButtonUp(e);
 
-            if (_disposed)
+            if (_isResizing)
             {
-                _disposed = false;
+                _isResizing = false;
                 this.ReleaseMouseCapture();
             }
         }
@@ -205,7 +205,7 @@ namespace VELDATIX.Ribbon
         protected override void OnLostMouseCapture(MouseEventArgs e)
         {
             base.OnLostMouseCapture(e);
-            _disposed = false;
+            _isResizing = false;
         }
         
         /// <summary>
@@ -215,7 +215,7 @@ namespace VELDATIX.Ribbon
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
-            if (e.LeftButton == MouseButtonState.Pressed && _disposed)
+            if (e.LeftButton == MouseButtonState.Pressed && _isResizing)
             {
                 // Positions here come in screen terms (null target) and are compared directly with
                 // Left and Top.
