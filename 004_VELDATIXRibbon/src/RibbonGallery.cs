@@ -369,7 +369,7 @@ namespace VELDATIX.Ribbon
             (d as RibbonGallery).SimpleContainer();
         }
 
-        private DoubleAnimation HideBorder(double newY)
+        private DoubleAnimation GetScrollAnimation(double newY)
         {
             DoubleAnimation animation = new DoubleAnimation();
 
@@ -390,9 +390,9 @@ namespace VELDATIX.Ribbon
                 CanAnimateContainer = false;
 
                 if (IsOpenPopup)
-                    GroupsContainer.BeginAnimation(Canvas.TopProperty, HideBorder(newY));
+                    GroupsContainer.BeginAnimation(Canvas.TopProperty, GetScrollAnimation(newY));
                 else
-                    ListContainer.BeginAnimation(Canvas.TopProperty, HideBorder(newY));
+                    ListContainer.BeginAnimation(Canvas.TopProperty, GetScrollAnimation(newY));
             }
         }
 
@@ -470,10 +470,10 @@ namespace VELDATIX.Ribbon
         {
             // The toggle is queued on the dispatcher, so it runs after the current key tip
             // handling finishes.
-            Dispatcher.BeginInvoke(new System.Threading.ThreadStart(DirectiveLoop), new object[] { });
+            Dispatcher.BeginInvoke(new System.Threading.ThreadStart(TogglePopup), new object[] { });
         }
 
-        private void DirectiveLoop()
+        private void TogglePopup()
         {
             IsOpenPopup = !IsOpenPopup;
         }
