@@ -88,7 +88,7 @@ namespace VELDATIX.Ribbon
             {
                 ibic.Popup.Width = mruItemsHost.ActualWidth + 5;
                 ibic.Popup.Height = mruItemsHost.ActualHeight;
-                ibic.Popup.VerticalOffset = -((RibbonBaseItemsControl)(ibic)).TranslatePoint(new Point(), this).Y +mruItemsHost.TranslatePoint(new Point(),this).Y;
+                ibic.Popup.VerticalOffset = -ibic.TranslatePoint(new Point(), this).Y +mruItemsHost.TranslatePoint(new Point(),this).Y;
             }
 
         }

@@ -92,7 +92,7 @@ namespace VELDATIX.Ribbon
             base.OnApplyTemplate();
             // The window is looked up once per template application, so a control applied before
             // it sits inside a window never hooks deactivation or outside clicks.
-            var window = Window.GetWindow((DependencyObject)this);
+            var window = Window.GetWindow(this);
             if (window != null)
             {
                 // Both handlers are added every time the template is applied and never removed, so
