@@ -360,8 +360,7 @@ namespace VELDATIX.Ribbon
       }
       totalNormWidth = normWidth;
       // A positive value means the expanded bars overflow the given width.
-      double index = normWidth - s.Width;
-      if (index > 0)
+      if (normWidth - s.Width > 0)
       { 
         while (true)
       {
