@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class RecentFilesTests
 
-    ' P06/P12: the recent list the program saves on exit and reopens from keeps five paths,
+    ' The recent list the program saves on exit and reopens from keeps five paths,
     ' newest first once full, and a path already listed is not added again.
     <Fact>
     Public Sub RecentListKeepsFivePathsAndPutsANewOneFirstWhenFull()
