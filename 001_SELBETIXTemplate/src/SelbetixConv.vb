@@ -12,8 +12,7 @@ Implements System.Windows.Data.IValueConverter.Convert
 ' Only a boxed Double converts. Integer, Nothing or any other type gives a zero-pixel
 ' length instead of an error.
 If TypeOf value Is Double Then
-Dim res As GridLength = New GridLength(CDbl(value))
-Return res
+Return New GridLength(CDbl(value))
 End If
 Return New GridLength(0)
 
@@ -57,8 +56,7 @@ If TypeOf value Is GridLength Then
 
 	' The result is always in pixels: star or Auto units are dropped, so 2* with
 	' "1" becomes 3 pixels.
-	Dim res As GridLength = New GridLength(CType(value, GridLength).Value + rp)
-	Return res
+	Return New GridLength(CType(value, GridLength).Value + rp)
 Else
 	' Integer input comes back as a Double.
 	Return (CDbl(value) + rp)

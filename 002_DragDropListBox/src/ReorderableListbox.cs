@@ -80,8 +80,7 @@ namespace DragDropListBox
 
 					var item = Items[originalItemIndex];
 
-					RoutedEventArgs eventArgs = new RoutedEventArgs(ItemsReorderedEvent, this);
-					RaiseEvent(eventArgs);
+					RaiseEvent(new RoutedEventArgs(ItemsReorderedEvent, this));
 				}
 				IsDragThumbnailCreated = false;
 			}

@@ -15,8 +15,7 @@ namespace Dralarel.Wpf.Localization
             // where its file lives.
             Assembly resourceAssembly = GetPluginAssembly();
             // The short assembly name is used as the component prefix in the resource path.
-            ResourceDictionary resourceDictionary = ResourceUtils.GetResourceObject<ResourceDictionary>(resourceAssembly.GetName().Name, LanguageResourceDictionaryFileName);
-            return resourceDictionary;
+            return ResourceUtils.GetResourceObject<ResourceDictionary>(resourceAssembly.GetName().Name, LanguageResourceDictionaryFileName);
         }
 
         protected abstract Assembly GetPluginAssembly();

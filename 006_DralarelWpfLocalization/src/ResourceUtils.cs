@@ -9,16 +9,14 @@ namespace Dralarel.Wpf.Localization
         {
             // Builds a WPF pack path; for example "Lang" and "Texts.xaml" give
             // "/Lang;component/Texts.xaml", resolved relative to the application.
-            string relativeUriString = string.Format("/{0};component/{1}", assemblyName, resourceFileName);
-            return new Uri(relativeUriString, UriKind.Relative);
+            return new Uri(string.Format("/{0};component/{1}", assemblyName, resourceFileName), UriKind.Relative);
         }
 
         public static T GetResourceObject<T>(string assemblyName, string resourceFileName) where T : class
         {
             Uri resourceLocator = GetResourceLocatorFromAssembly(assemblyName, resourceFileName);
             // Returns null when the loaded component is not a T.
-            T resourceObject = Application.LoadComponent(resourceLocator) as T;
-            return resourceObject;
+            return Application.LoadComponent(resourceLocator) as T;
         }
     }
 }

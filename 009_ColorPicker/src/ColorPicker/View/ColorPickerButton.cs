@@ -66,8 +66,7 @@ namespace ColorPicker.View
 		{
 			if (this.rect != null)
 			{
-				Rectangle rectangle = this.rect;
-                rectangle.Fill = new SolidColorBrush(this.Color);
+                this.rect.Fill = new SolidColorBrush(this.Color);
 			}
 		}
 	}
