@@ -47,15 +47,15 @@ namespace ColorPicker.View
         {
             if (d is ColorPickerView)
             {
-                ColorPickerView depening = (d as ColorPickerView);
+                ColorPickerView picker = (d as ColorPickerView);
 
-                if (null != depening)
+                if (null != picker)
                 {
-                    if (null != depening.SelectedColorRect)
-                        depening.SelectedColorRect.Fill = new SolidColorBrush(depening.SelectedColor);
-                    if (null != depening.btColorPicker)
-                        depening.btColorPicker.Color = depening.SelectedColor;
-                    depening.SetColor();
+                    if (null != picker.SelectedColorRect)
+                        picker.SelectedColorRect.Fill = new SolidColorBrush(picker.SelectedColor);
+                    if (null != picker.btColorPicker)
+                        picker.btColorPicker.Color = picker.SelectedColor;
+                    picker.SetColor();
                 }
             }
         }
@@ -356,7 +356,7 @@ namespace ColorPicker.View
             // The popup is reset to row 0 with no offset before each open, then repositioned.
             Grid.SetRow(this.ppAll, 0);
             double height = 0;
-            double height2 = 0;
+            double leftShift = 0;
 
             ppAll.Margin = new Thickness(0);
             var pos = this.TransformToVisual(Application.Current.MainWindow).Transform(new Point(0, 0));
@@ -372,8 +372,8 @@ namespace ColorPicker.View
             // Near the right edge of the window, the popup is shifted left by 260 - 55 = 205
             // pixels.
             if (pos.X > Application.Current.MainWindow.DesiredSize.Width - this.tabControl.Width)
-                height2 = this.tabControl.Width - 55;
-            this.ppAll.RenderTransform = new TranslateTransform { X = -height2, Y = height };
+                leftShift = this.tabControl.Width - 55;
+            this.ppAll.RenderTransform = new TranslateTransform { X = -leftShift, Y = height };
 
 
             // The button toggles the popup, so a second click closes it. Each open starts on the
@@ -587,9 +587,9 @@ namespace ColorPicker.View
                 // skipped when changedMode is set.
                 UpdateSelection((int)((rectHueMonitor.Height / 360.0) * hsv.hue));
 
-                double cTemp = 0;
-                double mTemp = 0;
-                m_colorSpace.ConvertRGBToHsv(m_selectedHue, numR.Value, numG.Value, numB.Value, ref cTemp, ref mTemp);
+                double sTemp = 0;
+                double vTemp = 0;
+                m_colorSpace.ConvertRGBToHsv(m_selectedHue, numR.Value, numG.Value, numB.Value, ref sTemp, ref vTemp);
 
                 // The -5 centers the 10x10 selector ring.
                 SampleSelector.SetValue(Canvas.LeftProperty,
