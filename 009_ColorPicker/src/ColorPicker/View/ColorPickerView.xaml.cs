@@ -559,8 +559,7 @@ namespace ColorPicker.View
             // cast.
             int value = (int)((yPos / rectHueMonitor.Height) * 255.0);
             int div = 6;
-            Color c = m_colorSpace.GetColorFromPosition(value * div);
-            rectSample.Fill = new SolidColorBrush(c);
+            rectSample.Fill = new SolidColorBrush(m_colorSpace.GetColorFromPosition(value * div));
 
             HueSelector.SetValue(Canvas.TopProperty, (((double)yPos) - HueSelector.Height / 2.0));
 
