@@ -21,25 +21,25 @@ Public Class MergeBackgroundAction
     Public Overrides Function ExecuteActionEvent(ByRef p_actionState As ActionState(Of ActionStates.EditorWindowState)) As ActionGenerals.ExecuteStatus
 
         Dim _windowState = p_actionState.State
-        Dim _drawCanvas As Windows.IEditorWindow = _windowState.EditorWindowControl
-        Dim lst = DrawToolsLib.HelperFunctions.GetSelectedGraphicCollection(_drawCanvas.DrawCanvas)
-        Dim _background As System.Windows.Media.Brush = _drawCanvas.DrawCanvas.Background
+        Dim _editorWindow As Windows.IEditorWindow = _windowState.EditorWindowControl
+        Dim lst = DrawToolsLib.HelperFunctions.GetSelectedGraphicCollection(_editorWindow.DrawCanvas)
+        Dim _background As System.Windows.Media.Brush = _editorWindow.DrawCanvas.Background
         Dim _image As System.Windows.Media.ImageSource
         Dim _newBackGround As New System.Windows.Media.ImageBrush()
         Dim _rectToMerge As New System.Windows.Shapes.Rectangle
         ' The bitmap takes its size from the laid-out size, so the canvas must already be
         ' measured; a zero size leaves no pixels to create the bitmap from.
-        _rectToMerge.Width = _drawCanvas.DrawCanvas.ActualWidth
-        _rectToMerge.Height = _drawCanvas.DrawCanvas.ActualHeight
-        _rectToMerge.Fill = _drawCanvas.DrawCanvas.Background
+        _rectToMerge.Width = _editorWindow.DrawCanvas.ActualWidth
+        _rectToMerge.Height = _editorWindow.DrawCanvas.ActualHeight
+        _rectToMerge.Fill = _editorWindow.DrawCanvas.Background
         _image = GetImageOfControl(_rectToMerge, lst)
         _newBackGround.ImageSource = _image
         _newBackGround.Stretch = Stretch.Fill
         ' The selection is deleted only after the image is captured, because the capture renders
         ' those same shapes.
-        HelperFunctions.DeleteSelection(_drawCanvas.DrawCanvas)
+        HelperFunctions.DeleteSelection(_editorWindow.DrawCanvas)
         ' The previous brush is not kept here; Undo takes it from ActionStateBegin.
-        _drawCanvas.DrawCanvas.Background = _newBackGround
+        _editorWindow.DrawCanvas.Background = _newBackGround
         
 
     End Function
