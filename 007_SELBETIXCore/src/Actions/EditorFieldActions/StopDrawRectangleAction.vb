@@ -39,10 +39,10 @@ Namespace Actions.EditorFieldActions
             ' Undo and Redo use the ActionState held by this instance, not the state passed to
             ' ExecuteActionEvent.
             If ActionState IsNot Nothing Then
-                Dim ell = ActionState.State.RectangleObject.GetFrameworkObject()
+                Dim frameworkObject = ActionState.State.RectangleObject.GetFrameworkObject()
                 ' Contains is checked first, so a second Undo leaves the panel unchanged.
-                If ActionState.State.EditorWindowControl.DrawFieldPanel.Children.Contains(ell) Then
-                    ActionState.State.EditorWindowControl.DrawFieldPanel.Children.Remove(ell)
+                If ActionState.State.EditorWindowControl.DrawFieldPanel.Children.Contains(frameworkObject) Then
+                    ActionState.State.EditorWindowControl.DrawFieldPanel.Children.Remove(frameworkObject)
                 End If
             End If
         End Function
@@ -50,7 +50,7 @@ Namespace Actions.EditorFieldActions
         'Redoes the action.
         Public Overrides Function Redo() As ExecuteStatus
             If ActionState IsNot Nothing Then
-                Dim ell = ActionState.State.RectangleObject.GetFrameworkObject()
+                Dim frameworkObject = ActionState.State.RectangleObject.GetFrameworkObject()
                 ' Redo draws the same rectangle object again, so it keeps the size and position it
                 ' had when it was removed.
                 ActionState.State.RectangleObject.Draw(ActionState.State.EditorWindowControl)
