@@ -81,11 +81,9 @@ Public Class ActionStack
 
             f_Stack.Add(action)
             ' Listeners get +1 on the capacity event before AddActionEvent fires.
-            Dim e = New ActionStack.ChangeStackCapacityEventArgs(1)
-            OnChangeStackCapacity(Me, e)
+            OnChangeStackCapacity(Me, New ActionStack.ChangeStackCapacityEventArgs(1))
 
-            Dim ex = New EventArgs()
-            OnAddActionStackEvent(Me, ex)
+            OnAddActionStackEvent(Me, New EventArgs())
             Return ActionGenerals.ActionStackStatus.ActionAdded
 
         Else : Return ActionGenerals.ActionStackStatus.ActionDuplicate
@@ -98,8 +96,7 @@ Public Class ActionStack
 
             ' Remove drops only the first occurrence, so a duplicated action stays in the stack.
             f_Stack.Remove(action)
-            Dim e = New ActionStack.ChangeStackCapacityEventArgs(-1)
-            OnChangeStackCapacity(Me, e)
+            OnChangeStackCapacity(Me, New ActionStack.ChangeStackCapacityEventArgs(-1))
 
             Return ActionGenerals.ActionStackStatus.ActionRemoved
 
@@ -112,8 +109,7 @@ Public Class ActionStack
         If StackLength > index And StackLength > 0 Then
 
             f_Stack.RemoveAt(index)
-            Dim e = New ActionStack.ChangeStackCapacityEventArgs(-1)
-            OnChangeStackCapacity(Me, e)
+            OnChangeStackCapacity(Me, New ActionStack.ChangeStackCapacityEventArgs(-1))
 
             Return ActionGenerals.ActionStackStatus.ActionRemoved
 

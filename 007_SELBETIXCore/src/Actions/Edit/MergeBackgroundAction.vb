@@ -20,11 +20,9 @@ Public Class MergeBackgroundAction
     Private canExecuteValue As Boolean = True
     Public Overrides Function ExecuteActionEvent(ByRef p_actionState As ActionState(Of ActionStates.EditorWindowState)) As ActionGenerals.ExecuteStatus
 
-        Dim _windowState = p_actionState.State
-        Dim _editorWindow As Windows.IEditorWindow = _windowState.EditorWindowControl
+        Dim _editorWindow As Windows.IEditorWindow = p_actionState.State.EditorWindowControl
         Dim lst = DrawToolsLib.HelperFunctions.GetSelectedGraphicCollection(_editorWindow.DrawCanvas)
         Dim _background As System.Windows.Media.Brush = _editorWindow.DrawCanvas.Background
-        Dim _image As System.Windows.Media.ImageSource
         Dim _newBackGround As New System.Windows.Media.ImageBrush()
         Dim _rectToMerge As New System.Windows.Shapes.Rectangle
         ' The bitmap takes its size from the laid-out size, so the canvas must already be
@@ -32,8 +30,7 @@ Public Class MergeBackgroundAction
         _rectToMerge.Width = _editorWindow.DrawCanvas.ActualWidth
         _rectToMerge.Height = _editorWindow.DrawCanvas.ActualHeight
         _rectToMerge.Fill = _editorWindow.DrawCanvas.Background
-        _image = GetImageOfControl(_rectToMerge, lst)
-        _newBackGround.ImageSource = _image
+        _newBackGround.ImageSource = GetImageOfControl(_rectToMerge, lst)
         _newBackGround.Stretch = Stretch.Fill
         ' The selection is deleted only after the image is captured, because the capture renders
         ' those same shapes.
@@ -92,9 +89,8 @@ Public Class MergeBackgroundAction
     End Function
 
     Private Function GetImageOfControl(ByVal controlToConvert As System.Windows.Shapes.Rectangle, ByVal visualColl As List(Of GraphicsBase)) As System.Windows.Media.ImageSource
-        Dim enc As PngBitmapEncoder = getImageFromControl(controlToConvert, visualColl)
         ' Only the bitmap frame is used; the PNG encoder just holds it and nothing is written out.
-        Return enc.Frames(0)
+        Return getImageFromControl(controlToConvert, visualColl).Frames(0)
     End Function
     Public Overrides Function Redo() As ActionGenerals.ExecuteStatus
         Return ExecuteActionEvent(ActionState)

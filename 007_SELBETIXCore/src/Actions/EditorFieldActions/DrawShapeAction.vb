@@ -22,17 +22,10 @@ Namespace Actions.EditorFieldActions
             With p_actionState.State
                 ' With no shape object yet, nothing is resized.
                 If .ShapeObject IsNot Nothing Then
-                    Dim _actualHeight As Double
-                    Dim _actualWidth As Double
-
                     ' Abs keeps the size positive for leftward or upward drags: start (100,50) to
                     ' end (40,80) gives width 60, height 30.
-                    _actualWidth = Math.Abs(.PointEnd.X - .PointStart.X)
-                    _actualHeight = Math.Abs(.PointEnd.Y - .PointStart.Y)
-
-
-                    .ShapeObject.Width = _actualWidth
-                    .ShapeObject.Height = _actualHeight
+                    .ShapeObject.Width = Math.Abs(.PointEnd.X - .PointStart.X)
+                    .ShapeObject.Height = Math.Abs(.PointEnd.Y - .PointStart.Y)
                 End If
             End With
         End Function
