@@ -31,8 +31,7 @@ Public Class FontNameConverter
     ''' </summary>
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
         If TypeOf value Is ComboBoxItem Then
-            Dim result As FontFamily = New FontFamily(TryCast(value, ComboBoxItem).Content.ToString)
-            Return result
+            Return New FontFamily(TryCast(value, ComboBoxItem).Content.ToString)
         End If
 
         Return New FontFamily("Arial")

@@ -1085,8 +1085,7 @@ Public Module GlobalDrawingState
             ' Same rule as the string overload below, with the property identified by reflection
             ' info instead of a name.
             If Not oldValue.Equals(DirectCast(newValue, Object)) Then
-                Dim eventArgs As DrawingStateChangedEventArgs = New DrawingStateChangedEventArgs(changedProperty, concreteOldValue, concreteNewValue)
-                RaiseEvent DrawingStateChanged(sender, eventArgs)
+                RaiseEvent DrawingStateChanged(sender, New DrawingStateChangedEventArgs(changedProperty, concreteOldValue, concreteNewValue))
             End If
         End If
     End Sub
@@ -1105,8 +1104,7 @@ Public Module GlobalDrawingState
             ' An event is raised only when the old value's Equals reports a difference, so
             ' assigning the value already held is silent. The sender is always Nothing.
             If Not oldValue.Equals(DirectCast(newValue, Object)) Then
-                Dim eventArgs As DrawingStateChangedEventArgs = New DrawingStateChangedEventArgs(changedPropertyName, concreteOldValue, concreteNewValue)
-                RaiseEvent DrawingStateChanged(sender, eventArgs)
+                RaiseEvent DrawingStateChanged(sender, New DrawingStateChangedEventArgs(changedPropertyName, concreteOldValue, concreteNewValue))
             End If
         End If
     End Sub

@@ -11,8 +11,7 @@ Public MustInherit Class Primitive
     Public Overridable Function Bounds() As System.Drawing.RectangleF
         ' The default bounds are empty at the origin, and the Rectangle is widened to RectangleF
         ' on return.
-        Dim rect As System.Drawing.Rectangle = New System.Drawing.Rectangle(0, 0, 0, 0)
-        Return rect
+        Return New System.Drawing.Rectangle(0, 0, 0, 0)
     End Function
 
     Public Overridable Function ContainsPoint(ByVal point As System.Drawing.PointF) As Boolean

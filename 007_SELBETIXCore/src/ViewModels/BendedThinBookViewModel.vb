@@ -29,8 +29,7 @@ Partial Public Class BendedThinBookViewModel : Inherits Model3dViewModel
     Public Overrides ReadOnly Property Camera_Start() As System.Windows.Media.Media3D.Point3D
         Get
             ' Fixed starting camera position for this bent book model.
-            Dim pPoint As New Point3D((0.0), -1.88709, -0.26890756302521)
-            Return pPoint
+            Return New Point3D((0.0), -1.88709, -0.26890756302521)
         End Get
     End Property
 

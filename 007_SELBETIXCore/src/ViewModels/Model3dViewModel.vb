@@ -387,8 +387,7 @@ Public Class Model3dViewModel
         Get
             ' A new point is built on every read, so the ToStart methods always get the same
             ' values.
-            Dim p As New Point3D(0, -1.88709, 4.19019E-16)
-            Return p
+            Return New Point3D(0, -1.88709, 4.19019E-16)
         End Get
     End Property
 

@@ -66,8 +66,7 @@ Namespace ViewModels
                 If LivePreview Then
                     ' Rounds to two decimals by formatting and parsing with the current culture.
                     ' For example, 3.14159 becomes 3.14.
-                    Dim tmp As Double = (Double.Parse(String.Format("{0:0.00}", value)))
-                    f_ActionValue = tmp
+                    f_ActionValue = (Double.Parse(String.Format("{0:0.00}", value)))
                     NotifyPropertyChanged("ActionValue")
                     NotifyPropertyChanged("ActionValueLess")
                     NotifyPropertyChanged("ActionBended")

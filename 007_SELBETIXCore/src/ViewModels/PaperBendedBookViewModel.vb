@@ -83,8 +83,7 @@ Namespace ViewModels
             Get
                 ' A new Point3D is built on each read. The value equals the start camera of
                 ' PaperBookViewModel.
-                Dim model_Camera As New Point3D(X:=4.19019E-16, Y:=-1.88709, Z:=-0.10084033613445378)
-                Return model_Camera
+                Return New Point3D(X:=4.19019E-16, Y:=-1.88709, Z:=-0.10084033613445378)
             End Get
         End Property
 

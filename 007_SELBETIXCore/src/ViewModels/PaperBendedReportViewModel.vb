@@ -45,8 +45,7 @@ Namespace ViewModels
         Public Overrides ReadOnly Property Camera_Start() As Point3D
             Get
                 ' Y is -1.55 here, unlike -1.88709 in the other three models.
-                Dim model_Camera As New Point3D(X:=-0.09, Y:=-1.55, Z:=4.19019E-16)
-                Return model_Camera
+                Return New Point3D(X:=-0.09, Y:=-1.55, Z:=4.19019E-16)
             End Get
         End Property
 

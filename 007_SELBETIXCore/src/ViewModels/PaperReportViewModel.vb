@@ -38,8 +38,7 @@ Namespace ViewModels
             Get
                 ' X equals the bended report's start camera, while Y equals that of the book
                 ' models.
-                Dim model_Camera As New Point3D(X:=-0.09, Y:=-1.88709, Z:=4.19019E-16)
-                Return model_Camera
+                Return New Point3D(X:=-0.09, Y:=-1.88709, Z:=4.19019E-16)
             End Get
         End Property
 

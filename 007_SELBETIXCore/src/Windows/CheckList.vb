@@ -294,8 +294,7 @@ Namespace Windows
                     If (StackLayers.Count <> 0) Then
                         StackLayers.Clear()
                     End If
-                    Dim layerAction As New AddLayerAction
-                    ActionsStack.Stack.Add(layerAction)
+                    ActionsStack.Stack.Add(New AddLayerAction)
                     _layerAddedCount = 0
                     LayerAdded = False
                 End If
@@ -573,8 +572,7 @@ Namespace Windows
             If (_messageValue Is Nothing) Then
                 Throw New EmptyResorceException()
             End If
-            Dim _returnMessage As System.Windows.MessageBoxResult = MessageHelper.ShowQuestionOKCancelMessage(_messageValue.ToString())
-            Return _returnMessage = System.Windows.MessageBoxResult.OK
+            Return MessageHelper.ShowQuestionOKCancelMessage(_messageValue.ToString()) = System.Windows.MessageBoxResult.OK
         End Function
 
         ''' <summary>

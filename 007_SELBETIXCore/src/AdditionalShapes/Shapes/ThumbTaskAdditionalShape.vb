@@ -56,8 +56,7 @@ Public Class ThumbTaskAdditionalShape
         thumnPath.UpdateLayout()
         Dim visual As New DrawingVisual()
         Dim context As DrawingContext = visual.RenderOpen()
-        Dim brush As New VisualBrush(thumnPath)
-        context.DrawRectangle(brush, Nothing, New Rect(0, 0, 100, 100))
+        context.DrawRectangle(New VisualBrush(thumnPath), Nothing, New Rect(0, 0, 100, 100))
         context.Close()
         ' 100 pixels at 96 DPI equals 100 device-independent units, so the drawn rectangle fills
         ' the bitmap exactly.
