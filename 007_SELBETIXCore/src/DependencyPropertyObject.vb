@@ -21,7 +21,7 @@ Public Class DependencyPropertyObject(Of T)
             Return CType(f_ownerObject.GetValue(Me.DependencyValueProperty), T)
         End Get
         Set(ByVal value As T)
-            f_ownerObject.SetValue(Me.DependencyValueProperty, DirectCast(value, T))
+            f_ownerObject.SetValue(Me.DependencyValueProperty, value)
         End Set
     End Property
 End Class

@@ -1084,7 +1084,7 @@ Public Module GlobalDrawingState
             Dim concreteNewValue = newValue
             ' Same rule as the string overload below, with the property identified by reflection
             ' info instead of a name.
-            If Not oldValue.Equals(DirectCast(newValue, Object)) Then
+            If Not oldValue.Equals(newValue) Then
                 RaiseEvent DrawingStateChanged(sender, New DrawingStateChangedEventArgs(changedProperty, concreteOldValue, concreteNewValue))
             End If
         End If
@@ -1103,7 +1103,7 @@ Public Module GlobalDrawingState
             Dim concreteNewValue = newValue
             ' An event is raised only when the old value's Equals reports a difference, so
             ' assigning the value already held is silent. The sender is always Nothing.
-            If Not oldValue.Equals(DirectCast(newValue, Object)) Then
+            If Not oldValue.Equals(newValue) Then
                 RaiseEvent DrawingStateChanged(sender, New DrawingStateChangedEventArgs(changedPropertyName, concreteOldValue, concreteNewValue))
             End If
         End If
