@@ -380,7 +380,7 @@ Public Module GlobalDrawingState
             If ToolType = ToolTypes.Brush Then
                 BorderThickness = BrushBorderThickness
             End If
-            If ToolType > 8 Then
+            If ToolType > ToolTypes.GradientFill Then
                 BorderThickness = 1.0
             End If
             OnDrawingStateChanged("ToolType", oldValue, value)
