@@ -86,8 +86,8 @@ Public Class Model3dViewModel
             ' the height. An 800×1000 image gives a 619×840 region. Width and Height are
             ' device-independent units, which equal pixels only at 96 DPI. An image smaller than
             ' 181×160 gives a negative size and the crop fails.
-            Dim croppedImage As New System.Windows.Int32Rect(0, 80, CInt(datetoshow.Width - 181), CInt(datetoshow.Height - 160))
-            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, croppedImage)
+            Dim cropRect As New System.Windows.Int32Rect(0, 80, CInt(datetoshow.Width - 181), CInt(datetoshow.Height - 160))
+            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, cropRect)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = ncroppedImage
@@ -107,8 +107,8 @@ Public Class Model3dViewModel
             Dim transgroup As New TransformGroup()
             ' The rectangle keeps the full width and drops 40 rows at the top and 40 at the
             ' bottom. An 800×1000 image gives 800×920.
-            Dim croppedImage As New System.Windows.Int32Rect(0, 40, CInt(datetoshow.Width), CInt(datetoshow.Height - 80))
-            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, croppedImage)
+            Dim cropRect As New System.Windows.Int32Rect(0, 40, CInt(datetoshow.Width), CInt(datetoshow.Height - 80))
+            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, cropRect)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = ncroppedImage
