@@ -62,8 +62,8 @@ Public Module GlobalDrawingState
         ' assignments could call back into the setters, which write f_propertiesData before it has
         ' been created.
         AddHandler TextModel.ChangeValue, AddressOf textModel_ChnageValue
-        AddHandler TextModel.Move, AddressOf textModel_Move
-        AddHandler ShapeModel.Move, AddressOf textModel_Move
+        AddHandler TextModel.Move, AddressOf toolModel_Move
+        AddHandler ShapeModel.Move, AddressOf toolModel_Move
         AddHandler PenModel.ChangeValue, AddressOf penModel_ChangeValue
         AddHandler ShapeModel.ChangeValue, AddressOf shapeModel_ChangeValue
         AddHandler GradientModel.ChangeValue, AddressOf gradientModel_ChangeValue
@@ -143,7 +143,7 @@ Public Module GlobalDrawingState
             Dim tool As GraphicsText = TryCast(NewTool, GraphicsText)
             TextModel.FontSize = Integer.Parse(tool.TextFontSize.ToString())
             TextModel.Font = New System.Windows.Media.FontFamily(tool.TextFontFamilyName)
-            ' Unset first, so taking over the new text's corner moves nothing (see textModel_Move).
+            ' Unset first, so taking over the new text's corner moves nothing (see toolModel_Move).
             f_Position = New Point(0, 0)
             TextModel.XPositon = tool.Left
             TextModel.YPositon = tool.Top
@@ -201,21 +201,21 @@ Public Module GlobalDrawingState
     ''' Turns a text or shape model's absolute position into a drag delta. Example: Position (10, 20) and the
     ''' model at (15, 18) give MoveTo (5, -2).
     ''' </summary>
-    Public Sub textModel_Move(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub toolModel_Move(ByVal sender As Object, ByVal e As EventArgs)
         ' A Position of exactly (0, 0) counts as unset, so no Move is raised until ChangeTool or
         ' an earlier move has set it.
         If Position <> New Point(0, 0) Then
-            Dim local_textmodel As ToolModel = TryCast(sender, ToolModel)
+            Dim local_toolmodel As ToolModel = TryCast(sender, ToolModel)
 
             ' MoveTo is written before Move is raised, so handlers read the current delta from it.
-            MoveTo = New Point(local_textmodel.XPositon - Position.X, local_textmodel.YPositon - Position.Y)
+            MoveTo = New Point(local_toolmodel.XPositon - Position.X, local_toolmodel.YPositon - Position.Y)
             If MoveTo <> New Point(0, 0) Then
                 RaiseEvent Move(Nothing, System.EventArgs.Empty)
             End If
 
             ' Rebased after each move so the next delta is incremental rather than measured from
             ' the first point.
-            Position = New Point(local_textmodel.XPositon, local_textmodel.YPositon)
+            Position = New Point(local_toolmodel.XPositon, local_toolmodel.YPositon)
         End If
     End Sub
 
