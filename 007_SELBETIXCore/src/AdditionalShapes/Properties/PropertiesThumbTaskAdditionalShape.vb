@@ -35,7 +35,7 @@ Public Class PropertiesThumbTaskAdditionalShape
         End If
         AdditionalShapeBase = image
         ' Set after the copy because the base constructor leaves it at 0.
-        AdditionalMark = 7
+        AdditionalMark = AdditionalMarks.ThumbTaask
     End Sub
     ''' <summary>
     ''' Allows to create this shape on canvas
