@@ -103,7 +103,7 @@ Namespace Controls.EditorWindows
                     ' applies negated.
                     If i.ModelPosition <> CType(graph, GraphicsRectangleBase).Position AndAlso i.ModelSize = New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height) Then
                         Dim old As Point = CType(graph, GraphicsRectangleBase).Position
-                        _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - CDbl(old.X), i.ModelPosition.Y - CDbl(old.Y))))
+                        _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - old.X, i.ModelPosition.Y - old.Y)))
                         i.ModelPosition = old
 
                     End If
@@ -113,7 +113,7 @@ Namespace Controls.EditorWindows
                     If i.ModelSize <> New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height) Then
 
                         Dim old As Point = New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height)
-                        Dim delta As Point = New Point((i.ModelSize.X - CDbl(old.X)), (i.ModelSize.Y - CDbl(old.Y)))
+                        Dim delta As Point = New Point((i.ModelSize.X - old.X), (i.ModelSize.Y - old.Y))
                         ' Delta starts as old size minus new size. For handles 1 and 7 and above,
                         ' and for handles 3 and below on Y, a larger size means a smaller handle
                         ' coordinate, so the sign is flipped. Widening 100 to 130 with handle 4

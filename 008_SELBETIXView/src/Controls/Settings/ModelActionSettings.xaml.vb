@@ -56,7 +56,7 @@ Partial Public Class ModelActionSettings
     Private Sub ListSlider_MouseUp(sender As Object, e As EventArgs)
         If Not Model.LivePreview Then
             Model.LivePreview = True
-            CType(CType(sender, System.Windows.Controls.Slider).DataContext, ModelAction).ActionValue = CType(CType(sender, System.Windows.Controls.Slider), System.Windows.Controls.Slider).Value
+            CType(CType(sender, System.Windows.Controls.Slider).DataContext, ModelAction).ActionValue = CType(sender, System.Windows.Controls.Slider).Value
             Model.LivePreview = False
         End If
     End Sub
