@@ -108,8 +108,7 @@ Partial Public Class ModelRotation
 
     Public ReadOnly Property Model() As Model3dViewModel
         Get
-            Dim myModelViewModel As Model3dViewModel = TryCast(DataContext, Model3dViewModel)
-            Return myModelViewModel
+            Return TryCast(DataContext, Model3dViewModel)
         End Get
     End Property
 

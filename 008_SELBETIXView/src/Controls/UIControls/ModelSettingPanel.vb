@@ -192,8 +192,7 @@ Public Partial Class ModelSettingPanel
                 sidePicker = New TemplateSidePicker(ModelInfoList.Item(i))
                 ' Every generated side needs a non-null WindowLink; its canvas is rendered to PNG
                 ' so the picker shows the side's current content.
-                Dim tmpImage = SELBETIX.Core.Helper.ToPngImageSource(ModelInfoList.Item(i).WindowLink.DrawCanvas)
-                ModelInfoList.Item(i).PreviewImageSource = tmpImage
+                ModelInfoList.Item(i).PreviewImageSource = SELBETIX.Core.Helper.ToPngImageSource(ModelInfoList.Item(i).WindowLink.DrawCanvas)
                 sidePicker.DataContext = ModelInfoList.Item(i)
                 sidePicker.UpdateLayout()
                 ' Only pickers after the first get a 5-pixel top gap.
