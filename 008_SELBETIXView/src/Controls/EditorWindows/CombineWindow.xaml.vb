@@ -324,10 +324,10 @@ Namespace Controls.EditorWindows
                     result = 7
                     Exit Select
                 Case Key.Z And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                    result = 10
+                    result = WorkMode.Undo
                     Exit Select
                 Case Key.Y And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                    result = 11
+                    result = WorkMode.Redo
                     Exit Select
                 Case Key.Escape
                     Escape_KeyDown()
@@ -424,23 +424,23 @@ Namespace Controls.EditorWindows
                     Me.DrawCanvas.DeleteAll()
                     Exit Select
 
-                Case 8
+                Case WorkMode.ToFront
                     ' The action records the selection captured above, with its canvas positions,
                     ' before the move.
                     _comandManager.AddAction(New CombineMoveFrontAction(List))
                     MoveFront()
                     Exit Select
-                Case 9
+                Case WorkMode.ToBack
                     _comandManager.AddAction(New CombineMoveBackAction(List))
                     MoveBack()
                     Exit Select
-                Case 10
+                Case WorkMode.Undo
                     If _comandManager.CanExecuteUndo Then
                         ExectueUndo(_comandManager.ExecuteUndo())
 
                     End If
 
-                Case 11
+                Case WorkMode.Redo
                     If _comandManager.CanExecuteRedo Then
                         ExectueRedo(_comandManager.ExecuteRedo())
                     End If

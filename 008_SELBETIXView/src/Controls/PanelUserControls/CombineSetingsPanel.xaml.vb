@@ -88,9 +88,9 @@ Partial Public Class CombineSettinsPanel
             Case Key.X And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
                 index = 7
             Case Key.Z And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                index = 10
+                index = CombineWindow.WorkMode.Undo
             Case Key.Y And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                index = 11
+                index = CombineWindow.WorkMode.Redo
             Case Key.Escape
                 index = 2
             Case Key.A And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
