@@ -156,12 +156,12 @@ Namespace Controls.EditorWindows
                 Dim modelWidth As Integer = CInt(model.Width)
                 Dim modelHeight As Integer = CInt(model.Height)
                 ' The graphic starts at the canvas origin with the bitmap's own width and height.
-                Dim stripe As New GraphicsImage(0, 0, modelWidth, modelHeight, 1, System.Windows.Media.Colors.Transparent, model, 0)
-                Me.defaultLayer.DrawCanvas.Add(stripe)
+                Dim graphic As New GraphicsImage(0, 0, modelWidth, modelHeight, 1, System.Windows.Media.Colors.Transparent, model, 0)
+                Me.defaultLayer.DrawCanvas.Add(graphic)
                 ' The canvas selection and the list's IsSelected flags are reset together so both
                 ' point at the new model only.
                 Me.defaultLayer.DrawCanvas.UnselectAll()
-                stripe.IsSelected = True
+                graphic.IsSelected = True
                 ' Kept so a later delete that empties the list can switch EnableCombine off again.
                 dataContex = data
                 ' The index is the list count before the insert.

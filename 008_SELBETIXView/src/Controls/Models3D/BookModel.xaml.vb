@@ -219,7 +219,7 @@ Namespace Controls.Models3D
             ' conditions hold.
             If reflectionViewPort.Visibility = Visibility.Visible AndAlso is_Loaded Then
 
-                Dim shMod = New ReflectionEffect()
+                Dim reflection = New ReflectionEffect()
 
                 ' The clones are a snapshot. Later changes to the cover show in the reflection
                 ' only when this runs again.
@@ -228,12 +228,12 @@ Namespace Controls.Models3D
                 NoOpeningPartRef.Children = NoOpeningPartModel.Children.CloneCurrentValue()
 
                 Dim viewModel = TryCast(DataContext, Model3dViewModel)
-                shMod.AddOpacityMask(OpeningPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
-                shMod.AddOpacityMask(NoOpeningPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
+                reflection.AddOpacityMask(OpeningPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
+                reflection.AddOpacityMask(NoOpeningPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
 
                 ' NoOpacityPartRef gets a mask only when ReflectionStrength is 0.
                 If TryCast(DataContext, Model3dViewModel).ReflectionStrength = 0 Then
-                    shMod.AddOpacityMask(NoOpacityPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
+                    reflection.AddOpacityMask(NoOpacityPartRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
                 End If
             End If
 

@@ -37,9 +37,9 @@ Namespace Controls.Models3D
             Model.LivePreview = True
             If e.MiddleButton = MouseButtonState.Pressed Then
 
-                Dim _delta As Point = Mouse.GetPosition(Me)
-                If Math.Abs(_delta.X - position.X) > Math.Abs(_delta.Y - position.Y) Then
-                    If _delta.X > position.X Then
+                Dim currentPosition As Point = Mouse.GetPosition(Me)
+                If Math.Abs(currentPosition.X - position.X) > Math.Abs(currentPosition.Y - position.Y) Then
+                    If currentPosition.X > position.X Then
 
                         camera.Position = New Point3D(camera.Position.X + 0.05, camera.Position.Y, camera.Position.Z)
                     Else
@@ -48,7 +48,7 @@ Namespace Controls.Models3D
                     End If
                 Else
                     ' A vertical drag moves the camera along Z, not Y.
-                    If _delta.Y > position.Y Then
+                    If currentPosition.Y > position.Y Then
 
 
                         camera.Position = New Point3D(camera.Position.X, camera.Position.Y, camera.Position.Z + 0.05)
@@ -57,13 +57,13 @@ Namespace Controls.Models3D
                         camera.Position = New Point3D(camera.Position.X, camera.Position.Y, camera.Position.Z - 0.05)
                     End If
                 End If
-                position = _delta
+                position = currentPosition
 
             End If
             If e.LeftButton = MouseButtonState.Pressed Then
-                Dim _delta As Point = Mouse.GetPosition(Me)
-                If Math.Abs(_delta.X - position.X) > Math.Abs(_delta.Y - position.Y) Then
-                    If _delta.X > position.X Then
+                Dim currentPosition As Point = Mouse.GetPosition(Me)
+                If Math.Abs(currentPosition.X - position.X) > Math.Abs(currentPosition.Y - position.Y) Then
+                    If currentPosition.X > position.X Then
 
                         rotX.Angle = rotX.Angle + 1.5
                     Else
@@ -72,21 +72,21 @@ Namespace Controls.Models3D
                 Else
                     ' When the X and Y moves are equal, the model turns about Z and then also
                     ' about Y below.
-                    If Math.Abs(_delta.X - position.X) = Math.Abs(_delta.Y - position.Y) Then
-                        If _delta.X > position.X Then
+                    If Math.Abs(currentPosition.X - position.X) = Math.Abs(currentPosition.Y - position.Y) Then
+                        If currentPosition.X > position.X Then
                             rotZ.Angle = rotZ.Angle + 1.5
                         Else
                             rotZ.Angle = rotZ.Angle - 1.5
                         End If
 
                     End If
-                    If _delta.Y > position.Y Then
+                    If currentPosition.Y > position.Y Then
                         rotY.Angle = rotY.Angle + 1.5
                     Else
                         rotY.Angle = rotY.Angle - 1.5
                     End If
                 End If
-                position = _delta
+                position = currentPosition
             End If
             Model.LivePreview = livePreview
         End Sub

@@ -27,7 +27,7 @@ Namespace Controls.Models3D
 #Region "Track Ball Decorator Mouse Events"
         Private Sub TrackballDecorator_MouseMove(sender As Object, e As System.Windows.Input.MouseEventArgs)
             ' LivePreview is forced on for the drag and put back to its earlier value at the end.
-            Dim blockPreview = Model.LivePreview
+            Dim savedPreview = Model.LivePreview
             Model.LivePreview = True
             If e.MiddleButton = System.Windows.Input.MouseButtonState.Pressed Then
                 Dim p As Point = System.Windows.Input.Mouse.GetPosition(Me)
@@ -78,7 +78,7 @@ Namespace Controls.Models3D
                 End If
                 Me.position = p
             End If
-            Model.LivePreview = blockPreview
+            Model.LivePreview = savedPreview
         End Sub
 
 
@@ -86,7 +86,7 @@ Namespace Controls.Models3D
             ' A standard wheel notch is 120, so single notches pass; events of 200 or more either
             ' way are ignored. Each accepted event changes all three scales by 0.2.
             If e.Delta < 200 AndAlso e.Delta > -200 Then
-                Dim blockPreview = Model.LivePreview
+                Dim savedPreview = Model.LivePreview
                 Model.LivePreview = True
                 If e.Delta > 0 Then
                     ScaleTransform.ScaleY = ScaleTransform.ScaleY + 0.2
@@ -98,7 +98,7 @@ Namespace Controls.Models3D
                     ScaleTransform.ScaleZ = ScaleTransform.ScaleZ - 0.2
                 End If
                 CheckScale()
-                Model.LivePreview = blockPreview
+                Model.LivePreview = savedPreview
             End If
         End Sub
 

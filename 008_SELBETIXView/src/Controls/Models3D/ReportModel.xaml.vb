@@ -165,13 +165,13 @@ Partial Public Class ReportModel
 
             Next
 
-            Dim Torsmodel As Model3dViewModel = TryCast(DataContext, Model3dViewModel)
+            Dim viewModel As Model3dViewModel = TryCast(DataContext, Model3dViewModel)
 
-            myReflectionEffect.AddOpacityMask(NoActionRef, Torsmodel.ReflectionStrength, Torsmodel.BackgroundColor)
-            myReflectionEffect.AddOpacityMask(FirftActionRef, Torsmodel.ReflectionStrength, Torsmodel.BackgroundColor)
+            myReflectionEffect.AddOpacityMask(NoActionRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
+            myReflectionEffect.AddOpacityMask(FirftActionRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
 
             ' NoOpacityRef gets a mask only when strength is exactly 0.
-            If TryCast(DataContext, Model3dViewModel).ReflectionStrength = 0 Then myReflectionEffect.AddOpacityMask(NoOpacityRef, Torsmodel.ReflectionStrength, Torsmodel.BackgroundColor)
+            If TryCast(DataContext, Model3dViewModel).ReflectionStrength = 0 Then myReflectionEffect.AddOpacityMask(NoOpacityRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
         End If
     End Sub
 

@@ -41,7 +41,7 @@ Namespace Controls.Models3D
             If e.Delta < 200 AndAlso e.Delta > -200 Then
                 ' LivePreview is forced to True while the transform changes, then the previous
                 ' value is put back.
-                Dim AllowUndoRedo As Boolean = Model.LivePreview
+                Dim savedPreview As Boolean = Model.LivePreview
                 Model.LivePreview = True
                 If e.Delta > 0 Then
                     ScaleTransform.ScaleY += 0.2
@@ -55,60 +55,60 @@ Namespace Controls.Models3D
                 ' Example: 1.9 + 0.2 = 2.1 is above 2, so it resets to 1.9. 0.1 - 0.2 is below
                 ' 0.1, so it resets to 0.1.
                 CheckScale()
-                Model.LivePreview = AllowUndoRedo
+                Model.LivePreview = savedPreview
             End If
         End Sub
 
         Private Sub TrackballDecorator_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
-            Dim AllowUndoRedo As Boolean = Model.LivePreview
+            Dim savedPreview As Boolean = Model.LivePreview
             Model.LivePreview = True
             If e.MiddleButton = Input.MouseButtonState.Pressed Then
-                Dim delta As Point = Mouse.GetPosition(Me)
+                Dim currentPosition As Point = Mouse.GetPosition(Me)
                 ' Panning moves the camera by 0.05 per event: along X for mostly horizontal
                 ' motion, along Z for vertical motion.
-                If Math.Abs(delta.X - position.X) > Math.Abs(delta.Y - position.Y) Then
-                    If delta.X > position.X Then
+                If Math.Abs(currentPosition.X - position.X) > Math.Abs(currentPosition.Y - position.Y) Then
+                    If currentPosition.X > position.X Then
                         Camera.Position = New Point3D(Camera.Position.X + 0.05, Camera.Position.Y, Camera.Position.Z)
                     Else
                         Camera.Position = New Point3D(Camera.Position.X - 0.05, Camera.Position.Y, Camera.Position.Z)
                     End If
                 Else
-                    If delta.Y > position.Y Then
+                    If currentPosition.Y > position.Y Then
                         Camera.Position = New Point3D(Camera.Position.X, Camera.Position.Y, Camera.Position.Z + 0.05)
                     Else
                         Camera.Position = New Point3D(Camera.Position.X, Camera.Position.Y, Camera.Position.Z - 0.05)
                     End If
                 End If
                 ' Position only updates while a button is held.
-                position = delta
+                position = currentPosition
             End If
             If e.LeftButton = Input.MouseButtonState.Pressed Then
-                Dim delta As Point = Mouse.GetPosition(Me)
+                Dim currentPosition As Point = Mouse.GetPosition(Me)
                 ' A horizontal drag turns rotX and a vertical drag turns rotY, 1.5 degrees per
                 ' event. An exact diagonal also turns rotZ.
-                If Math.Abs(delta.X - position.X) > Math.Abs(delta.Y - position.Y) Then
-                    If delta.X > position.X Then
+                If Math.Abs(currentPosition.X - position.X) > Math.Abs(currentPosition.Y - position.Y) Then
+                    If currentPosition.X > position.X Then
                         rotX.Angle += 1.5
                     Else
                         rotX.Angle -= 1.5
                     End If
                 Else
-                    If Math.Abs(delta.X - position.X) = Math.Abs(delta.Y - position.Y) Then
-                        If delta.X > position.X Then
+                    If Math.Abs(currentPosition.X - position.X) = Math.Abs(currentPosition.Y - position.Y) Then
+                        If currentPosition.X > position.X Then
                             rotZ.Angle += 1.5
                         Else
                             rotZ.Angle -= 1.5
                         End If
                     End If
-                    If delta.Y > position.Y Then
+                    If currentPosition.Y > position.Y Then
                         rotY.Angle += 1.5
                     Else
                         rotY.Angle -= 1.5
                     End If
                 End If
-                position = delta
+                position = currentPosition
             End If
-            Model.LivePreview = AllowUndoRedo
+            Model.LivePreview = savedPreview
         End Sub
         ''' <summary>
         ''' This returns False when it had to clamp. Only ScaleY is tested, so all three scales must
