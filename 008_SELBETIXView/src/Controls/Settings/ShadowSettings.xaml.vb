@@ -43,7 +43,7 @@ Partial Public Class ShadowSettings
     ''' Resets strength to 0.2. The slider binding carries the new value to the slider
     ''' from the model.
     ''' </summary>
-    Private Sub XScale_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+    Private Sub Strength_Click(sender As Object, e As System.Windows.RoutedEventArgs)
 
 
         If Not Model.LivePreview Then
@@ -58,7 +58,7 @@ Partial Public Class ShadowSettings
     ''' <summary>
     ''' Resets fuzziness to 20, using the same LivePreview handling as the strength reset.
     ''' </summary>
-    Private Sub YScale_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+    Private Sub Fuzziness_Click(sender As Object, e As System.Windows.RoutedEventArgs)
 
         If Not Model.LivePreview Then
             Model.LivePreview = True
@@ -104,7 +104,7 @@ Partial Public Class ShadowSettings
     ''' With LivePreview off, the binding writes nothing while dragging. The value
     ''' reaches the model here on mouse-up, and only while LivePreview is off.
     ''' </summary>
-    Private Sub XAxisSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
+    Private Sub StrengthSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
         If Not Model.LivePreview Then
             Model.LivePreview = True
             Model.ShadowOpasity = Me.StrengthSlider.Value
@@ -112,7 +112,7 @@ Partial Public Class ShadowSettings
         End If
     End Sub
 
-    Private Sub YAxisSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
+    Private Sub FuzzinessSlider_MouseLeftButtonUp(sender As Object, e As EventArgs)
         If Not Model.LivePreview Then
             Model.LivePreview = True
             Model.ShadowFuzziness = Me.FuzzinessSlider.Value
