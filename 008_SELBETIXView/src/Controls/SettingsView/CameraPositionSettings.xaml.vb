@@ -47,7 +47,7 @@ Partial Public Class CameraPositionSettings
         ContentPanel.Visibility = Show
     End Sub
 
-    Private Sub Button_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
+    Private Sub XCameraButton_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim viewModel = TryCast(Me.DataContext, Model3dViewModel)
         ' Live preview is switched on only for the reset and then switched off again, so the
         ' user's setting is kept.
