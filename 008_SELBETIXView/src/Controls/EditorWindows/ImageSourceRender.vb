@@ -17,7 +17,7 @@ Public Class ImageSourceRender
 
     End Sub
 
-    ReadOnly Property ImageFullPath As System.Windows.Media.ImageSource
+    ReadOnly Property LoadedImage As System.Windows.Media.ImageSource
         Get
             ' A Nothing path, left by the parameterless constructor until ImageSoure is set, makes
             ' the Uri constructor throw.

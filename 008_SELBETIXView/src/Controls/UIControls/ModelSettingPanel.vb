@@ -301,16 +301,16 @@ Public Partial Class ModelSettingPanel
         ModelInfoList = mInfoList
         WindowsContainer = window
         InitializePanel()
-        Dim tools = False
+        Dim hasTorusSide = False
         ' For SpecialReport, every side named "Torus" takes the model's ring colour.
         If CurrentModel.ModelName = "Model3D_SpecialReport" Then
             For Each tempSide In ModelInfoList
                 If tempSide.SideName = "Torus" Then
-                    tools = True
+                    hasTorusSide = True
                     tempSide.TorusColor = CurrentModel.TorusColor
                 End If
             Next
-            If (Not tools) Then
+            If (Not hasTorusSide) Then
                 ' If no such side exists, one is added. It is added after the pickers were
                 ' generated, so it gets no picker; its colour comes from clpkrBackground.
                 ModelInfoList.Add(New ModelSide(CurrentModel.TorusColor))
