@@ -120,7 +120,7 @@ Public Class PaperReportModel
 
             ' Worked example: a ReflectionStrength of 0.5 gives (0.89 - 0.5) * 28 = 10.92, which
             ' CInt rounds to 11, so 12 models are copied.
-            Dim quant = CInt((0.89 - (1.0 - TryCast(Me.DataContext, Model3dViewModel).ReflectionStrength)) * CInt(28))
+            Dim quant = CInt((0.89 - (1.0 - TryCast(Me.DataContext, Model3dViewModel).ReflectionStrength)) * 28)
             Dim i As Integer = 0
             ' Cleared first so that repeated calls from Loaded and IsVisibleChanged do not pile up
             ' copies.
