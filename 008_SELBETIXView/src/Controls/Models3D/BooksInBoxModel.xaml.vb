@@ -21,14 +21,12 @@ Public Class BooksInBoxModel
         Get
             ' Every read builds four new BookView objects, each 0.14 further along than the one
             ' before.
-            Dim list = New List(Of BookView) From {
+            Return New List(Of BookView) From {
             New BookView(0, Me.Model.Book1Front, Me.Model.Book1Spine),
             New BookView(0.14, Me.Model.Book2Front, Me.Model.Book2Spine),
             New BookView(0.28, Me.Model.Book3Front, Me.Model.Book3Spine),
             New BookView(0.42, Me.Model.Book4Front, Me.Model.Book4Spine)
         }
-
-            Return list
         End Get
     End Property
 
