@@ -168,7 +168,7 @@ Partial Public Class MemberCardModel
 
         ' This copies the card's current children, so later edits to MemberModel show in the
         ' reflection only after this runs again.
-        MemberRef.Children = CType(MemberModel.Children.CloneCurrentValue(), Model3DCollection)
+        MemberRef.Children = MemberModel.Children.CloneCurrentValue()
 
         Dim model As Model3dViewModel = TryCast(Me.DataContext, Model3dViewModel)
 
