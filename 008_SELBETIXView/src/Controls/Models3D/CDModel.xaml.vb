@@ -185,8 +185,8 @@ Partial Public Class CDModel
             ' after AddReflection runs again.
             Me.CDRef.Children = Me.CDModel.Children.CloneCurrentValue()
             ' DataContext must be a Model3dViewModel here, or the next line fails on Nothing.
-            Dim moduleModel3D As Model3dViewModel = TryCast(Me.DataContext, Model3dViewModel)
-            reflection.AddOpacityMask(Me.CDRef, moduleModel3D.ReflectionStrength, moduleModel3D.BackgroundColor)
+            Dim viewModel As Model3dViewModel = TryCast(Me.DataContext, Model3dViewModel)
+            reflection.AddOpacityMask(Me.CDRef, viewModel.ReflectionStrength, viewModel.BackgroundColor)
         End If
     End Sub
 
