@@ -103,7 +103,7 @@ Namespace Controls.EditorWindows
                     ' applies negated.
                     If i.ModelPosition <> CType(graph, GraphicsRectangleBase).Position AndAlso i.ModelSize = New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height) Then
                         Dim old As Point = CType(graph, GraphicsRectangleBase).Position
-                        _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - CDbl(old.X), i.ModelPosition.Y - CDbl(old.Y))))
+                        _comandManager.AddAction(New CombineMoveAction(New List(Of CombineModelInstance)(New CombineModelInstance() {i}), New Point(i.ModelPosition.X - old.X, i.ModelPosition.Y - old.Y)))
                         i.ModelPosition = old
 
                     End If
@@ -113,7 +113,7 @@ Namespace Controls.EditorWindows
                     If i.ModelSize <> New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height) Then
 
                         Dim old As Point = New Point(CType(graph, GraphicsRectangleBase).Rectangle.Width, CType(graph, GraphicsRectangleBase).Rectangle.Height)
-                        Dim delta As Point = New Point((i.ModelSize.X - CDbl(old.X)), (i.ModelSize.Y - CDbl(old.Y)))
+                        Dim delta As Point = New Point((i.ModelSize.X - old.X), (i.ModelSize.Y - old.Y))
                         ' Delta starts as old size minus new size. For handles 1 and 7 and above,
                         ' and for handles 3 and below on Y, a larger size means a smaller handle
                         ' coordinate, so the sign is flipped. Widening 100 to 130 with handle 4
@@ -156,12 +156,12 @@ Namespace Controls.EditorWindows
                 Dim modelWidth As Integer = CInt(model.Width)
                 Dim modelHeight As Integer = CInt(model.Height)
                 ' The graphic starts at the canvas origin with the bitmap's own width and height.
-                Dim stripe As New GraphicsImage(0, 0, modelWidth, modelHeight, 1, System.Windows.Media.Colors.Transparent, model, 0)
-                Me.defaultLayer.DrawCanvas.Add(stripe)
+                Dim graphic As New GraphicsImage(0, 0, modelWidth, modelHeight, 1, System.Windows.Media.Colors.Transparent, model, 0)
+                Me.defaultLayer.DrawCanvas.Add(graphic)
                 ' The canvas selection and the list's IsSelected flags are reset together so both
                 ' point at the new model only.
                 Me.defaultLayer.DrawCanvas.UnselectAll()
-                stripe.IsSelected = True
+                graphic.IsSelected = True
                 ' Kept so a later delete that empties the list can switch EnableCombine off again.
                 dataContex = data
                 ' The index is the list count before the insert.
@@ -324,10 +324,10 @@ Namespace Controls.EditorWindows
                     result = 7
                     Exit Select
                 Case Key.Z And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                    result = 10
+                    result = WorkMode.Undo
                     Exit Select
                 Case Key.Y And e.KeyboardDevice.IsKeyDown(Key.LeftCtrl)
-                    result = 11
+                    result = WorkMode.Redo
                     Exit Select
                 Case Key.Escape
                     Escape_KeyDown()
@@ -424,23 +424,23 @@ Namespace Controls.EditorWindows
                     Me.DrawCanvas.DeleteAll()
                     Exit Select
 
-                Case 8
+                Case WorkMode.ToFront
                     ' The action records the selection captured above, with its canvas positions,
                     ' before the move.
                     _comandManager.AddAction(New CombineMoveFrontAction(List))
                     MoveFront()
                     Exit Select
-                Case 9
+                Case WorkMode.ToBack
                     _comandManager.AddAction(New CombineMoveBackAction(List))
                     MoveBack()
                     Exit Select
-                Case 10
+                Case WorkMode.Undo
                     If _comandManager.CanExecuteUndo Then
                         ExectueUndo(_comandManager.ExecuteUndo())
 
                     End If
 
-                Case 11
+                Case WorkMode.Redo
                     If _comandManager.CanExecuteRedo Then
                         ExectueRedo(_comandManager.ExecuteRedo())
                     End If

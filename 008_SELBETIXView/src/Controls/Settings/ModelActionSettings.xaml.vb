@@ -21,8 +21,7 @@ Partial Public Class ModelActionSettings
     ''' </summary>
     Public ReadOnly Property Model() As Model3dViewModel
         Get
-            Dim myModelViewModel As Model3dViewModel = TryCast(DataContext, Model3dViewModel)
-            Return myModelViewModel
+            Return TryCast(DataContext, Model3dViewModel)
         End Get
     End Property
 
@@ -56,7 +55,7 @@ Partial Public Class ModelActionSettings
     Private Sub ListSlider_MouseUp(sender As Object, e As EventArgs)
         If Not Model.LivePreview Then
             Model.LivePreview = True
-            CType(CType(sender, System.Windows.Controls.Slider).DataContext, ModelAction).ActionValue = CType(CType(sender, System.Windows.Controls.Slider), System.Windows.Controls.Slider).Value
+            CType(CType(sender, System.Windows.Controls.Slider).DataContext, ModelAction).ActionValue = CType(sender, System.Windows.Controls.Slider).Value
             Model.LivePreview = False
         End If
     End Sub
