@@ -5,7 +5,7 @@ Partial Public Class SelectImageQuality
     Public Quality As Integer
     Public Sub New()
         Me.InitializeComponent()
-        Me.Quality = CInt(dudOutlineWidth.Value)
+        Me.Quality = CInt(dudQuality.Value)
         Me.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterScreen
         Me.WindowStyle = System.Windows.WindowStyle.ToolWindow
         Me.Title = "Select image quality"
@@ -13,7 +13,7 @@ Partial Public Class SelectImageQuality
 
     End Sub
     Private Sub ButtonOK_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Me.Quality = CInt(dudOutlineWidth.Value)
+        Me.Quality = CInt(dudQuality.Value)
         Me.Close()
     End Sub
 
