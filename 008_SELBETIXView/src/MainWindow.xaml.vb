@@ -1498,13 +1498,13 @@ Public Class MainWindow
 
         dg.SetPropertiesFromFontState(dga)
         If dg.ShowDialog.Value Then
-            Dim mm = dg.GetFontState
-            GlobalDrawingState.Font = mm.FontFamily
-            GlobalDrawingState.FontSize = mm.FontSize
-            GlobalDrawingState.FontStretch = mm.FontStretch
-            GlobalDrawingState.FontStyle = mm.FontStyle
-            GlobalDrawingState.FontWeight = mm.FontWeight
-            GlobalDrawingState.FontDecorations.TextDecorationCollection = mm.FontDecorations
+            Dim selectedFont = dg.GetFontState
+            GlobalDrawingState.Font = selectedFont.FontFamily
+            GlobalDrawingState.FontSize = selectedFont.FontSize
+            GlobalDrawingState.FontStretch = selectedFont.FontStretch
+            GlobalDrawingState.FontStyle = selectedFont.FontStyle
+            GlobalDrawingState.FontWeight = selectedFont.FontWeight
+            GlobalDrawingState.FontDecorations.TextDecorationCollection = selectedFont.FontDecorations
         End If
 
     End Sub

@@ -215,12 +215,12 @@ Public Class PreviewWindow
             ' x 300 area it is 2406 x 1806 pixels, which still prints at about 401 x 301
             ' device-independent units, so the printed size matches the screen while the detail is
             ' six times finer.
-            Dim dpi As Double = 6
+            Dim scale As Double = 6
             ' The + 1 keeps a fractional ActualWidth or ActualHeight from being cut off when the
             ' result is truncated to whole pixels.
-            Dim bitmap = New RenderTargetBitmap(CInt(Math.Truncate(dpi * (MainArea.ActualWidth + 1))), _
-                                                CInt(Math.Truncate(dpi * (MainArea.ActualHeight + 1))), _
-                                                dpi * 96, dpi * 96, _
+            Dim bitmap = New RenderTargetBitmap(CInt(Math.Truncate(scale * (MainArea.ActualWidth + 1))), _
+                                                CInt(Math.Truncate(scale * (MainArea.ActualHeight + 1))), _
+                                                scale * 96, scale * 96, _
                                                 PixelFormats.[Default])
 
             bitmap.Render(MainArea)

@@ -147,12 +147,12 @@ Public Class WindowActionFactoryCommand
                 ' this command.
                 Case "CloseEditorWindowAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        Dim undef = CType(obj, UIElement)
+                        Dim ancestor = CType(obj, UIElement)
                         ' The combine window must sit inside a MainWindow's visual tree, because
                         ' this loop has no other exit. If the walk reaches the top without finding
                         ' one, GetParent is handed Nothing and throws.
-                        Do Until TypeOf undef Is MainWindow
-                            undef = VisualTreeHelper.GetParent(undef)
+                        Do Until TypeOf ancestor Is MainWindow
+                            ancestor = VisualTreeHelper.GetParent(ancestor)
                         Loop
                         ' Yes saves first, and the view closes only if SaveImage returns True. No
                         ' closes without saving. Cancel leaves everything as it is.
@@ -168,16 +168,16 @@ Public Class WindowActionFactoryCommand
                                 ' obj.Parent is resolved late-bound and must be a Panel, otherwise
                                 ' the cast fails before any state is changed.
                                 CType(obj.Parent, Panel).Children.Remove(obj)
-                                CType(undef, MainWindow).CombineWnd = Nothing
+                                CType(ancestor, MainWindow).CombineWnd = Nothing
                                 ' Only this path clears the shared model list; the unchanged path
                                 ' below leaves it as it is.
                                 CombineModelSettings.ModelsList.Clear()
-                                CType(undef, MainWindow).AddEmptyPanel()
+                                CType(ancestor, MainWindow).AddEmptyPanel()
                             End If
                         Else
                             CType(obj.Parent, Panel).Children.Remove(obj)
-                            CType(undef, MainWindow).CombineWnd = Nothing
-                            CType(undef, MainWindow).AddEmptyPanel()
+                            CType(ancestor, MainWindow).CombineWnd = Nothing
+                            CType(ancestor, MainWindow).AddEmptyPanel()
                         End If
                     End If
                 Case "AddBrushPanelIntoAdditionalPanelActionName"
