@@ -511,8 +511,7 @@ Public Class FileManager
         ' JpegBitmapEncoder accepts values from 1 to 100.
         Dim selectquality As New SelectImageQuality
         selectquality.ShowDialog()
-        Dim quality As Integer = selectquality.Quality
-        m_Encoder.QualityLevel = quality
+        m_Encoder.QualityLevel = selectquality.Quality
         TryCast(visual, MainWindow).GetActiveEditorWindow.AddWaterMark()
         SaveUsingEncoder(CType(TryCast(visual, MainWindow).GetActiveEditorWindow.View, FrameworkElement), fileName, m_Encoder, Colors.White, New System.Windows.Point(0.75, 1))
         TryCast(visual, MainWindow).GetActiveEditorWindow.DeleteWaterMark()

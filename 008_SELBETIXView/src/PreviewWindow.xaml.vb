@@ -94,8 +94,7 @@ Public Class PreviewWindow
                 imageBrush3D = New DiffuseMaterial
                 ' The DataContext is set only when at least one side has an image.
                 DataContext = previewViewModel
-                Dim fr = New ImageBrush With {.ImageSource = singleSide.Preview3DImageSource}
-                imageBrush3D.Brush = fr
+                imageBrush3D.Brush = New ImageBrush With {.ImageSource = singleSide.Preview3DImageSource}
             End If
             ' Torus sides are expected only with report models. Any model that is not a
             ' ReportViewModel goes to the PaperReportViewModel branch.
@@ -203,8 +202,7 @@ Public Class PreviewWindow
         cb.CopyPixels(pixels, 4, 0)
         ' The four bytes are read as blue, green, red, alpha, which is the byte order of 32-bit
         ' BGRA pixels; a source in any other pixel format gives wrong channels.
-        Dim converted As System.Windows.Media.Color = System.Windows.Media.Color.FromArgb(pixels(3), pixels(2), pixels(1), pixels(0))
-        Return converted
+        Return System.Windows.Media.Color.FromArgb(pixels(3), pixels(2), pixels(1), pixels(0))
 
     End Function
 

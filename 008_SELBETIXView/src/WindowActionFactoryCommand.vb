@@ -750,11 +750,10 @@ Public Class WindowActionFactoryCommand
     ''' TryCast yields Nothing and the property access throws.
     ''' </summary>
     Public Sub chooseStarWindow_Close(sender As Object, e As EventArgs)
-        Dim started As Boolean = True
         ' DialogResult is a nullable Boolean. When the dialog is closed without a result it is
         ' Nothing, the comparison gives Nothing, and the If treats that as False. So only an
         ' explicit True result applies the choice.
-        If TryCast(sender, ChooseStarSetings).DialogResult = started Then
+        If TryCast(sender, ChooseStarSetings).DialogResult = True Then
             ' Sides is assigned before the star command is sent again, so anything that command
             ' reads from Sides already holds the chosen number.
             Sides = TryCast(sender, ChooseStarSetings).SelectedNumber
