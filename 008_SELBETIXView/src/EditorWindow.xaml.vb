@@ -657,7 +657,7 @@ Public Class EditorWindow
         Get
             Dim param As New ActionState(Of EditorWindowState)
             param.State.EditorWindowControl = Me
-            param.State.DrawingPanel = CType(Me, EditorWindowBase).DrawFieldPanel
+            param.State.DrawingPanel = Me.DrawFieldPanel
 
             Return param
         End Get
@@ -668,7 +668,7 @@ Public Class EditorWindow
 
             Dim param As New ActionState(Of EditorWindowState)
             param.State.EditorWindowControl = Me
-            param.State.DrawingPanel = CType(Me, EditorWindowBase).DrawFieldPanel
+            param.State.DrawingPanel = Me.DrawFieldPanel
             param.State.DrawingFieldBackGround = DrawCanvas.Background
 
             Return param

@@ -318,7 +318,7 @@ Public Class FileManager
         ' Changed flags are cleared only after the archive step.
         For Each _modelSide As ModelSide In TryCast(visual, MainWindow).CurrentModel.ModelSides
             If _modelSide.WindowLink IsNot Nothing Then
-                CType(_modelSide.WindowLink, EditorWindowBase).IsChanged = False
+                _modelSide.WindowLink.IsChanged = False
             End If
         Next
     End Sub
