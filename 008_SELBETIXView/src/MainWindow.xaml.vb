@@ -42,7 +42,7 @@ Public Class MainWindow
         Me.InitializeComponent()
 
         _fileManager = New FileManager()
-        VELDATIX.Shared.ColorSchemes.ColorScheme.Scheme = CType(5, VELDATIX.Shared.ColorSchemes.Scheme) ' set default skin
+        VELDATIX.Shared.ColorSchemes.ColorScheme.Scheme = VELDATIX.Shared.ColorSchemes.Scheme.Default ' set default skin
         ' The Combine tab exists only in the DeLuxe edition. The key and buy bar is hidden once
         ' the copy is registered.
         rtCombine.Visibility = If(CurrentUser.DeLuxeVersion, Visibility.Visible, Visibility.Collapsed)
@@ -635,7 +635,7 @@ Public Class MainWindow
             parameter.State.DrawingFieldBackGround = parameter.State.EditorWindowControl.DrawCanvas.Background
 
             ' Zoom in and zoom out both use factor 2.0. Reset uses 1.0.
-            parameter.State.ZoomFactor = 2.0
+            parameter.State.ZoomFactor = ZoomFactorValue
             parameter.State.ZoomType = SELBETIX.Core.ActionGenerals.ZoomType.ZoomIn
             Return parameter
         End Get
@@ -650,7 +650,7 @@ Public Class MainWindow
             parameter.State.DrawingPanel = parameter.State.EditorWindowControl.DrawFieldPanel
             parameter.State.DrawingFieldBackGround = parameter.State.EditorWindowControl.DrawCanvas.Background
 
-            parameter.State.ZoomFactor = 2.0
+            parameter.State.ZoomFactor = ZoomFactorValue
             parameter.State.ZoomType = SELBETIX.Core.ActionGenerals.ZoomType.ZoomOut
             Return parameter
         End Get
