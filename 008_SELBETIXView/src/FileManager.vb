@@ -295,7 +295,7 @@ Public Class FileManager
         End If
 
         ' The line order is the one OpenModelByPath reads back: model index, project path
-        ' (read into modelBackground), hardcover, book count, background color.
+        ' (read into projectPath), hardcover, book count, background color.
         Dim txtPath As String = di.FullName & "\model.txt"
         Dim sw As New StreamWriter(txtPath)
         sw.WriteLine(TryCast(visual, MainWindow).rcbModel.SelectedIndex.ToString)
@@ -904,7 +904,7 @@ Public Class FileManager
             Dim modelItemI = ""
             Dim modelHardcover As Boolean
             Dim modelBookCount As Integer
-            Dim modelBackground As String = String.Empty
+            Dim projectPath As String = String.Empty
             Dim modelBackgrounColor As Color
 
             For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
@@ -914,7 +914,7 @@ Public Class FileManager
                 If fileItem.Substring(fileItem.LastIndexOf(".")) = ".txt" Then
                     Dim sr As New StreamReader(fileItem)
                     modelItemI = sr.ReadLine
-                    modelBackground = sr.ReadLine
+                    projectPath = sr.ReadLine
                     ' A failed parse leaves the remaining fields at their defaults: False, 0
                     ' and a color with all channels zero.
                     Try
