@@ -32,9 +32,7 @@ Public Class SettingsManager
         ' Cached after the first call. Settings paths are built by direct concatenation, so they
         ' rely on BaseDirectory ending with a separator.
         If String.IsNullOrEmpty(rootDir) Then
-            Dim domain As System.AppDomain
-            domain = System.AppDomain.CurrentDomain
-            rootDir = domain.BaseDirectory
+            rootDir = System.AppDomain.CurrentDomain.BaseDirectory
         End If
         Return rootDir
     End Function
