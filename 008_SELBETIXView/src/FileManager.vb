@@ -295,7 +295,7 @@ Public Class FileManager
         End If
 
         ' The line order is the one OpenModelByPath reads back: model index, project path
-        ' (read into modelBackground), hardcover, book count, background color.
+        ' (read into projectPath), hardcover, book count, background color.
         Dim txtPath As String = di.FullName & "\model.txt"
         Dim sw As New StreamWriter(txtPath)
         sw.WriteLine(TryCast(visual, MainWindow).rcbModel.SelectedIndex.ToString)
@@ -318,7 +318,7 @@ Public Class FileManager
         ' Changed flags are cleared only after the archive step.
         For Each _modelSide As ModelSide In TryCast(visual, MainWindow).CurrentModel.ModelSides
             If _modelSide.WindowLink IsNot Nothing Then
-                CType(_modelSide.WindowLink, EditorWindowBase).IsChanged = False
+                _modelSide.WindowLink.IsChanged = False
             End If
         Next
     End Sub
@@ -511,8 +511,7 @@ Public Class FileManager
         ' JpegBitmapEncoder accepts values from 1 to 100.
         Dim selectquality As New SelectImageQuality
         selectquality.ShowDialog()
-        Dim quality As Integer = selectquality.Quality
-        m_Encoder.QualityLevel = quality
+        m_Encoder.QualityLevel = selectquality.Quality
         TryCast(visual, MainWindow).GetActiveEditorWindow.AddWaterMark()
         SaveUsingEncoder(CType(TryCast(visual, MainWindow).GetActiveEditorWindow.View, FrameworkElement), fileName, m_Encoder, Colors.White, New System.Windows.Point(0.75, 1))
         TryCast(visual, MainWindow).GetActiveEditorWindow.DeleteWaterMark()
@@ -905,7 +904,7 @@ Public Class FileManager
             Dim modelItemI = ""
             Dim modelHardcover As Boolean
             Dim modelBookCount As Integer
-            Dim modelBackground As String = String.Empty
+            Dim projectPath As String = String.Empty
             Dim modelBackgrounColor As Color
 
             For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
@@ -915,7 +914,7 @@ Public Class FileManager
                 If fileItem.Substring(fileItem.LastIndexOf(".")) = ".txt" Then
                     Dim sr As New StreamReader(fileItem)
                     modelItemI = sr.ReadLine
-                    modelBackground = sr.ReadLine
+                    projectPath = sr.ReadLine
                     ' A failed parse leaves the remaining fields at their defaults: False, 0
                     ' and a color with all channels zero.
                     Try

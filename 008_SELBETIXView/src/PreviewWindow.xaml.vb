@@ -94,8 +94,7 @@ Public Class PreviewWindow
                 imageBrush3D = New DiffuseMaterial
                 ' The DataContext is set only when at least one side has an image.
                 DataContext = previewViewModel
-                Dim fr = New ImageBrush With {.ImageSource = singleSide.Preview3DImageSource}
-                imageBrush3D.Brush = fr
+                imageBrush3D.Brush = New ImageBrush With {.ImageSource = singleSide.Preview3DImageSource}
             End If
             ' Torus sides are expected only with report models. Any model that is not a
             ' ReportViewModel goes to the PaperReportViewModel branch.
@@ -203,8 +202,7 @@ Public Class PreviewWindow
         cb.CopyPixels(pixels, 4, 0)
         ' The four bytes are read as blue, green, red, alpha, which is the byte order of 32-bit
         ' BGRA pixels; a source in any other pixel format gives wrong channels.
-        Dim converted As System.Windows.Media.Color = System.Windows.Media.Color.FromArgb(pixels(3), pixels(2), pixels(1), pixels(0))
-        Return converted
+        Return System.Windows.Media.Color.FromArgb(pixels(3), pixels(2), pixels(1), pixels(0))
 
     End Function
 
@@ -215,12 +213,12 @@ Public Class PreviewWindow
             ' x 300 area it is 2406 x 1806 pixels, which still prints at about 401 x 301
             ' device-independent units, so the printed size matches the screen while the detail is
             ' six times finer.
-            Dim dpi As Double = 6
+            Dim scale As Double = 6
             ' The + 1 keeps a fractional ActualWidth or ActualHeight from being cut off when the
             ' result is truncated to whole pixels.
-            Dim bitmap = New RenderTargetBitmap(CInt(Math.Truncate(dpi * (MainArea.ActualWidth + 1))), _
-                                                CInt(Math.Truncate(dpi * (MainArea.ActualHeight + 1))), _
-                                                dpi * 96, dpi * 96, _
+            Dim bitmap = New RenderTargetBitmap(CInt(Math.Truncate(scale * (MainArea.ActualWidth + 1))), _
+                                                CInt(Math.Truncate(scale * (MainArea.ActualHeight + 1))), _
+                                                scale * 96, scale * 96, _
                                                 PixelFormats.[Default])
 
             bitmap.Render(MainArea)

@@ -147,12 +147,12 @@ Public Class WindowActionFactoryCommand
                 ' this command.
                 Case "CloseEditorWindowAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        Dim undef = CType(obj, UIElement)
+                        Dim ancestor = CType(obj, UIElement)
                         ' The combine window must sit inside a MainWindow's visual tree, because
                         ' this loop has no other exit. If the walk reaches the top without finding
                         ' one, GetParent is handed Nothing and throws.
-                        Do Until TypeOf undef Is MainWindow
-                            undef = VisualTreeHelper.GetParent(undef)
+                        Do Until TypeOf ancestor Is MainWindow
+                            ancestor = VisualTreeHelper.GetParent(ancestor)
                         Loop
                         ' Yes saves first, and the view closes only if SaveImage returns True. No
                         ' closes without saving. Cancel leaves everything as it is.
@@ -168,16 +168,16 @@ Public Class WindowActionFactoryCommand
                                 ' obj.Parent is resolved late-bound and must be a Panel, otherwise
                                 ' the cast fails before any state is changed.
                                 CType(obj.Parent, Panel).Children.Remove(obj)
-                                CType(undef, MainWindow).CombineWnd = Nothing
+                                CType(ancestor, MainWindow).CombineWnd = Nothing
                                 ' Only this path clears the shared model list; the unchanged path
                                 ' below leaves it as it is.
                                 CombineModelSettings.ModelsList.Clear()
-                                CType(undef, MainWindow).AddEmptyPanel()
+                                CType(ancestor, MainWindow).AddEmptyPanel()
                             End If
                         Else
                             CType(obj.Parent, Panel).Children.Remove(obj)
-                            CType(undef, MainWindow).CombineWnd = Nothing
-                            CType(undef, MainWindow).AddEmptyPanel()
+                            CType(ancestor, MainWindow).CombineWnd = Nothing
+                            CType(ancestor, MainWindow).AddEmptyPanel()
                         End If
                     End If
                 Case "AddBrushPanelIntoAdditionalPanelActionName"
@@ -750,11 +750,10 @@ Public Class WindowActionFactoryCommand
     ''' TryCast yields Nothing and the property access throws.
     ''' </summary>
     Public Sub chooseStarWindow_Close(sender As Object, e As EventArgs)
-        Dim started As Boolean = True
         ' DialogResult is a nullable Boolean. When the dialog is closed without a result it is
         ' Nothing, the comparison gives Nothing, and the If treats that as False. So only an
         ' explicit True result applies the choice.
-        If TryCast(sender, ChooseStarSetings).DialogResult = started Then
+        If TryCast(sender, ChooseStarSetings).DialogResult = True Then
             ' Sides is assigned before the star command is sent again, so anything that command
             ' reads from Sides already holds the chosen number.
             Sides = TryCast(sender, ChooseStarSetings).SelectedNumber
