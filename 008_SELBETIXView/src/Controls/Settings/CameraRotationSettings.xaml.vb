@@ -74,7 +74,7 @@ Namespace Controls.Settings
         ''' Tests the current text with the typed characters appended at the end. Input that fails
         ''' is dropped by marking it handled.
         ''' </summary>
-        Private Sub TextBox1_PreviewTextInput(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
+        Private Sub ValueText_PreviewTextInput(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
             Dim regex = New Regex("^?[-\d](\d|-)?(\d|,)*\.?\d*$")
             If Not regex.IsMatch((TryCast(sender, TextBox).Text & e.Text)) Then
                 e.Handled = True
@@ -87,7 +87,7 @@ Namespace Controls.Settings
         ''' "0". Text Integer.Parse rejects, such as "15.5", "-" or empty, throws and is left as
         ''' typed.
         ''' </summary>
-        Private Sub txtTemplateName_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
+        Private Sub YCameraText_TextChanged(ByVal sender As Object, ByVal e As TextChangedEventArgs)
             Try
                 Dim number As Integer = Integer.Parse((TryCast(sender, TextBox).Text))
                 If number > 0 Then
@@ -101,7 +101,7 @@ Namespace Controls.Settings
         ''' Focus moves first so this box loses focus and its Text binding writes to the slider
         ''' before the slider values are read. Enter on Z, or any other box, goes to X.
         ''' </summary>
-        Private Sub txtTemplateName_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
+        Private Sub ValueText_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
             If e.Key = Key.Enter Then
                 If (TryCast(sender, TextBox)).Name = "XCameraText" Then
                     YCameraText.Focusable = True

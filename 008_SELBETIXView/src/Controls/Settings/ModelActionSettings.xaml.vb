@@ -40,7 +40,7 @@ Partial Public Class ModelActionSettings
     ''' The text checked is the current text with the typed characters added at the end, as if the
     ''' caret were last. A mismatch swallows the input: "-1,5.2" passes, "1.2.3" does not.
     ''' </summary>
-    Private Sub TextBox1_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         Dim re As New Regex("^(\d|-)?(\d|,)*\.?\d*$")
         If Not re.IsMatch(CType(sender, System.Windows.Controls.TextBox).Text + e.Text) Then
             e.Handled = True
@@ -60,7 +60,7 @@ Partial Public Class ModelActionSettings
         End If
     End Sub
 
-    Private Sub txtTemplateName_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             Dim value As Double
             ' Text that fails to parse is ignored and ActionValue keeps its value.

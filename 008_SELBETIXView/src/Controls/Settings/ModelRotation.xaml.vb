@@ -68,7 +68,7 @@ Partial Public Class ModelRotation
     ''' The text checked is the current text with the typed characters added at the end. A mismatch
     ''' swallows the input.
     ''' </summary>
-    Private Sub TextBox1_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         Dim re As New Regex("^?[-\d](\d|-)?(\d|,)*\.?\d*$")
         If Not re.IsMatch(CType(sender, System.Windows.Controls.TextBox).Text + e.Text) Then
             e.Handled = True
@@ -117,7 +117,7 @@ Partial Public Class ModelRotation
     ''' LostFocus binding before the values are read. Sliders clamp to -180..180, so typing 200 sets
     ''' 180.
     ''' </summary>
-    Private Sub txtTemplateName_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             If CType(sender, System.Windows.Controls.TextBox).Name = "XText" Then
                 Me.YText.Focusable = True

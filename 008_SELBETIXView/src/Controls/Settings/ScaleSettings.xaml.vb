@@ -89,7 +89,7 @@ Partial Public Class ScaleSettings
         End If
     End Sub
 
-    Private Sub TextBox1_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         ' The new input is checked as if it were appended to the end of the current text. For
         ' example, "-1,5.25" passes and "1.2.3" is refused.
         Dim regex As New System.Text.RegularExpressions.Regex("^(\d|-)?(\d|,)*\.?\d*$")
@@ -103,7 +103,7 @@ Partial Public Class ScaleSettings
     ''' binding updates on lost focus. That pushes the typed text into the slider before the slider
     ''' values are read.
     ''' </summary>
-    Private Sub txtTemplateName_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = Key.Enter Then
             If TryCast(sender, TextBox).Name = "XText" Then
                 ' Focus() does nothing on an element that is not focusable.

@@ -69,7 +69,7 @@ Partial Public Class ShadowSettings
         End If
     End Sub
 
-    Private Sub TextBox1_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         ' Same rule as the scale panel: new input is checked as if appended to the end of the
         ' current text.
         Dim regex As New System.Text.RegularExpressions.Regex("^(\d|-)?(\d|,)*\.?\d*$")
@@ -82,7 +82,7 @@ Partial Public Class ShadowSettings
     ''' Enter switches focus between the two boxes. Moving focus first pushes the typed text into
     ''' its slider before both values are committed.
     ''' </summary>
-    Private Sub txtTemplateName_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = Key.Enter Then
             If TryCast(sender, TextBox).Name = "StrengthText" Then
                 FuzzinessText.Focusable = True

@@ -99,7 +99,7 @@ Partial Public Class CameraPositionSettings
     End Sub
 
 
-    Private Sub txtTemplateName_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs)
         ' Enter moves focus round X to Y to Z and back to X, then sends all three sliders to the
         ' model.
         If e.Key = Windows.Input.Key.Enter Then
@@ -156,7 +156,7 @@ Partial Public Class CameraPositionSettings
         End If
     End Sub
 
-    Private Sub TextBox1_PreviewTextInput(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         Dim regex = New Regex("^?[-\d](\d|-)?(\d|,)*\.?\d*$")
         ' Tests the text as it would read with the new input appended; rejected input is marked
         ' handled so it never reaches the box.

@@ -64,7 +64,7 @@ Namespace Controls.SettingsView
         ''' example, "12.5" passes, but a second "." or a letter is rejected. "-" is accepted only
         ''' as the first character.
         ''' </summary>
-        Private Sub TextBox1_PreviewTextInput(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
+        Private Sub ValueText_PreviewTextInput(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
             Dim regex = New Regex("^(\d|-)?(\d|,)*\.?\d*$")
             If Not regex.IsMatch((TryCast(sender, TextBox).Text & e.Text)) Then
                 e.Handled = True
@@ -75,7 +75,7 @@ Namespace Controls.SettingsView
         ''' Focus moves first so the Text binding updates the slider before the values are read. The
         ''' cycle is X to Y to Z to X.
         ''' </summary>
-        Private Sub txtTemplateName_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
+        Private Sub ValueText_KeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs)
             If e.Key = Key.Enter Then
                 If (TryCast(sender, TextBox)).Name = "XText" Then
                     YText.Focusable = True

@@ -34,7 +34,7 @@ Public Class ReflectionSettings
     End Sub
 
 
-    Private Sub txtTemplateName_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
+    Private Sub ValueText_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = System.Windows.Input.Key.Enter Then
             ' Moving focus to the reset button makes the text box lose focus. That pushes the
             ' typed text into the slider Value through the TextBox default LostFocus binding, so
@@ -105,7 +105,7 @@ Public Class ReflectionSettings
         End If
     End Sub
 
-    Private Sub TextBox1_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
+    Private Sub ValueText_PreviewTextInput(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         Dim _Regex As Regex = New Regex("^(\d|-)?(\d|,)*\.?\d*$")
         ' The new input is checked as if appended to the end of the current text, whatever the
         ' caret position or selection. One leading minus, digits with commas, and at most one dot
