@@ -111,7 +111,7 @@ Public Class WindowActionFactoryCommand
     ''' <summary>
     ''' Runs nothing, and throws nothing of its own, in these cases: the parameter is not a
     ''' CommandParameterObject; the name matches no Case; or the base object is not the type the
-    ''' branch expects. Most branches only fill changeWindowFocusActions, which runs after the
+    ''' branch expects. Most branches only fill actionsToRun, which runs after the
     ''' Select. Three branches do their work inline: closing the combine view, the star-sides dialog
     ''' and the preview snapshots.
     ''' </summary>
@@ -119,7 +119,7 @@ Public Class WindowActionFactoryCommand
 
         If CanExecute(parameter) AndAlso parameter IsNot Nothing AndAlso TypeOf parameter Is CommandParameterObject Then
             Dim actionItem As IAction = Nothing
-            Dim changeWindowFocusActions As IAction() = Nothing
+            Dim actionsToRun As IAction() = Nothing
 
             Dim commandName As String = CType(parameter, CommandParameterObject).CommandName
             Dim obj As Object = CType(parameter, CommandParameterObject).ParametersBaseObject
@@ -130,7 +130,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "MergeBackgroundActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New MergeBackgroundAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
 
@@ -138,12 +138,12 @@ Public Class WindowActionFactoryCommand
 
                 Case "AddTextPanelIntoAdditionalPanelAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddTextPanelIntoAdditionalPanelActionParameter)
                        }
 
                     End If
-                ' Leaves changeWindowFocusActions as Nothing, so nothing runs after the Select for
+                ' Leaves actionsToRun as Nothing, so nothing runs after the Select for
                 ' this command.
                 Case "CloseEditorWindowAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
@@ -182,14 +182,14 @@ Public Class WindowActionFactoryCommand
                     End If
                 Case "AddBrushPanelIntoAdditionalPanelActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddBrushPanelIntoAdditionalPanelActionParameter)
                                                    }
                     End If
 
                 Case "MinimizeEditorWindowAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New MinimizeEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
 
@@ -197,7 +197,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "MaximizeRestoreEditorWindowAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New MaximizeRestoreEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
 
@@ -205,7 +205,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "ChangeWindowFocusAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeWindowFocusAction(CType(obj, EditorWindow).EditorWindowWithContainerParameter())
                                                    }
 
@@ -213,42 +213,42 @@ Public Class WindowActionFactoryCommand
 
                 Case "StartDrawRectangleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StartDrawRectangleAction(CType(obj, ResizableEditorField).StartDrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "DrawRectangleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New DrawRectangleAction(CType(obj, ResizableEditorField).DrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawRectangleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StopDrawRectangleAction(CType(obj, ResizableEditorField).StopDrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StartDrawEllipseAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StartDrawEllipseAction(CType(obj, ResizableEditorField).StartDrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "DrawEllipseAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New DrawEllipseAction(CType(obj, ResizableEditorField).DrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawEllipseAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StopDrawEllipseAction(CType(obj, ResizableEditorField).StopDrawEllipseActionParameter())
                                                    }
                     End If
@@ -259,21 +259,21 @@ Public Class WindowActionFactoryCommand
                 ' parameter; the draw and stop steps use the ellipse parameters.
                 Case "StartDrawCircleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StartDrawEllipseAction(CType(obj, ResizableEditorField).StartDrawCircleActionParameter())
                                                    }
                     End If
 
                 Case "DrawCircleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New DrawEllipseAction(CType(obj, ResizableEditorField).DrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawCircleAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StopDrawEllipseAction(CType(obj, ResizableEditorField).StopDrawEllipseActionParameter())
                                                    }
                     End If
@@ -286,21 +286,21 @@ Public Class WindowActionFactoryCommand
                 ' square-specific parameter.
                 Case "StartDrawSquareAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StartDrawRectangleAction(CType(obj, ResizableEditorField).StartDrawSquareActionParameter())
                                                    }
                     End If
 
                 Case "DrawSquareAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New DrawRectangleAction(CType(obj, ResizableEditorField).DrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawSquareAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StopDrawRectangleAction(CType(obj, ResizableEditorField).StopDrawRectangleActionParameter())
                                                    }
                     End If
@@ -311,21 +311,21 @@ Public Class WindowActionFactoryCommand
 
                 Case "StartDrawLineActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StartDrawLineAction(CType(obj, ResizableEditorField).StartDrawLineActionParameter())
                                                    }
                     End If
 
                 Case "DrawLineActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New DrawLineAction(CType(obj, ResizableEditorField).DrawLineActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawLineActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New StopDrawLineAction(CType(obj, ResizableEditorField).StopDrawLineActionParameter())
                                                    }
                     End If
@@ -337,30 +337,30 @@ Public Class WindowActionFactoryCommand
                 ' command do nothing.
                 Case "RedoAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
                                         }
                     End If
 
                 Case "UndoAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
                                         }
                     End If
@@ -369,7 +369,7 @@ Public Class WindowActionFactoryCommand
                 ' are changed, then the shape panel is put into the additional panel.
                 Case "SelectEllipseShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectEllipseShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -377,7 +377,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectCircleShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectCircleShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -385,7 +385,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectRectangleShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRectangleShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -393,7 +393,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectSquareShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectSquareShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -401,7 +401,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectLineShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectLineShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -411,7 +411,7 @@ Public Class WindowActionFactoryCommand
                 ' ...ActionParameter like the others.
                 Case "SelectPolygonShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPolygonShapeActionName()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -419,7 +419,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectArrowShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectArrowToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -427,7 +427,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectCheckMarkArrowShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectCheckMarkToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -435,7 +435,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectRoundedSquareArrowShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRoundedSquareToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -462,7 +462,7 @@ Public Class WindowActionFactoryCommand
                 ' Gradient fill shows the create-gradient panel instead of the shape panel.
                 Case "SelectFillGradientActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectGradientFillToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddCreateGradientIntoAdditionalPanelActionParameter())
                                         }
@@ -471,7 +471,7 @@ Public Class WindowActionFactoryCommand
                 Case "SelectStarShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
 
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectStarToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -479,7 +479,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectNoSignShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectNoSignToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -487,7 +487,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectRegistrationTargetShapeActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRegistrationTargetToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -495,7 +495,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectThumbTaskActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectThumbTaskToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -505,46 +505,46 @@ Public Class WindowActionFactoryCommand
                 ' MainWindow.
                 Case "SelectPointTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectPointTipActionParameter())
                                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, EditorWindow).SelectPointTipActionParameter())
                                         }
                     End If
 
                 Case "SelectVerticalTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectVerticalTipActionParameter())
                                         }
                     End If
 
                 Case "SelectHorizontalTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectHorizontalTipActionParameter())
                                         }
                     End If
 
                 Case "SelectBevelToLeftTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectBevelToLeftTipActionParameter())
                                         }
                     End If
 
                 Case "SelectBevelToRightTip"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectBevelToRightTipActionParameter())
                                         }
                     End If
 
                 Case "ValueChangedOutlineWidthActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeOutlineWidthParametersAction(CType(obj, MainWindow).ValueChangedOutlineWidthActionParameter())
                                         }
                     End If
@@ -554,7 +554,7 @@ Public Class WindowActionFactoryCommand
                         ' The tool is changed before the panel's getter writes its widths, so that
                         ' change has dropped any selection first.
                         Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPenToolActionParameter()).ExecuteAction()
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddPenPanelIntoAdditionalPanelActionParameter())
                                         }
                     End If
@@ -564,7 +564,7 @@ Public Class WindowActionFactoryCommand
                         ' The tool is changed before the panel's getter writes its widths, so that
                         ' change has dropped any selection first.
                         Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectBrushToolActionParameter()).ExecuteAction()
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddBrushPanelIntoAdditionalPanelActionParameter())
                                         }
                     End If
@@ -573,14 +573,14 @@ Public Class WindowActionFactoryCommand
                 ' panel as it is.
                 Case "SelectEraserActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectEraserToolActionParameter())
                                         }
                     End If
 
                 Case "SelectFillActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectFillToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
                                         }
@@ -590,7 +590,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectImageActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectImageToolActionParameter())
                                         }
                     End If
@@ -598,7 +598,7 @@ Public Class WindowActionFactoryCommand
                 Case "SelectTextActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
                         CurrentInstance = (CType(parameter, CommandParameterObject).ParametersBaseObject)
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectTextToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddTextPanelIntoAdditionalPanelActionParameter())
                                         }
@@ -608,7 +608,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectNoneActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectNoneToolActionParameter())
                                         }
                     End If
@@ -648,14 +648,14 @@ Public Class WindowActionFactoryCommand
 
                             End If
                         Next model
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                            New PreviewModelSettingsViewAction(CType(obj, ModelSettingPanel).PreviewModelSettingActionParameter())
                                         }
                     End If
 
                 Case "FinishDravingCanvasAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                            New FinishDravingCanvasAction(CType(obj, EditorWindow).FinishDravingCanvasActionParameter())
                                         }
                     End If
@@ -666,45 +666,45 @@ Public Class WindowActionFactoryCommand
                 ' passes its own EditorWindowParameter.
                 Case "CopyAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New CopyAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New CopyAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New CopyAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
                     End If
 
                 Case "PasteAction"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New PasteAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                New PasteAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                New PasteAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
                     End If
 
                 Case "CutActionName"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                         New CutAction(CType(obj, MainWindow).EditorWindowParameter)
                         }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New CutAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
                     ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                        New CutAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
                     End If
@@ -713,21 +713,21 @@ Public Class WindowActionFactoryCommand
                 ' they pass. They act only for a MainWindow.
                 Case "ZoomIn"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                             New ZoomAction(CType(obj, MainWindow).ZoomInTransformEditorWindowParameter)
                        }
                     End If
 
                 Case "ZoomOut"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                         New ZoomAction(CType(obj, MainWindow).ZoomOutTransformEditorWindowParameter)
                        }
                     End If
 
                 Case "ZoomNone"
                     If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
-                        changeWindowFocusActions = New IAction() {
+                        actionsToRun = New IAction() {
                                         New ZoomAction(CType(obj, MainWindow).ZoomResetTransformEditorWindowParameter)
                        }
                     End If
@@ -736,8 +736,8 @@ Public Class WindowActionFactoryCommand
 
             ' Actions run one after another, in array order, on the calling thread. If an action
             ' throws, the actions after it do not run.
-            If changeWindowFocusActions IsNot Nothing Then
-                For Each actionItem In changeWindowFocusActions
+            If actionsToRun IsNot Nothing Then
+                For Each actionItem In actionsToRun
                     actionItem.ExecuteAction()
                     actionItem = Nothing
                 Next
