@@ -347,8 +347,8 @@ namespace VELDATIX.Ribbon
         if (ribbonBar != null)
         {
           // Each bar is measured collapsed, then expanded. The collapsed width goes into
-          // collapsedWidthPanel and the expanded width into expandedWidthPanel, and every bar is left with
-          // Minimize false.
+          // collapsedWidthPanel and the expanded width into expandedWidthPanel, and every bar is
+          // left with Minimize false.
           ribbonBar.Minimize = true;
           ribbonBar.Measure(new Size(double.PositiveInfinity, double.PositiveInfinity));
           collapsedWidthPanel.Add(i, ribbonBar.DesiredSize.Width);
