@@ -118,5 +118,6 @@ If newValue > Me.Minimum Then InTop = False
 
 InBottom = True
 If newValue < Me.Maximum Then InBottom = False
+MyBase.OnValueChanged(oldValue, newValue)
 End Sub
 End Class
