@@ -57,7 +57,7 @@ Public Class ActionState(Of T As {New, IActionState})
         Dim actionState As New ActionState(Of T)
         actionState.ExecuteStatus = Me.f_ExecuteStatus
         ' The state's Copy must return a T, or DirectCast throws.
-        actionState.State = DirectCast(Me.f_State.Copy(), T)
+        actionState.State = DirectCast(Me.State.Copy(), T)
         Return actionState
 
     End Function
