@@ -65,7 +65,7 @@ Public Class ContentFieldState
     ''' </summary>
     Public Overrides Function Copy(stateObj As IActionState) As IActionState
         If stateObj Is Nothing Then
-            stateObj = New ContentFieldState()
+            stateObj = New ContentFieldState() With {.ChildEditorWindowBeginDeltaPoint = New PointRef()}
         End If
 
         MyBase.Copy(stateObj)
@@ -73,6 +73,8 @@ Public Class ContentFieldState
         ' The point value is written into the target's own PointRef instead of sharing the
         ' source's, so the target must already hold a PointRef.
         DirectCast(stateObj, ContentFieldState).ChildEditorWindowBeginDeltaPoint.point = f_ChildEditorWindowBeginDeltaPoint.point
+        DirectCast(stateObj, ContentFieldState).ChildEditorWindowIndexID = f_ChildEditorWindowIndexID
+        DirectCast(stateObj, ContentFieldState).ChildEditorWindowName = f_windowName
 
         Return DirectCast(stateObj, ContentFieldState)
     End Function
