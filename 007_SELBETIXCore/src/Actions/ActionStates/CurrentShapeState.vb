@@ -125,6 +125,7 @@ Public Class CurrentShapeState
         DirectCast(stateObj, CurrentShapeState).PointEnd = f_pointEnd
         DirectCast(stateObj, CurrentShapeState).Stroke = f_stroke
         DirectCast(stateObj, CurrentShapeState).Fill = f_fill
+        DirectCast(stateObj, CurrentShapeState).StrokeThickness = f_StrokeThickness
 
         ' Of all the fields, only the canvas goes through CloneElement.
         DirectCast(stateObj, CurrentShapeState).CanvasField = f_Canvas.CloneElement()
