@@ -58,6 +58,7 @@ Namespace Actions.ActionStates
 			CType(stateObj, GlobalDrawingActionState).ForegroundColor = Me.ForegroundColor
 			CType(stateObj, GlobalDrawingActionState).BrushType = Me.BrushType
 
+			CType(stateObj, GlobalDrawingActionState).FontColor = Me.FontColor
 			CType(stateObj, GlobalDrawingActionState).FontStyle = Me.FontStyle
 			CType(stateObj, GlobalDrawingActionState).Font = Me.Font
 			CType(stateObj, GlobalDrawingActionState).FontSize = Me.FontSize
@@ -67,6 +68,7 @@ Namespace Actions.ActionStates
 			CType(stateObj, GlobalDrawingActionState).UserButton = GlobExtensions.CloneElement(Of VELDATIX.Ribbon.RibbonButton)(Me.UserButton)
 			CType(stateObj, GlobalDrawingActionState).Image = Me.Image
 			CType(stateObj, GlobalDrawingActionState).SelectedBrushEffect = Me.SelectedBrushEffect
+			CType(stateObj, GlobalDrawingActionState).SelectedBrushEffectType = Me.SelectedBrushEffectType
 			CType(stateObj, GlobalDrawingActionState).SelectedPensilShapeTip = Me.SelectedPensilShapeTip
 			CType(stateObj, GlobalDrawingActionState).CreatedGradientModel = Me.CreatedGradientModel
 			Return CType(stateObj, GlobalDrawingActionState)
