@@ -46,11 +46,11 @@ Public Class NewEditorWindowAction
             Dim leftOffSet As Double = .ChildEditorWindowBeginDeltaPoint.point.X + WindowDefaultWindowLeftDelta
             Dim topOffset As Double = .ChildEditorWindowBeginDeltaPoint.point.Y + WindowDefaultWindowTopDelta
 
-            ' The fit test uses the window's current size, before it is reset to 440 by 400 below.
+            ' The fit test uses the 440 by 400 size that the window is given below.
             ' From last origin (300,200) the new origin is (310,210). In a 700-wide container, a
             ' 440-wide window would reach 750, so it starts again at (0,0).
-            If leftOffSet + .EditorWindowControl.WindowWidth > .FieldContainer.ActualWidth Or _
-               topOffset + .EditorWindowControl.WindowHeight > .FieldContainer.ActualHeight Then
+            If leftOffSet + MinWindowDefaultWidth > .FieldContainer.ActualWidth Or _
+               topOffset + MinWindowDefaultHeight > .FieldContainer.ActualHeight Then
 
                 leftOffSet = 0
                 topOffset = 0
