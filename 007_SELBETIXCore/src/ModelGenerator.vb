@@ -25,10 +25,12 @@ Public MustInherit Class ModelGenerator : Implements IModelGenerator
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetModelState() As Model Implements IModelGenerator.GetModelState
-        ' Only ModelName and ModelSides are copied, so ModelTitle and ModelType keep the
-        ' empty-model defaults. ModelsFactory instead passes all four values to the constructor.
+        ' ModelName, ModelTitle, ModelType and ModelSides are copied from the generator.
+        ' ModelsFactory instead passes all four values to the constructor.
         Dim tempModel As New Model
         tempModel.ModelName = ModelName
+        tempModel.ModelTitle = ModelTitle
+        tempModel.ModelType = ModelType
         tempModel.ModelSides = GetModelSides()
 
         Return tempModel
