@@ -154,6 +154,9 @@ Public MustInherit Class Shape
     ''' Each click builds a new ResizingAdorner; the field keeps only the latest one.
     ''' </summary>
     Protected Sub shape_Selected(ByVal sender As Object, ByVal e As MouseEventArgs)
+        If adornerLayer IsNot Nothing AndAlso windowResizeAdorner IsNot Nothing Then
+            adornerLayer.Remove(windowResizeAdorner)
+        End If
         CreateEventAdorners(CType(sender, System.Windows.Shapes.Shape))
         AddEventAdorners(CType(sender, System.Windows.Shapes.Shape), windowResizeAdorner)
     End Sub
