@@ -50,7 +50,7 @@ Public Class UndoAction
     End Property
     Public Shared ReadOnly Property ActionName() As String
         Get
-            Return "RedoAction"
+            Return "UndoAction"
         End Get
     End Property
 
