@@ -127,7 +127,7 @@ Public Class BookViewModel
 
                 If Math.Abs(value) > 125 Then
                     YOffset = 0
-                    YOffset = CalcValue(125, 180, 0, 0.55, Math.Abs(value))
+                    XOffset = CalcValue(125, 180, 0, 0.55, Math.Abs(value))
                     If value < 0 Then XOffset *= -1
 
                 End If
