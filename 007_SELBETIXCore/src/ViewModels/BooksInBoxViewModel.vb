@@ -506,10 +506,10 @@ Public Class BooksInBoxViewModel
         End Get
         Set(ByVal value As Integer)
             f_BooksCount = value
-            f_firstAction = New ModelAction("Book1 Open/Close", 0.05, -0.1, 0.1)
-            f_secondAction = New ModelAction("Book2 Open/Close", 0.085, -0.1, 0.1)
-            f_thirdAction = New ModelAction("Book3 Open/Close", -0.02, -0.1, 0.1)
-            f_forthAction = New ModelAction("Book4 Open/Close", 0, -0.1, 0.1)
+            FirstAction = New ModelAction("Book1 Open/Close", 0.05, -0.1, 0.1)
+            SecondAction = New ModelAction("Book2 Open/Close", 0.085, -0.1, 0.1)
+            ThirdAction = New ModelAction("Book3 Open/Close", -0.02, -0.1, 0.1)
+            ForthAction = New ModelAction("Book4 Open/Close", 0, -0.1, 0.1)
 
             Dim actionArray = {f_firstAction, f_secondAction, f_thirdAction, f_forthAction}
             f_actionList.Clear()
@@ -522,6 +522,7 @@ Public Class BooksInBoxViewModel
             Next
 
             NotifyPropertyChanged("BooksCount")
+            NotifyPropertyChanged("BoxXScaling")
 
             
         End Set
