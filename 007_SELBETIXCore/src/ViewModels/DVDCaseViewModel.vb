@@ -157,13 +157,13 @@ Namespace ViewModels
                 If Me.LivePreview Then
                     Me.y_angle_model = value
                     ' The bands use the absolute angle, so turning left or right gives the same
-                    ' offsets. An angle of exactly 60 or exactly 90 falls in no band and keeps the
+                    ' offsets. An angle of exactly 90 falls in no band and keeps the
                     ' previous offsets.
-                    If Math.Abs(value) < 60 Then
+                    If Math.Abs(value) < 40 Then
                         Me.YOffset = Me.CalcValue(0, 40, 0, 0.02, Math.Abs(value))
                         Me.XOffset = 0
                     End If
-                    If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 60 Then
+                    If Math.Abs(value) < 90 AndAlso Math.Abs(value) >= 40 Then
                         Me.YOffset = Me.CalcValue(40, 90, 0.02, 0, Math.Abs(value))
                         Me.XOffset = Me.CalcValue(40, 90, 0, -0.01, Math.Abs(value))
                     End If
