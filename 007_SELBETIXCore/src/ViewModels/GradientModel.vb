@@ -189,9 +189,7 @@ Public Class GradientModel
         Set(value As Boolean)
             _angle = value
 
-            If value = True Then
-                Call UpdateResultBrush()
-            End If
+            Call UpdateResultBrush()
 
             NotifyPropertyChanged("Angle")
             RaiseEvent ChangeValue(Me, System.EventArgs.Empty)
