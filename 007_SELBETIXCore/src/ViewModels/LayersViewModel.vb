@@ -126,7 +126,7 @@ Namespace ViewModels
       End Get
       Set(ByVal value As LayerViewModel)
         f_selectecLeyer = value
-        NotifyPropertyChanged("SelectedLayer")
+        NotifyPropertyChanged("SelectedLayerForScreen")
 
       End Set
     End Property
@@ -188,6 +188,7 @@ Namespace ViewModels
         Me.SelectedLayer = Me.LayersCollection(layer_index - 1)
       Else
         Me.SelectedLayer = Nothing
+        Me.SelectedLayerForScreen = Nothing
       End If
 
       Me.LayersCollection.RemoveAt(layer_index)
