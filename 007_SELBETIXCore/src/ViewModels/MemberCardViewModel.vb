@@ -126,13 +126,12 @@ Namespace ViewModels
                 If LivePreview Then
                     y_angle_model = value
                     ' YOffset depends only on the magnitude, so left and right turns move it
-                    ' alike. An angle of exactly 60 or 90 matches no branch and keeps the previous
-                    ' offsets.
-                    If Math.Abs(value) < 60 Then
+                    ' alike. Each magnitude matches exactly one of the branches below.
+                    If Math.Abs(value) <= 40 Then
                         YOffset = CalcValue(0, 40, 0, 0.2, Math.Abs(value))
                         XOffset = 0
                     End If
-                    If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 60 Then
+                    If Math.Abs(value) <= 90 AndAlso Math.Abs(value) > 40 Then
                         YOffset = CalcValue(40, 90, 0.2, 0, Math.Abs(value))
                         XOffset = CalcValue(40, 90, 0, 0.1, Math.Abs(value))
                         ' XOffset takes the sign of the angle, which mirrors the shift for
