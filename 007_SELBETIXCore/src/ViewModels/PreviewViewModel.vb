@@ -52,8 +52,8 @@ Namespace ViewModels
         End Property
 
         ''' <summary>
-        ''' Keeps the last settings found. If the title has no entry, the previous object is
-        ''' returned, and Nothing before any match. A Nothing title makes ContainsKey throw
+        ''' Keeps the last settings found. If the title has no entry, Nothing is
+        ''' returned. A Nothing title makes ContainsKey throw
         ''' ArgumentNullException.
         ''' </summary>
         Private f_currentmodelSettings As ModelSettingsProperty
@@ -61,6 +61,8 @@ Namespace ViewModels
             Get
                 If ModelSettingsDictionary.ContainsKey(CurrentModelTitel) Then
                     f_currentmodelSettings = ModelSettingsDictionary.Item(CurrentModelTitel)
+                Else
+                    f_currentmodelSettings = Nothing
                 End If
                 Return f_currentmodelSettings
             End Get
