@@ -151,8 +151,7 @@ Public Class TextModel
     End Property
 
     ''' <summary>
-    ''' These overrides use this class's own x and y fields and return the stored Double unchanged.
-    ''' Fractional positions therefore read back as set and skip the base Integer.Parse.
+    ''' These overrides use this class's own x and y fields and also raise Move.
     ''' </summary>
     Public Overrides Property XPositon As Double
         Get

@@ -21,9 +21,8 @@ Public Class ToolModel
 
     Public Overridable Property XPositon As Double
         Get
-            ' Parses the Double's text as an Integer. 12 returns 12, but 12.5 gives "12.5" and
-            ' throws FormatException. Values outside the Integer range throw OverflowException.
-            Return Integer.Parse(x.ToString)
+            ' Returns the stored position as it was set.
+            Return x
         End Get
         Set(value As Double)
             x = value
@@ -33,8 +32,8 @@ Public Class ToolModel
 
     Public Overridable Property YPositon As Double
         Get
-            ' The same whole-number rule as XPositon applies.
-            Return Integer.Parse(y.ToString)
+            ' The same rule as XPositon applies.
+            Return y
         End Get
         Set(value As Double)
             y = value
