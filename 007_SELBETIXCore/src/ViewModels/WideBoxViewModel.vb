@@ -132,15 +132,15 @@ Public Class WideBoxViewModel
         End Get
     End Property
     ''' <summary>
-    ''' Zero for a negative Z angle. Example: Z 20 gives 93, and Z 36 gives 107.4. Above 36 the base
-    ''' becomes 180 with slope 2, so Z 40 gives 260.
+    ''' Zero for a negative Z angle. Example: Z 20 gives 93, and Z 36 gives 107.4. Above 36 the slope
+    ''' changes from 0.9 to 2, so Z 40 gives 155.
     ''' </summary>
     Public ReadOnly Property RSpineWidth() As Double
         Get
             If ZAngleCamera < 0 Then
                 Return 0
             ElseIf ZAngleCamera > 36 Then
-                Return 180 + (ZAngleCamera * 2)
+                Return 75 + (ZAngleCamera * 2)
             Else
                 Return 75 + (ZAngleCamera * 0.9)
             End If
