@@ -206,8 +206,9 @@ Public Class ResizingAdonerBase
                 ' A hidden thumb no longer receives mouse input.
                 hitThumb.Visibility = Visibility.Hidden
             Else
-                ' Inside the bounds the thumb stays hit-testable but is drawn fully transparent.
-                hitThumb.Opacity = 0
+                ' Inside the bounds the thumb is shown again and drawn at the corner opacity.
+                hitThumb.Visibility = Visibility.Visible
+                hitThumb.Opacity = OpacityCornerValue
             End If
         End If
     End Sub 'AddThumbVisualLayer
@@ -304,11 +305,11 @@ Public Class ResizingAdonerBase
         End If
 
         If centerRight IsNot Nothing Then
-            centerRight.Arrange(New Rect(desiredWidth - adornerWidth / 2, 0, adornerWidth, adornerHeight))
+            centerRight.Arrange(New Rect(desiredWidth - adornerWidth / 2, desiredHeight / 2 - adornerHeight / 2, adornerWidth, adornerHeight))
         End If
 
         If bottomCenter IsNot Nothing Then
-            bottomCenter.Arrange(New Rect(0, desiredHeight - adornerHeight / 2, adornerWidth, adornerHeight))
+            bottomCenter.Arrange(New Rect(desiredWidth / 2 - adornerWidth / 2, desiredHeight - adornerHeight / 2, adornerWidth, adornerHeight))
         End If
 
         ' Return the final size.
