@@ -3,8 +3,8 @@ Imports System.Windows.Media
 
 Namespace Windows
 ''' <summary>
-''' Flip and rotation both go through RenderTransform; each call replaces the previous transform, so
-''' a flip discards the rotation and a rotation discards the flip.
+''' Flip and rotation both go through RenderTransform; each call sets a group that holds
+''' the current flip and the current rotation together.
 ''' </summary>
 Public Class DrawingFieldControl
     Inherits Canvas
@@ -35,11 +35,18 @@ Public Class DrawingFieldControl
     ''' it until the next flip or rotation.
     ''' </summary>
     Private Sub doFlip()
-        RenderTransform = New ScaleTransform(FlipHoriz, FlipVert, ActualWidth / 2, ActualHeight / 2)
+        applyTransform()
     End Sub
 
     Private Sub doRotate()
-        RenderTransform = New RotateTransform(RotateAngle, ActualWidth / 2, ActualHeight / 2)
+        applyTransform()
+    End Sub
+
+    Private Sub applyTransform()
+        Dim group As New TransformGroup()
+        group.Children.Add(New ScaleTransform(FlipHoriz, FlipVert, ActualWidth / 2, ActualHeight / 2))
+        group.Children.Add(New RotateTransform(RotateAngle, ActualWidth / 2, ActualHeight / 2))
+        RenderTransform = group
     End Sub
 End Class
 End Namespace
