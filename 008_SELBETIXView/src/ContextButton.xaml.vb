@@ -183,10 +183,10 @@ Partial Public Class ContextButton
     ' the command is enabled or disabled.  If it is disabled we need to disable our button
     Public Shared Sub CommandChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim b As ContextButton = DirectCast(d, ContextButton)
-        ' Swapping the command only moves the CanExecuteChanged subscription. IsEnabled is not
-        ' re-evaluated here, so it keeps its old value until the new command raises
-        ' CanExecuteChanged.
+        ' Swapping the command moves the CanExecuteChanged subscription and then re-evaluates
+        ' IsEnabled against the new command.
         b.HookUpCommand(DirectCast(e.OldValue, ICommand), DirectCast(e.NewValue, ICommand))
+        b.CanExecuteChanged(b, EventArgs.Empty)
     End Sub
 
     Private Sub HookUpCommand(oldCommand As ICommand, newCommand As ICommand)
@@ -222,10 +222,11 @@ Partial Public Class ContextButton
 
             ' If it is a RoutedCommand we need to pass it the CommandTarget as a parameter
             If TypeOf rc Is RoutedCommand Then
-                ' In the routed case this only ever sets IsEnabled to True. When CanExecute is
-                ' False, IsEnabled keeps its current value.
+                ' In the routed case IsEnabled follows CanExecute with the CommandTarget.
                 If rc.CanExecute(CommandParameter, CommandTarget) Then
                     Me.IsEnabled = True
+                Else
+                    Me.IsEnabled = False
                 End If
             Else
                 ' If it is not a RoutedCommand we can just execute it without the CommandTarget 
@@ -292,5 +293,10 @@ Partial Public Class ContextButton
         ' than happening in the constructor.
         AddHandlers()
 
+    End Sub
+
+    Private Sub ContextButton_Unloaded(sender As Object, e As RoutedEventArgs) Handles Me.Unloaded
+        RemoveHandler SELBETIX.Core.ListenerHookViewer.ListenerHook.MouseDown, AddressOf MouseDownEventHandler_Execute
+        RemoveHandler SELBETIX.Core.ListenerHookViewer.ListenerHook.MouseUp, AddressOf MouseUpEventHandler_Execute
     End Sub
 End Class
