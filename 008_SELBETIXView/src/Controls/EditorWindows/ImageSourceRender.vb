@@ -27,6 +27,7 @@ Public Class ImageSourceRender
             ' Each read decodes a new BitmapImage, and StreamSource must be set between BeginInit
             ' and EndInit.
             myImage.BeginInit()
+            myImage.CacheOption = BitmapCacheOption.OnLoad
             myImage.StreamSource = myImageResource.Stream
             myImage.EndInit()
             myImageResource.Stream.Close()
