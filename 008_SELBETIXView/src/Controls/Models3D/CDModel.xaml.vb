@@ -111,7 +111,7 @@ Partial Public Class CDModel
             Me.ScaleTransform.ScaleZ -= 0.2
         End If
 
-        ' This clamps the zoom. For example, 1.9 + 0.2 = 2.1 is reset to 1.9, and 0.1 - 0.2 is
+        ' This clamps the zoom. For example, 1.9 + 0.2 = 2.1 is reset to 2.0, and 0.1 - 0.2 is
         ' raised to 0.1.
         CheckScale()
         Model.LivePreview = live
@@ -124,9 +124,9 @@ Partial Public Class CDModel
     Public Function CheckScale() As Boolean
         ' Only ScaleY is tested, so all three axes must stay equal for this check to hold.
         If Me.ScaleTransform.ScaleY > 2.0 Then
-            Me.ScaleTransform.ScaleY = 1.9
-            Me.ScaleTransform.ScaleX = 1.9
-            Me.ScaleTransform.ScaleZ = 1.9
+            Me.ScaleTransform.ScaleY = 2.0
+            Me.ScaleTransform.ScaleX = 2.0
+            Me.ScaleTransform.ScaleZ = 2.0
             Return False
         ElseIf Me.ScaleTransform.ScaleY < 0.1 Then
             Me.ScaleTransform.ScaleY = 0.1
