@@ -42,7 +42,7 @@ Namespace Controls.Models3D
                 position = dposition
             End If
 
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
                 Dim dposition As Point = Mouse.GetPosition(Me)
                 If Math.Abs(dposition.X - position.X) > Math.Abs(dposition.Y - position.Y) Then
                     If dposition.X > position.X Then
@@ -66,8 +66,8 @@ Namespace Controls.Models3D
                         rotY.Angle -= 3 / 2
                     End If
                 End If
-                ' With both buttons held, position was already updated above, so this block sees
-                ' zero movement.
+                ' With both buttons held, position was already updated above, so this block is
+                ' skipped when it would see zero movement.
                 position = dposition
             End If
 
