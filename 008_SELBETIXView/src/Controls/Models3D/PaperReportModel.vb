@@ -15,6 +15,7 @@ Public Class PaperReportModel
     Private Sub TrackballDecorator_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Input.MouseWheelEventArgs)
         ' Only small wheel deltas zoom. Each event changes the scale by ±0.2, whatever its size.
         If e.Delta < 200 AndAlso e.Delta > -200 Then
+            Dim previousLivePreview = TryCast(Me.DataContext, Model3dViewModel).LivePreview
             TryCast(Me.DataContext, Model3dViewModel).LivePreview = True
             If e.Delta > 0 Then
                 ScaleTransform.ScaleY += 0.2
@@ -26,10 +27,11 @@ Public Class PaperReportModel
                 ScaleTransform.ScaleZ -= 0.2
             End If
             CheckScale()
-            TryCast(Me.DataContext, Model3dViewModel).LivePreview = False
+            TryCast(Me.DataContext, Model3dViewModel).LivePreview = previousLivePreview
         End If
     End Sub
     Private Sub TrackballDecorator_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs)
+        Dim previousLivePreview = TryCast(Me.DataContext, Model3dViewModel).LivePreview
         TryCast(Me.DataContext, Model3dViewModel).LivePreview = True
         If e.MiddleButton = Input.MouseButtonState.Pressed Then
             Dim new_position = Mouse.GetPosition(Me)
@@ -77,7 +79,7 @@ Public Class PaperReportModel
             End If
             position = new_position
         End If
-        TryCast(Me.DataContext, Model3dViewModel).LivePreview = False
+        TryCast(Me.DataContext, Model3dViewModel).LivePreview = previousLivePreview
     End Sub
     Public Function CheckScale()
         ' Only ScaleY is tested, and all three axes are set together. Values above 2 snap back to
