@@ -115,7 +115,11 @@ Partial Public Class CombineSettinsPanel
     End Sub
 
     Private Sub ModelListBox_MouseWheel(sender As Object, e As System.Windows.Input.MouseWheelEventArgs)
-        ScrollViewer1.ScrollToBottom()
+        If e.Delta > 0 Then
+            ScrollViewer1.LineUp()
+        Else
+            ScrollViewer1.LineDown()
+        End If
     End Sub
 
 End Class
