@@ -20,11 +20,12 @@ Partial Public Class TextPanel
         Me.InitializeComponent()
         ' Fills the family list with every installed system font, stored by name as plain strings
         ' rather than font objects.
-        Dim installedFonts As New InstalledFontCollection()
+        Using installedFonts As New InstalledFontCollection()
 
-        For Each [Family] As System.Drawing.FontFamily In installedFonts.Families
-            Me.Families.Items.Add([Family].Name)
-        Next
+            For Each [Family] As System.Drawing.FontFamily In installedFonts.Families
+                Me.Families.Items.Add([Family].Name)
+            Next
+        End Using
 
     End Sub
 
