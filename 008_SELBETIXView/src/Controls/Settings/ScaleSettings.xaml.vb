@@ -26,6 +26,8 @@ Partial Public Class ScaleSettings
 
         Me.InitializeComponent()
         XAxisSlider.Value = X
+        YAxisSlider.Value = Y
+        ZAxisSlider.Value = z
 
     End Sub
 
