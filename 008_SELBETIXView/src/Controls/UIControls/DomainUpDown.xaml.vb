@@ -85,7 +85,7 @@ Partial Public Class DomainUpDown
             Return CInt(GetValue(WidthTextProperty))
         End Get
         Set(ByVal Value As Integer)
-            SetValue(WidthProperty, Value)
+            SetValue(WidthTextProperty, Value)
             tbValue.Width = Value
         End Set
     End Property
@@ -211,7 +211,10 @@ Partial Public Class DomainUpDown
 
         If Not tbValue.Text.Length = 0 Then
 
-            Me.Value = tbValue.Text
+            Try
+                Me.Value = tbValue.Text
+            Catch ex As InvalidCastException
+            End Try
 
             tbValue.Text = CType(Me.Value, String)
 
