@@ -47,7 +47,7 @@ Partial Public Class BendedThinBook
             ' is compared with the last point of the previous one.
             position = xy
         End If
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim xy As Point = Mouse.GetPosition(Me)
             If Math.Abs(xy.X - position.X) > Math.Abs(xy.Y - position.Y) Then
                 If xy.X > position.X Then
@@ -56,7 +56,7 @@ Partial Public Class BendedThinBook
                     rotX.Angle -= 1.5
                 End If
             Else
-                ' An exact diagonal, including no movement at all, also turns rotZ and then still
+                ' An exact diagonal also turns rotZ and then still
                 ' falls through to rotY.
                 If Math.Abs(xy.X - position.X) = Math.Abs(xy.Y - position.Y) Then
                     If xy.X > position.X Then

@@ -84,7 +84,7 @@ Namespace Controls.Models3D
                 position = tempPoint
             End If
             'rotate
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
 
                 tempPointMove = Mouse.GetPosition(Me)
                 ' Each event turns the cover by 1.5 degrees. Horizontal drags change rotX and
@@ -100,8 +100,7 @@ Namespace Controls.Models3D
 
                     End If
                 Else
-                    ' An exact diagonal also turns rotZ, and rotY still turns after it. With no
-                    ' movement at all, both fall by 1.5.
+                    ' An exact diagonal also turns rotZ, and rotY still turns after it.
                     If Math.Abs(tempPointMove.X - position.X) = Math.Abs(tempPointMove.Y - position.Y) Then
 
                         If tempPointMove.X > position.X Then

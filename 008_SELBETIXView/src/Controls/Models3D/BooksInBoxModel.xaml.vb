@@ -63,7 +63,7 @@ Public Class BooksInBoxModel
         End If
 
 
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> Me.position Then
             Dim currentPosition As Point = Mouse.GetPosition(Me)
 
             If (Math.Abs(currentPosition.X - Me.position.X) > Math.Abs(currentPosition.Y - Me.position.Y)) Then

@@ -76,7 +76,7 @@ Public Class BoxModel
             Me.position = position
         End If
 
-        If (e.LeftButton = MouseButtonState.Pressed) Then
+        If (e.LeftButton = MouseButtonState.Pressed) AndAlso Mouse.GetPosition(Me) <> Me.position Then
             Dim position As Point = Mouse.GetPosition(Me)
             If (Math.Abs(position.X - Me.position.X) > Math.Abs(position.Y - Me.position.Y)) Then
                 If (position.X > Me.position.X) Then
@@ -85,8 +85,7 @@ Public Class BoxModel
                     rotX.Angle -= 1.5
                 End If
             Else
-                ' A move with equal X and Y distance, including no movement at all, also turns
-                ' rotZ; with no movement, rotZ and rotY both drop by 1.5.
+                ' A move with equal X and Y distance also turns rotZ.
                 If Math.Abs(position.X - Me.position.X) = Math.Abs(position.Y - Me.position.Y) Then
                     If (position.X > Me.position.X) Then
                         rotZ.Angle += 1.5

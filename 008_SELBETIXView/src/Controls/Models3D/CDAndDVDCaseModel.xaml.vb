@@ -76,7 +76,7 @@ Namespace Controls.Models3D
                 position = pos
             End If
 
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
                 Dim pos As Point = Mouse.GetPosition(Me)
                 If Math.Abs(pos.X - position.X) > Math.Abs(pos.Y - position.Y) Then
                     If pos.X > position.X Then
@@ -85,7 +85,7 @@ Namespace Controls.Models3D
                         rotX.Angle -= 1.5
                     End If
                 Else
-                    ' When |dx| equals |dy|, including no movement, rotZ steps as well as rotY.
+                    ' When |dx| equals |dy|, rotZ steps as well as rotY.
                     If Math.Abs(pos.X - position.X) = Math.Abs(pos.Y - position.Y) Then
                         If pos.X > position.X Then
                             rotZ.Angle += 1.5

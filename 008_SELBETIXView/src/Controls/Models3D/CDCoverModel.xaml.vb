@@ -71,7 +71,7 @@ Namespace Controls.Models3D
                 position = actualPosition
             End If
 
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed AndAlso e.GetPosition(Me) <> position Then
                 Dim actualPosition As Point
                 actualPosition = e.GetPosition(Me)
                 If Math.Abs(actualPosition.X - position.X) > Math.Abs(actualPosition.Y - position.Y) Then
@@ -81,8 +81,7 @@ Namespace Controls.Models3D
                         rotX.Angle -= 1.5
                     End If
                 Else
-                    ' Equal movement on both axes, no movement included, also rolls around Z; with
-                    ' no movement both angles drop by 1.5.
+                    ' Equal movement on both axes also rolls around Z.
                     If Math.Abs(actualPosition.X - position.X) = Math.Abs(actualPosition.Y - position.Y) Then
                         If actualPosition.X > position.X Then
                             rotZ.Angle += 1.5

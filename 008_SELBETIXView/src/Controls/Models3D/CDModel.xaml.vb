@@ -55,7 +55,7 @@ Partial Public Class CDModel
             ' compares against the point where the last drag ended.
             position = actPos
         End If
-        If e.LeftButton = Input.MouseButtonState.Pressed Then
+        If e.LeftButton = Input.MouseButtonState.Pressed AndAlso Input.Mouse.GetPosition(Me) <> position Then
             Dim actPos As Point = Input.Mouse.GetPosition(Me)
 
             ' Each event turns the model 1.5 degrees, whatever the drag distance.
@@ -66,8 +66,7 @@ Partial Public Class CDModel
                     Me.rotX.Angle -= 1.5
                 End If
             Else
-                ' An exact diagonal also turns rotZ, then still falls through to turn rotY. With
-                ' no movement both deltas are 0, so this branch runs too.
+                ' An exact diagonal also turns rotZ, then still falls through to turn rotY.
                 If Math.Abs(actPos.X - position.X) = Math.Abs(actPos.Y - position.Y) Then
                     If actPos.X > position.X Then
                         Me.rotZ.Angle += 1.5

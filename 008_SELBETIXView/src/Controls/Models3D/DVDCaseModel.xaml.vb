@@ -71,7 +71,7 @@ Namespace Controls.Models3D
 
             ' Left-drag turns the cover 1.5 degrees per event, whatever the distance moved.
             ' Horizontal movement changes rotX and vertical movement changes rotY.
-            If e.LeftButton = Input.MouseButtonState.Pressed Then
+            If e.LeftButton = Input.MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
                 Dim newPosition As Point = Mouse.GetPosition(Me)
                 If Math.Abs(newPosition.X - position.X) > Math.Abs(newPosition.Y - position.Y) Then
                     If newPosition.X > position.X Then
@@ -80,7 +80,7 @@ Namespace Controls.Models3D
                         rotX.Angle -= 1.5
                     End If
                 Else
-                    ' Equal deltas, including no movement at all, also roll the cover around Z, on
+                    ' Equal deltas also roll the cover around Z, on
                     ' top of the rotY step below.
                     If Math.Abs(newPosition.X - position.X) = Math.Abs(newPosition.Y - position.Y) Then
                         If newPosition.X > position.X Then

@@ -62,7 +62,7 @@ Public Partial Class MagazineModel
             ' compares against the previous drag's end.
             position = Mousepos
         End If
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim Mousepos = Mouse.GetPosition(Me)
             If Math.Abs(Mousepos.X - position.X) > Math.Abs(Mousepos.Y - position.Y) Then
                 If Mousepos.X > position.X Then

@@ -57,7 +57,7 @@ Partial Public Class MemberCardModel
             End If
             position = pos
         End If
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim pos As Point = Mouse.GetPosition(Me)
             If Math.Abs(pos.X - position.X) > Math.Abs(pos.Y - position.Y) Then
                 If pos.X > position.X Then

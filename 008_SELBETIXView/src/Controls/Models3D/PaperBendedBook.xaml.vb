@@ -60,7 +60,7 @@ Namespace Controls.Models3D
                 position = currentPosition
 
             End If
-            If e.LeftButton = MouseButtonState.Pressed Then
+            If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
                 Dim currentPosition As Point = Mouse.GetPosition(Me)
                 If Math.Abs(currentPosition.X - position.X) > Math.Abs(currentPosition.Y - position.Y) Then
                     If currentPosition.X > position.X Then

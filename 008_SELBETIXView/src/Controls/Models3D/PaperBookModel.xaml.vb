@@ -51,7 +51,7 @@ Namespace Controls.Models3D
                 ' the previous drag.
                 Me.position = p
             End If
-            If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
+            If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed AndAlso System.Windows.Input.Mouse.GetPosition(Me) <> position Then
                 Dim p = System.Windows.Input.Mouse.GetPosition(Me)
                 If Math.Abs(p.X - position.X) > Math.Abs(p.Y - position.Y) Then
                     If p.X > position.X Then

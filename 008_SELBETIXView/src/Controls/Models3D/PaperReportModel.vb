@@ -54,7 +54,7 @@ Public Class PaperReportModel
 
             position = new_position
         End If
-        If e.LeftButton = Input.MouseButtonState.Pressed Then
+        If e.LeftButton = Input.MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim new_position = Mouse.GetPosition(Me)
             If Math.Abs(new_position.X - position.X) > Math.Abs(new_position.Y - position.Y) Then
                 If new_position.X > position.X Then

@@ -67,7 +67,7 @@ Partial Public Class ReportModel
             position = pos
         End If
 
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim pos As Point = Mouse.GetPosition(Me)
             If Math.Abs(pos.X - position.X) > Math.Abs(pos.Y - position.Y) Then
                 If pos.X > position.X Then
@@ -76,7 +76,7 @@ Partial Public Class ReportModel
                     rotX.Angle -= 1.5
                 End If
             Else
-                ' An exact tie, including no movement at all, also turns rotZ before rotY turns.
+                ' An exact tie also turns rotZ before rotY turns.
                 If Math.Abs(pos.X - position.X) = Math.Abs(pos.Y - position.Y) Then
                     If pos.X > position.X Then
                         rotZ.Angle += 1.5

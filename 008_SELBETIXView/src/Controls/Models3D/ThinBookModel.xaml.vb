@@ -70,7 +70,7 @@ Public Class ThinBookModel
             End If
             position = currentPosition
         End If
-        If e.LeftButton = MouseButtonState.Pressed Then
+        If e.LeftButton = MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
             Dim currentPosition As Point = Mouse.GetPosition(Me)
 
             ' Drags are read by dominant axis: horizontal turns rotX, which spins about the Y
@@ -86,8 +86,7 @@ Public Class ThinBookModel
 
                 End If
             Else
-                ' An exact diagonal also turns rotZ, then falls through to rotY. With no movement
-                ' both offsets are 0, so rotZ and rotY each drop 1.5.
+                ' An exact diagonal also turns rotZ, then falls through to rotY.
                 If (Math.Abs(currentPosition.X - position.X) = Math.Abs(currentPosition.Y - position.Y)) Then
 
 

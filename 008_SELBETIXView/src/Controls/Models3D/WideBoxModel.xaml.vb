@@ -82,7 +82,7 @@ Namespace Controls.Models3D
                 ' Position only updates while a button is held.
                 position = currentPosition
             End If
-            If e.LeftButton = Input.MouseButtonState.Pressed Then
+            If e.LeftButton = Input.MouseButtonState.Pressed AndAlso Mouse.GetPosition(Me) <> position Then
                 Dim currentPosition As Point = Mouse.GetPosition(Me)
                 ' A horizontal drag turns rotX and a vertical drag turns rotY, 1.5 degrees per
                 ' event. An exact diagonal also turns rotZ.
