@@ -98,14 +98,14 @@ Partial Public Class BendedThinBook
 
     ''' <summary>
     ''' Keeps the scale between 0.1 and 2, judged by ScaleY alone. An overshoot above 2 snaps back
-    ''' to 1.9, so 1.9 + 0.2 = 2.1 becomes 1.9. Below 0.1 it clamps to 0.1, so 0.1 - 0.2 becomes
+    ''' to 2, so 1.9 + 0.2 = 2.1 becomes 2. Below 0.1 it clamps to 0.1, so 0.1 - 0.2 becomes
     ''' 0.1.
     ''' </summary>
     Public Function CheckScale()
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
         End If
         If ScaleTransform.ScaleY < 0.1 Then
             ScaleTransform.ScaleY = 0.1

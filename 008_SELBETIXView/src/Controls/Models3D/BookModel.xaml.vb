@@ -160,11 +160,11 @@ Namespace Controls.Models3D
 
             If ScaleTransform.ScaleY > 2 Then
 
-                ' Going past 2 resets to 1.9, so 2.0 + 0.2 = 2.2 becomes 1.9. Below 0.1, for
+                ' Going past 2 resets to 2, so 2.0 + 0.2 = 2.2 becomes 2. Below 0.1, for
                 ' example 0.2 - 0.2 = 0, it is held at 0.1.
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
                 Return False
             Else
                 If ScaleTransform.ScaleY < 0.1 Then

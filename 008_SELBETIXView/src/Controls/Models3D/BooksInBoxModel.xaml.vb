@@ -125,13 +125,13 @@ Public Class BooksInBoxModel
 
     ''' <summary>
     ''' Only YScaling is tested, and all three axes are reset together. Going over 2 snaps back to
-    ''' 1.9, so 1.9 + 0.2 = 2.1 becomes 1.9 again.
+    ''' 2, so 1.9 + 0.2 = 2.1 becomes 2.
     ''' </summary>
     Sub CheckScale()
         If Me.Model.YScaling > 2 Then
-            Me.Model.YScaling = 1.9
-            Me.Model.XScaling = 1.9
-            Me.Model.ZScaling = 1.9
+            Me.Model.YScaling = 2
+            Me.Model.XScaling = 2
+            Me.Model.ZScaling = 2
         End If
 
         If Me.Model.YScaling < 0.1 Then

@@ -108,13 +108,13 @@ Public Class BoxModel
 
     ''' <summary>
     ''' Tests only ScaleY and writes all three axes, so the scale stays uniform; for example, 1.9 +
-    ''' 0.2 = 2.1 falls back to 1.9, and 0.1 - 0.2 falls back to 0.1.
+    ''' 0.2 = 2.1 falls back to 2, and 0.1 - 0.2 falls back to 0.1.
     ''' </summary>
     Public Function CheckScale()
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
         End If
         If ScaleTransform.ScaleY < 0.1 Then
             ScaleTransform.ScaleY = 0.1

@@ -107,13 +107,13 @@ Namespace Controls.Models3D
 
         ''' <summary>
         ''' Only ScaleY is tested; the wheel changes all three axes together so they stay equal.
-        ''' Above 2 the scale drops back to 1.9, below 0.1 it is held at 0.1.
+        ''' Above 2 the scale drops back to 2, below 0.1 it is held at 0.1.
         ''' </summary>
         Public Function CheckScale() As Object
             If ScaleTransform.ScaleY > 2 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
             End If
             If ScaleTransform.ScaleY < 0.1 Then
                 ScaleTransform.ScaleY = 0.1

@@ -103,13 +103,13 @@ Namespace Controls.Models3D
 
         ''' <summary>
         ''' Tests ScaleY only and sets all three axes alike: from 1.05, five wheel-ups reach 2.05,
-        ''' which snaps back to 1.9.
+        ''' which snaps back to 2.
         ''' </summary>
         Public Function CheckScale()
             If ScaleTransform.ScaleY > 2 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
             End If
             If ScaleTransform.ScaleY < 0.1 Then
                 ScaleTransform.ScaleY = 0.1

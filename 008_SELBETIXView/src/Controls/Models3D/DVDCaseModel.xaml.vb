@@ -137,12 +137,12 @@ Namespace Controls.Models3D
         ''' </returns>
         Public Function CheckScale() As Boolean
             ' Only ScaleY is tested, which relies on all three axes always being set together. A
-            ' step to 2.2 snaps back to 1.9, and anything under 0.1 is held at 0.1. False means a
+            ' step to 2.2 snaps back to 2, and anything under 0.1 is held at 0.1. False means a
             ' clamp happened.
             If ScaleTransform.ScaleY > 2 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
                 Return False
             ElseIf ScaleTransform.ScaleY < 0.1 Then
                 ScaleTransform.ScaleY = 0.1

@@ -94,13 +94,13 @@ Public Partial Class MagazineModel
     End Sub
     ''' <summary>
     ''' Keeps the uniform scale between 0.1 and 2, checking only ScaleY because all three axes
-    ''' always move together. Going up from 0.9: 1.9 + 0.2 = 2.1, which is set back to 1.9.
+    ''' always move together. Going up from 0.9: 1.9 + 0.2 = 2.1, which is set back to 2.
     ''' </summary>
     Public Function CheckScale()
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
         End If
         If ScaleTransform.ScaleY < 0.1 Then
             ScaleTransform.ScaleY = 0.1

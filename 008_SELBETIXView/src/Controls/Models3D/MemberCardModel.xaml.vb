@@ -119,13 +119,13 @@ Partial Public Class MemberCardModel
 
     ''' <summary>
     ''' Only ScaleY is tested, because the wheel handler changes all three axes by the same step.
-    ''' Above 2 the scale is set back to 1.9; below 0.1 it is held at 0.1.
+    ''' Above 2 the scale is set back to 2; below 0.1 it is held at 0.1.
     ''' </summary>
     Function CheckScale() As Boolean
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
             Return False
 
         ElseIf ScaleTransform.ScaleY < 0.1 Then

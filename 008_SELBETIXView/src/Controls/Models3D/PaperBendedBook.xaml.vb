@@ -114,15 +114,15 @@ Namespace Controls.Models3D
 
         ''' <summary>
         ''' All three axes move together, so only ScaleY is tested. A step from 1.9 gives 2.1, which
-        ''' snaps back to 1.9; the floor of 0.1 keeps the scale above zero.
+        ''' snaps back to 2.0; the floor of 0.1 keeps the scale above zero.
         ''' </summary>
         Public Function CheckScale()
 
             If ScaleTransform.ScaleY > 2.0 Then
 
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2.0
+                ScaleTransform.ScaleX = 2.0
+                ScaleTransform.ScaleZ = 2.0
             End If
             If ScaleTransform.ScaleY < 0.1 Then
 

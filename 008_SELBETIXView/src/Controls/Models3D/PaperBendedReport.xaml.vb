@@ -97,13 +97,13 @@ Namespace Controls.Models3D
 
         ''' <summary>
         ''' Only ScaleY is checked, which relies on all three axes always changing together. Going
-        ''' above 2 snaps back to 1.9, for example 1.9 + 0.2 gives 2.1, which becomes 1.9.
+        ''' above 2 snaps back to 2, for example 1.9 + 0.2 gives 2.1, which becomes 2.
         ''' </summary>
         Public Function CheckScale()
             If ScaleTransform.ScaleY > 2 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
             End If
             If ScaleTransform.ScaleY < 0.1 Then
                 ScaleTransform.ScaleY = 0.1

@@ -103,15 +103,15 @@ Namespace Controls.Models3D
         End Sub
 
         ''' <summary>
-        ''' Keeps ScaleY within 0.1 to 2.0. Overshooting the top snaps back to 1.9, not 2.0 (1.9 +
-        ''' 0.2 = 2.1 gives 1.9 again). Only ScaleY is checked, so X and Z must always change
+        ''' Keeps ScaleY within 0.1 to 2.0. Overshooting the top snaps back to 2.0 (1.9 +
+        ''' 0.2 = 2.1 gives 2.0). Only ScaleY is checked, so X and Z must always change
         ''' together with it.
         ''' </summary>
         Public Function CheckScale() As Object
             If ScaleTransform.ScaleY > 2.0 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2.0
+                ScaleTransform.ScaleX = 2.0
+                ScaleTransform.ScaleZ = 2.0
             End If
             If ScaleTransform.ScaleY < 0.1 Then
                 ScaleTransform.ScaleY = 0.1

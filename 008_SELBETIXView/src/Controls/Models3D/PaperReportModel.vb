@@ -83,11 +83,11 @@ Public Class PaperReportModel
     End Sub
     Public Function CheckScale()
         ' Only ScaleY is tested, and all three axes are set together. Values above 2 snap back to
-        ' 1.9.
+        ' 2.
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
         End If
         If ScaleTransform.ScaleY < 0.1 Then
             ScaleTransform.ScaleY = 0.1

@@ -99,13 +99,13 @@ Partial Public Class ReportModel
 
     ''' <summary>
     ''' ScaleY alone is tested and all three axes are reset. From 0.9, the sixth step up gives 2.1
-    ''' and snaps back to 1.9, not 2.
+    ''' and snaps back to 2.
     ''' </summary>
     Public Function CheckScale()
         If ScaleTransform.ScaleY > 2 Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2
+            ScaleTransform.ScaleX = 2
+            ScaleTransform.ScaleZ = 2
         End If
         If ScaleTransform.ScaleY < 0.1 Then
             ScaleTransform.ScaleY = 0.1

@@ -117,14 +117,14 @@ Public Class ThinBookModel
     End Sub
 
     ''' <summary>
-    ''' Only ScaleY is tested, and all three axes are set together. A step past 2.0 lands at 1.9.
+    ''' Only ScaleY is tested, and all three axes are set together. A step past 2.0 lands at 2.0.
     ''' The 0.1 floor keeps the model from collapsing or flipping.
     ''' </summary>
     Sub CheckScale()
         If (ScaleTransform.ScaleY > 2.0) Then
-            ScaleTransform.ScaleY = 1.9
-            ScaleTransform.ScaleX = 1.9
-            ScaleTransform.ScaleZ = 1.9
+            ScaleTransform.ScaleY = 2.0
+            ScaleTransform.ScaleX = 2.0
+            ScaleTransform.ScaleZ = 2.0
         End If
 
         If ScaleTransform.ScaleY < 0.1 Then

@@ -52,7 +52,7 @@ Namespace Controls.Models3D
                     ScaleTransform.ScaleX -= 0.2
                     ScaleTransform.ScaleZ -= 0.2
                 End If
-                ' Example: 1.9 + 0.2 = 2.1 is above 2, so it resets to 1.9. 0.1 - 0.2 is below
+                ' Example: 1.9 + 0.2 = 2.1 is above 2, so it resets to 2. 0.1 - 0.2 is below
                 ' 0.1, so it resets to 0.1.
                 CheckScale()
                 Model.LivePreview = savedPreview
@@ -116,9 +116,9 @@ Namespace Controls.Models3D
         ''' </summary>
         Public Function CheckScale() As Boolean
             If ScaleTransform.ScaleY > 2 Then
-                ScaleTransform.ScaleY = 1.9
-                ScaleTransform.ScaleX = 1.9
-                ScaleTransform.ScaleZ = 1.9
+                ScaleTransform.ScaleY = 2
+                ScaleTransform.ScaleX = 2
+                ScaleTransform.ScaleZ = 2
                 Return False
             End If
 
