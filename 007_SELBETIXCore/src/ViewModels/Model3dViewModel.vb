@@ -1059,17 +1059,16 @@ Public Class Model3dViewModel
         Set(value As Double)
             ' The derived offsets come from a piecewise mapping of the absolute angle.
             If LivePreview = True Then
-                ' Below 60, YOffset follows the 0→0.2 line over 0..40 and keeps rising past 40 (59
-                ' gives 0.295), while XOffset is 0. Between 60 and 90, at 65: YOffset = 0.1,
-                ' XOffset = 0.05. Above 90, YOffset is 0 and XOffset runs 0.1 at 90, 0 at 107.5
-                ' and -0.1 at 125. In the outer two bands XOffset is mirrored for negative angles.
+                ' Below 40, YOffset follows the 0→0.2 line over 0..40, while XOffset is 0. From 40
+                ' to 90, at 65: YOffset = 0.1, XOffset = 0.05. Above 90, YOffset is 0 and XOffset
+                ' runs 0.1 at 90, 0 at 107.5 and -0.1 at 125. In the outer two bands XOffset is mirrored for negative angles.
                 y_angle_model = value
-                If Math.Abs(value) < 60 Then
+                If Math.Abs(value) < 40 Then
                     YOffset = CalcValue(0, 40, 0, 0.2, Math.Abs(value))
                     XOffset = 0
                 End If
 
-                If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 60 Then
+                If Math.Abs(value) < 90 AndAlso Math.Abs(value) >= 40 Then
                     YOffset = CalcValue(40, 90, 0.2, 0, Math.Abs(value))
                     XOffset = CalcValue(40, 90, 0, 0.1, Math.Abs(value))
                     If value < 0 Then
@@ -1077,7 +1076,7 @@ Public Class Model3dViewModel
                     End If
                 End If
 
-                ' Exactly 60 or exactly 90 matches no band, so the offsets keep whatever they held
+                ' Exactly 90 matches no band, so the offsets keep whatever they held
                 ' before.
                 If Math.Abs(value) > 90 Then
                     YOffset = 0

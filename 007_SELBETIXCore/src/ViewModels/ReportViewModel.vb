@@ -90,15 +90,15 @@ Public Class ReportViewModel
             ' Without LivePreview the value is dropped and no notification is raised.
             If Me.LivePreview Then
                 y_angle_model = value
-                ' Below 60 in magnitude, YOffset comes from CalcValue on the absolute angle, and
+                ' Below 40 in magnitude, YOffset comes from CalcValue on the absolute angle, and
                 ' XOffset returns to 0.
-                If Math.Abs(value) < 60 Then
+                If Math.Abs(value) < 40 Then
                     YOffset = CalcValue(0, 40, 0, 0.2, Math.Abs(value))
                     XOffset = 0
                 End If
-                ' Strictly between 60 and 90, only XOffset changes, and YOffset keeps its last
-                ' value. At exactly 60, or from 90 up, neither offset changes.
-                If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 60 Then
+                ' From 40 to below 90, only XOffset changes, and YOffset keeps its last
+                ' value. From 90 up, neither offset changes.
+                If Math.Abs(value) < 90 AndAlso Math.Abs(value) >= 40 Then
                     XOffset = CalcValue(40, 90, 0, 0.35, Math.Abs(value))
                 End If
                 NotifyPropertyChanged("YAngleModel")
