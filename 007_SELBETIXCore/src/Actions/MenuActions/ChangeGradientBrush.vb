@@ -25,7 +25,7 @@ Namespace Actions.MenuActions
 
         Public Shared ReadOnly Property ActionName() As String
             Get
-                Return "ChangeShapeParametersAction"
+                Return "ChangeGradientBrush"
             End Get
         End Property
 

@@ -22,7 +22,7 @@ Namespace Actions.MenuActions
 
         Public Shared ReadOnly Property ActionName() As String
             Get
-                Return "ChangeShapeParametersAction"
+                Return "ChangePensilShapeTip"
             End Get
         End Property
 
