@@ -491,10 +491,10 @@ Public Module GlobalDrawingState
             Return f_PenBorderThickness
         End Get
         Set(ByVal value As Double)
-            Dim oldfigure As Double = Helper.CloneObject(Of Double)(f_PenBorderThickness)
+            Dim oldValue As Double = Helper.CloneObject(Of Double)(f_PenBorderThickness)
             f_PenBorderThickness = value
             f_propertiesData(DrawingStatePropertiesNames.PenBorderThickness) = value
-            OnDrawingStateChanged("PenBorderThickness", oldfigure, value)
+            OnDrawingStateChanged("PenBorderThickness", oldValue, value)
         End Set
     End Property
 
@@ -556,10 +556,10 @@ Public Module GlobalDrawingState
             Return f_BrushBorderThickness
         End Get
         Set(ByVal value As Double)
-            Dim oldfigure As Double = Helper.CloneObject(Of Double)(f_BrushBorderThickness)
+            Dim oldValue As Double = Helper.CloneObject(Of Double)(f_BrushBorderThickness)
             f_BrushBorderThickness = value
             f_propertiesData(DrawingStatePropertiesNames.BrushBorderThickness) = value
-            OnDrawingStateChanged("BrushBorderThickness", oldfigure, value)
+            OnDrawingStateChanged("BrushBorderThickness", oldValue, value)
         End Set
     End Property
 
@@ -573,10 +573,10 @@ Public Module GlobalDrawingState
             Return f_ShapeBorderThickness
         End Get
         Set(ByVal value As Double)
-            Dim oldfigure As Double = Helper.CloneObject(Of Double)(f_ShapeBorderThickness)
+            Dim oldValue As Double = Helper.CloneObject(Of Double)(f_ShapeBorderThickness)
             f_ShapeBorderThickness = value
             f_propertiesData(DrawingStatePropertiesNames.ShapeBorderThickness) = value
-            OnDrawingStateChanged("ShapeBorderThickness", oldfigure, value)
+            OnDrawingStateChanged("ShapeBorderThickness", oldValue, value)
         End Set
     End Property
 
@@ -590,7 +590,7 @@ Public Module GlobalDrawingState
             Return f_backgroundColor
         End Get
         Set(ByVal value As Color)
-            Dim oldfigure As Color = Helper.CloneObject(Of Color)(f_backgroundColor)
+            Dim oldValue As Color = Helper.CloneObject(Of Color)(f_backgroundColor)
             ' Only the Text and shape tools receive this color; for any other tool it is just
             ' stored.
             If ToolType = ToolTypes.Text Then
@@ -605,7 +605,7 @@ Public Module GlobalDrawingState
             End If
             f_backgroundColor = value
             f_propertiesData(DrawingStatePropertiesNames.BackgroundColor) = value
-            OnDrawingStateChanged("BackgroundColor", oldfigure, value)
+            OnDrawingStateChanged("BackgroundColor", oldValue, value)
         End Set
     End Property
 
@@ -619,7 +619,7 @@ Public Module GlobalDrawingState
             Return f_ForegroundColor
         End Get
         Set(ByVal value As Color)
-            Dim oldfigure As Color = Helper.CloneObject(Of Color)(f_ForegroundColor)
+            Dim oldValue As Color = Helper.CloneObject(Of Color)(f_ForegroundColor)
             ' Unlike BorderColor, this pushes to both PenModel and TextModel whatever tool is
             ' active.
             If PenModel.BackgroundColor <> value Then
@@ -630,7 +630,7 @@ Public Module GlobalDrawingState
             End If
             f_ForegroundColor = value
             f_propertiesData(DrawingStatePropertiesNames.ForegroundColor) = value
-            OnDrawingStateChanged("ForegroundColor", oldfigure, value)
+            OnDrawingStateChanged("ForegroundColor", oldValue, value)
         End Set
     End Property
 
@@ -644,10 +644,10 @@ Public Module GlobalDrawingState
             Return f_brushType
         End Get
         Set(ByVal value As System.Windows.Media.Brush)
-            Dim oldfigure As Object = Helper.CloneObject(Of Object)(f_brushType)
+            Dim oldValue As Object = Helper.CloneObject(Of Object)(f_brushType)
             f_brushType = value
             f_propertiesData(DrawingStatePropertiesNames.BrushType) = value
-            OnDrawingStateChanged("BrushType", oldfigure, value)
+            OnDrawingStateChanged("BrushType", oldValue, value)
         End Set
     End Property
 
@@ -661,10 +661,10 @@ Public Module GlobalDrawingState
             Return f_FontColor
         End Get
         Set(ByVal value As Color)
-            Dim oldfigure As Color = Helper.CloneObject(Of Color)(f_FontColor)
+            Dim oldValue As Color = Helper.CloneObject(Of Color)(f_FontColor)
             f_FontColor = value
             f_propertiesData(DrawingStatePropertiesNames.FontColor) = value
-            OnDrawingStateChanged("FontColor", oldfigure, value)
+            OnDrawingStateChanged("FontColor", oldValue, value)
         End Set
     End Property
 
@@ -678,10 +678,10 @@ Public Module GlobalDrawingState
             Return f_FontStyle
         End Get
         Set(ByVal value As FontStyle)
-            Dim oldfigure As FontStyle = Helper.CloneObject(Of FontStyle)(f_FontStyle)
+            Dim oldValue As FontStyle = Helper.CloneObject(Of FontStyle)(f_FontStyle)
             f_FontStyle = value
             f_propertiesData(DrawingStatePropertiesNames.FontStyle) = value
-            OnDrawingStateChanged("FontStyle", oldfigure, value)
+            OnDrawingStateChanged("FontStyle", oldValue, value)
         End Set
     End Property
 
@@ -695,10 +695,10 @@ Public Module GlobalDrawingState
             Return f_FontWeight
         End Get
         Set(ByVal value As FontWeight)
-            Dim oldfigure As FontWeight = Helper.CloneObject(Of FontWeight)(f_FontWeight)
+            Dim oldValue As FontWeight = Helper.CloneObject(Of FontWeight)(f_FontWeight)
             f_FontWeight = value
             f_propertiesData(DrawingStatePropertiesNames.FontWeight) = value
-            OnDrawingStateChanged("FontWeight", oldfigure, value)
+            OnDrawingStateChanged("FontWeight", oldValue, value)
         End Set
     End Property
 
@@ -712,10 +712,10 @@ Public Module GlobalDrawingState
             Return f_FontStretch
         End Get
         Set(ByVal value As FontStretch)
-            Dim oldfigure As FontStretch = Helper.CloneObject(Of FontStretch)(f_FontStretch)
+            Dim oldValue As FontStretch = Helper.CloneObject(Of FontStretch)(f_FontStretch)
             f_FontStretch = value
             f_propertiesData(DrawingStatePropertiesNames.FontStretch) = value
-            OnDrawingStateChanged("FontStretch", oldfigure, value)
+            OnDrawingStateChanged("FontStretch", oldValue, value)
         End Set
     End Property
 
@@ -751,7 +751,7 @@ Public Module GlobalDrawingState
             Return f_FontSize
         End Get
         Set(ByVal value As Single)
-            Dim oldfigure As Single = Helper.CloneObject(Of Single)(f_FontSize)
+            Dim oldValue As Single = Helper.CloneObject(Of Single)(f_FontSize)
             ' The field is set before TextModel. If TextModel reports the change back through
             ' textModel_ChnageValue, the values already match and the round trip stops.
             f_FontSize = value
@@ -759,7 +759,7 @@ Public Module GlobalDrawingState
                 TextModel.FontSize = value
             End If
             f_propertiesData(DrawingStatePropertiesNames.FontSize) = value
-            OnDrawingStateChanged("FontSize", oldfigure, value)
+            OnDrawingStateChanged("FontSize", oldValue, value)
         End Set
     End Property
 
@@ -773,10 +773,10 @@ Public Module GlobalDrawingState
             Return f_FontDecorations
         End Get
         Set(ByVal value As FontDecorations)
-            Dim oldfigure As FontDecorations = Helper.CloneObject(Of FontDecorations)(f_FontDecorations)
+            Dim oldValue As FontDecorations = Helper.CloneObject(Of FontDecorations)(f_FontDecorations)
             f_FontDecorations = value
             f_propertiesData(DrawingStatePropertiesNames.FontDecorations) = value
-            OnDrawingStateChanged("FontDecorations", oldfigure, value)
+            OnDrawingStateChanged("FontDecorations", oldValue, value)
         End Set
     End Property
 
@@ -834,10 +834,10 @@ Public Module GlobalDrawingState
             Return f_Model
         End Get
         Set(ByVal value As Model)
-            Dim oldfigure As Model = Helper.CloneObject(Of Model)(f_Model)
+            Dim oldValue As Model = Helper.CloneObject(Of Model)(f_Model)
             f_Model = value
             f_propertiesData(DrawingStatePropertiesNames.Model) = value
-            OnDrawingStateChanged("Model", oldfigure, value)
+            OnDrawingStateChanged("Model", oldValue, value)
         End Set
     End Property
 
@@ -855,9 +855,9 @@ Public Module GlobalDrawingState
             Return f_textTool
         End Get
         Set(ByVal value As TextModel)
-            Dim oldfigure As TextModel = Helper.CloneObject(Of TextModel)(f_textTool)
+            Dim oldValue As TextModel = Helper.CloneObject(Of TextModel)(f_textTool)
             f_textTool = value
-            OnDrawingStateChanged("TextModel", oldfigure, value)
+            OnDrawingStateChanged("TextModel", oldValue, value)
         End Set
     End Property
 
@@ -871,9 +871,9 @@ Public Module GlobalDrawingState
             Return f_shapeTool
         End Get
         Set(ByVal value As ShapeModel)
-            Dim oldfigure As ShapeModel = Helper.CloneObject(Of ShapeModel)(f_shapeTool)
+            Dim oldValue As ShapeModel = Helper.CloneObject(Of ShapeModel)(f_shapeTool)
             f_shapeTool = value
-            OnDrawingStateChanged("ShapeModel", oldfigure, value)
+            OnDrawingStateChanged("ShapeModel", oldValue, value)
         End Set
     End Property
 
@@ -887,9 +887,9 @@ Public Module GlobalDrawingState
             Return f_penTool
         End Get
         Set(ByVal value As PenModel)
-            Dim oldfigure As PenModel = Helper.CloneObject(Of PenModel)(f_penTool)
+            Dim oldValue As PenModel = Helper.CloneObject(Of PenModel)(f_penTool)
             f_penTool = value
-            OnDrawingStateChanged("PenModel", oldfigure, value)
+            OnDrawingStateChanged("PenModel", oldValue, value)
         End Set
     End Property
 
@@ -903,9 +903,9 @@ Public Module GlobalDrawingState
             Return f_gradientModel
         End Get
         Set(ByVal value As GradientModel)
-            Dim oldfigure As GradientModel = Helper.CloneObject(Of GradientModel)(f_gradientModel)
+            Dim oldValue As GradientModel = Helper.CloneObject(Of GradientModel)(f_gradientModel)
             f_gradientModel = value
-            OnDrawingStateChanged("GradientModel", oldfigure, value)
+            OnDrawingStateChanged("GradientModel", oldValue, value)
         End Set
     End Property
 
