@@ -80,7 +80,6 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front1 As Material
         Get
-            Dim dfm1 As DiffuseMaterial = TryCast(Front, DiffuseMaterial)
             Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             ' The rectangle starts 80 rows down, trims 181 columns off the width and 160 rows off
             ' the height. An 800×1000 image gives a 619×840 region. Width and Height are
@@ -102,9 +101,7 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front2 As Material
         Get
-            Dim dfm1 As DiffuseMaterial = TryCast(Front, DiffuseMaterial)
             Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
-            Dim transgroup As New TransformGroup()
             ' The rectangle keeps the full width and drops 40 rows at the top and 40 at the
             ' bottom. An 800×1000 image gives 800×920.
             Dim cropRect As New System.Windows.Int32Rect(0, 40, CInt(datetoshow.Width), CInt(datetoshow.Height - 80))
@@ -123,7 +120,6 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front3 As Material
         Get
-            Dim dfm1 As DiffuseMaterial = TryCast(Front, DiffuseMaterial)
             Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             Dim transgroup As New TransformGroup()
             transgroup.Children.Add(New RotateTransform(-90))
@@ -142,7 +138,6 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front4 As Material
         Get
-            Dim dfm1 As DiffuseMaterial = TryCast(Front, DiffuseMaterial)
             Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             Dim transgroup As New TransformGroup()
 
