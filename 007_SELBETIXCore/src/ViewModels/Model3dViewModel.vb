@@ -80,13 +80,13 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front1 As Material
         Get
-            Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
+            Dim frontBitmap As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             ' The rectangle starts 80 rows down, trims 181 columns off the width and 160 rows off
             ' the height. An 800×1000 image gives a 619×840 region. Width and Height are
             ' device-independent units, which equal pixels only at 96 DPI. An image smaller than
             ' 181×160 gives a negative size and the crop fails.
-            Dim cropRect As New System.Windows.Int32Rect(0, 80, CInt(datetoshow.Width - 181), CInt(datetoshow.Height - 160))
-            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, cropRect)
+            Dim cropRect As New System.Windows.Int32Rect(0, 80, CInt(frontBitmap.Width - 181), CInt(frontBitmap.Height - 160))
+            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(frontBitmap.Source, cropRect)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = ncroppedImage
@@ -101,11 +101,11 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front2 As Material
         Get
-            Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
+            Dim frontBitmap As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             ' The rectangle keeps the full width and drops 40 rows at the top and 40 at the
             ' bottom. An 800×1000 image gives 800×920.
-            Dim cropRect As New System.Windows.Int32Rect(0, 40, CInt(datetoshow.Width), CInt(datetoshow.Height - 80))
-            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(datetoshow.Source, cropRect)
+            Dim cropRect As New System.Windows.Int32Rect(0, 40, CInt(frontBitmap.Width), CInt(frontBitmap.Height - 80))
+            Dim ncroppedImage As CroppedBitmap = New CroppedBitmap(frontBitmap.Source, cropRect)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = ncroppedImage
@@ -120,10 +120,10 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front3 As Material
         Get
-            Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
+            Dim frontBitmap As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             Dim transgroup As New TransformGroup()
             transgroup.Children.Add(New RotateTransform(-90))
-            Dim RotateImage As TransformedBitmap = New TransformedBitmap(datetoshow, transgroup)
+            Dim RotateImage As TransformedBitmap = New TransformedBitmap(frontBitmap, transgroup)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = RotateImage
@@ -138,12 +138,12 @@ Public Class Model3dViewModel
     ''' </summary>
     Public ReadOnly Property Front4 As Material
         Get
-            Dim datetoshow As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
+            Dim frontBitmap As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             Dim transgroup As New TransformGroup()
 
             transgroup.Children.Add(New ScaleTransform(1, -1))
 
-            Dim transformBmp As New TransformedBitmap(datetoshow, transgroup)
+            Dim transformBmp As New TransformedBitmap(frontBitmap, transgroup)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
             ib.ImageSource = transformBmp
