@@ -1508,9 +1508,7 @@ Public Class Model3dViewModel
     ''' = x2 the Double division yields Infinity or NaN rather than an exception.
     ''' </summary>
     Public Function CalcValue(x1 As Double, x2 As Double, y1 As Double, y2 As Double, val As Double) As Double
-        Dim k As Double
-        k = ((y2 - y1) * (val - x1)) / (x2 - x1) + y1
-        Return k
+        Return ((y2 - y1) * (val - x1)) / (x2 - x1) + y1
     End Function
 
     Private f_Location As Point
