@@ -133,8 +133,8 @@ Public Class ChangeWindowFocusAction
                             GlobalDrawingState.TextModel.FontSize = CType(selGraphicObject, GraphicsText).TextFontSize
                             ' Bold and Italic are true only for exactly the Bold weight and
                             ' the Italic style. Any other weight or style reads as False.
-                            GlobalDrawingState.TextModel.Bold = CType(IIf((CType(selGraphicObject, GraphicsText).TextFontWeight.Equals(FontWeights.Bold)), True, False), Boolean)
-                            GlobalDrawingState.TextModel.Italic = CType(IIf((CType(selGraphicObject, GraphicsText).TextFontStyle.Equals(FontStyles.Italic)), True, False), Boolean)
+                            GlobalDrawingState.TextModel.Bold = CType(selGraphicObject, GraphicsText).TextFontWeight.Equals(FontWeights.Bold)
+                            GlobalDrawingState.TextModel.Italic = CType(selGraphicObject, GraphicsText).TextFontStyle.Equals(FontStyles.Italic)
 
                         End If
 
