@@ -165,7 +165,7 @@ Public MustInherit Class Shape
         windowResizeAdorner = New ResizingAdorner(targetShape)
         ' The shape's parent, normally the draw panel, must be a FrameworkElement; any other type
         ' throws InvalidCastException here.
-        windowResizeAdorner.ParentElementControl = CType(CObj(targetShape.Parent), System.Windows.FrameworkElement)
+        windowResizeAdorner.ParentElementControl = CType(targetShape.Parent, System.Windows.FrameworkElement)
         windowResizeAdorner.ResizingElementControl = targetShape
     End Sub
 
