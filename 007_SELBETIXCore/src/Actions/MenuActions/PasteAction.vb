@@ -73,8 +73,6 @@ Public Class PasteAction
                 Next
 
 
-                Dim index As Integer = GlobalDrawingState.BufferModel.Count - 1
-
                 ' Buffered models are read in order, and each copy is inserted at position 0. For a
                 ' buffer [A,B], the list starts with B then A, mirroring the shapes, which are added
                 ' to the canvas end in the same order. All copies in one paste share the same counter.
@@ -88,7 +86,6 @@ Public Class PasteAction
                     NewCombineModelInstance.ModelScale = item.ModelScale
 
                     GlobalDrawingState.CombineModelSettings.ModelsList.Insert(0, NewCombineModelInstance)
-                    index -= 1
 
                 Next
             End If
