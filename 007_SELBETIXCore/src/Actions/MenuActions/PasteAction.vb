@@ -79,13 +79,13 @@ Public Class PasteAction
                 For Each item In GlobalDrawingState.BufferModel
 
                     ' The index argument is the list count before this copy is inserted.
-                    Dim NewCombineModelInstance = New CombineModelInstance(item.Name + "Copy" + counter.ToString, item.ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, item.ModelSize)
+                    Dim modelCopy = New CombineModelInstance(item.Name + "Copy" + counter.ToString, item.ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, item.ModelSize)
 
-                    NewCombineModelInstance.ModelAngle = item.ModelAngle
-                    NewCombineModelInstance.OpacityModel = item.OpacityModel
-                    NewCombineModelInstance.ModelScale = item.ModelScale
+                    modelCopy.ModelAngle = item.ModelAngle
+                    modelCopy.OpacityModel = item.OpacityModel
+                    modelCopy.ModelScale = item.ModelScale
 
-                    GlobalDrawingState.CombineModelSettings.ModelsList.Insert(0, NewCombineModelInstance)
+                    GlobalDrawingState.CombineModelSettings.ModelsList.Insert(0, modelCopy)
 
                 Next
             End If
