@@ -398,8 +398,6 @@ Public Class ResizingAdonerBase
         Dim hitThumb As Thumb = TryCast(sender, Thumb)
 
         If element IsNot Nothing AndAlso hitThumb IsNot Nothing Then
-            Dim parent As FrameworkElement = TryCast(IIf(f_parentElement Is Nothing, TryCast(element.Parent, FrameworkElement), f_parentElement), FrameworkElement)
-
             ' Ensure that the Width and Height are properly initialized after the resize.
             EnforceSize(element)
 
@@ -495,8 +493,6 @@ Public Class ResizingAdonerBase
         Dim hitThumb As Thumb = TryCast(sender, Thumb)
 
         If element IsNot Nothing AndAlso hitThumb IsNot Nothing Then
-            Dim parent As FrameworkElement = TryCast(IIf(f_parentElement Is Nothing, TryCast(element.Parent, FrameworkElement), f_parentElement), FrameworkElement)
-
             Dim origTop As Double
 
             ' Ensure that the Width and Height are properly initialized after the resize.
@@ -548,8 +544,6 @@ Public Class ResizingAdonerBase
         Dim hitThumb As Thumb = TryCast(sender, Thumb)
 
         If element IsNot Nothing AndAlso hitThumb IsNot Nothing Then
-            Dim parent As FrameworkElement = TryCast(IIf(f_parentElement Is Nothing, TryCast(element.Parent, FrameworkElement), f_parentElement), FrameworkElement)
-
             ' Ensure that the Width and Height are properly initialized after the resize.
             EnforceSize(element)
 
