@@ -22,7 +22,6 @@ Public Class MergeBackgroundAction
 
         Dim _editorWindow As Windows.IEditorWindow = p_actionState.State.EditorWindowControl
         Dim lst = DrawToolsLib.HelperFunctions.GetSelectedGraphicCollection(_editorWindow.DrawCanvas)
-        Dim _background As System.Windows.Media.Brush = _editorWindow.DrawCanvas.Background
         Dim _newBackGround As New System.Windows.Media.ImageBrush()
         Dim _rectToMerge As New System.Windows.Shapes.Rectangle
         ' The bitmap takes its size from the laid-out size, so the canvas must already be

@@ -29,7 +29,6 @@ Public Class CutAction
             Dim selectedElementCollection As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(.EditorWindowControl.DrawCanvas)
 
             Dim serializedGraphicsPrimitivesList As New List(Of PropertiesGraphicsBase)
-            Dim index As Integer = 0
             For Each element In selectedElementCollection
                 serializedGraphicsPrimitivesList.Add(element.CreateSerializedObject())
             Next
