@@ -47,13 +47,11 @@ Public Class CutAction
             End If
 
             If (GlobalDrawingState.CombineModelSettings.ModelsList.Count <> 0) AndAlso serializedGraphicsPrimitivesList.Count > 0 Then
-                Dim itemIndex As Integer = 0
                 For Each Item As CombineModelInstance In GlobalDrawingState.BufferModel
 
 
                     ' Each buffered model is removed as itself, wherever it stands in the list.
                     GlobalDrawingState.CombineModelSettings.ModelsList.Remove(Item)
-                    itemIndex += 1
                 Next
 
             End If
