@@ -284,14 +284,14 @@ Namespace ViewModels
             ' The container's children must match LayersCollection index for index. Later Grid
             ' children draw over earlier ones, so this swaps which of the two is on top.
             ' Afterwards the selected element sits at index - 1 and its neighbour at index.
-            Dim topElement As UIElement = _editorFieldsContainer.Children(index - 1)
-            Dim CurrentElement As UIElement = _editorFieldsContainer.Children(index)
+            Dim neighbourElement As UIElement = _editorFieldsContainer.Children(index - 1)
+            Dim selectedElement As UIElement = _editorFieldsContainer.Children(index)
 
-            _editorFieldsContainer.Children.Remove(CurrentElement)
-            _editorFieldsContainer.Children.Insert(index - 1, CurrentElement)
+            _editorFieldsContainer.Children.Remove(selectedElement)
+            _editorFieldsContainer.Children.Insert(index - 1, selectedElement)
 
-            _editorFieldsContainer.Children.Remove(topElement)
-            _editorFieldsContainer.Children.Insert(index, topElement)
+            _editorFieldsContainer.Children.Remove(neighbourElement)
+            _editorFieldsContainer.Children.Insert(index, neighbourElement)
           End If
         End If
       End If
@@ -320,14 +320,14 @@ Namespace ViewModels
             Me.SelectedLayer = Me.LayersCollection(index + 1)
 
 
-            Dim topElement As UIElement = _editorFieldsContainer.Children(index + 1)
-            Dim CurrentElement As UIElement = _editorFieldsContainer.Children(index)
+            Dim neighbourElement As UIElement = _editorFieldsContainer.Children(index + 1)
+            Dim selectedElement As UIElement = _editorFieldsContainer.Children(index)
 
-            _editorFieldsContainer.Children.Remove(CurrentElement)
-            _editorFieldsContainer.Children.Insert(index + 1, CurrentElement)
+            _editorFieldsContainer.Children.Remove(selectedElement)
+            _editorFieldsContainer.Children.Insert(index + 1, selectedElement)
 
-            _editorFieldsContainer.Children.Remove(topElement)
-            _editorFieldsContainer.Children.Insert(index, topElement)
+            _editorFieldsContainer.Children.Remove(neighbourElement)
+            _editorFieldsContainer.Children.Insert(index, neighbourElement)
           End If
         End If
       End If
