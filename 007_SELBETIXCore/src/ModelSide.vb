@@ -126,9 +126,9 @@ Public Class ModelSide : Inherits BaseModelSide
             If WindowLink.LayersVM.SelectedLayer Is Nothing Then Exit Sub
             'Сохранение ImageSource с Canvas'а в PreviewImageSource
             PreviewImageSource = Helper.ToPngImageSource(TryCast(WindowLink.View, FrameworkElement))
-            Dim selectedobj = TryCast(WindowLink.View, Grid)
+            Dim viewGrid = TryCast(WindowLink.View, Grid)
             Dim editorCanvas = WindowLink.LayersVM.SelectedLayer.DrawCanvas
-            Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), selectedobj)
+            Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), viewGrid)
 
             ' A centred canvas can sit at a half pixel, such as 12.5, so the offsets are rounded.
             ' The laid-out size matches the render even in a drag, before the next layout pass.
@@ -187,9 +187,9 @@ Public Class ModelSide : Inherits BaseModelSide
             ' Unlike ImageSourseUpdate, nothing here checks WindowLink or SelectedLayer, so both
             ' must be set before this is assigned. The getter returns the cropped image, not the
             ' value that was assigned.
-            Dim selectedobj = TryCast(WindowLink.View, Grid)
+            Dim viewGrid = TryCast(WindowLink.View, Grid)
             Dim editorCanvas = WindowLink.LayersVM.SelectedLayer.DrawCanvas
-            Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), selectedobj)
+            Dim locPoint As System.Windows.Point = editorCanvas.TranslatePoint(New System.Windows.Point(0, 0), viewGrid)
 
             ' Uses the same crop rule as ImageSourseUpdate: the canvas offset in the view, and
             ' the canvas's laid-out size.
