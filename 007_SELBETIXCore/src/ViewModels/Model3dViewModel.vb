@@ -1472,9 +1472,7 @@ Public Class Model3dViewModel
         ' source.
         Dim imsc As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bmp.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
 
-        Dim m As DiffuseMaterial = Nothing
-
-        m = New DiffuseMaterial()
+        Dim m As New DiffuseMaterial()
         Dim ib As New ImageBrush()
         ib.ImageSource = imsc
         m.Brush = ib
