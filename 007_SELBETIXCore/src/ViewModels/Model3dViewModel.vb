@@ -123,10 +123,10 @@ Public Class Model3dViewModel
             Dim frontBitmap As CroppedBitmap = TryCast(FrontImage, CroppedBitmap)
             Dim transgroup As New TransformGroup()
             transgroup.Children.Add(New RotateTransform(-90))
-            Dim RotateImage As TransformedBitmap = New TransformedBitmap(frontBitmap, transgroup)
+            Dim rotatedBitmap As TransformedBitmap = New TransformedBitmap(frontBitmap, transgroup)
             Dim m As New DiffuseMaterial()
             Dim ib As New ImageBrush()
-            ib.ImageSource = RotateImage
+            ib.ImageSource = rotatedBitmap
             m.Brush = ib
             Return m
         End Get
