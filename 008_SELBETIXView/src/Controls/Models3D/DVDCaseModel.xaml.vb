@@ -196,7 +196,7 @@ Namespace Controls.Models3D
             ' Both Loaded and IsVisibleChanged call this method, and it only does work once both
             ' conditions hold. It rebuilds the reflection on every call.
             If reflectionViewPort.Visibility = Windows.Visibility.Visible AndAlso is_Loaded Then
-                Dim reeffect As New ReflectionEffect
+                Dim reflection As New ReflectionEffect
                 ' The reflection groups get clones, so later edits to the live model are not seen
                 ' until this runs again.
                 ActionRef.Children = ActionModel.Children.CloneCurrentValue
@@ -204,8 +204,8 @@ Namespace Controls.Models3D
                 ' DataContext must be a Model3dViewModel here. If it is not, d is Nothing and the
                 ' next line throws.
                 Dim d = TryCast(DataContext, Model3dViewModel)
-                reeffect.AddOpacityMask(Me.ActionRef, d.ReflectionStrength, d.BackgroundColor)
-                reeffect.AddOpacityMask(Me.NoActionRef, d.ReflectionStrength, d.BackgroundColor)
+                reflection.AddOpacityMask(Me.ActionRef, d.ReflectionStrength, d.BackgroundColor)
+                reflection.AddOpacityMask(Me.NoActionRef, d.ReflectionStrength, d.BackgroundColor)
                 ' The planes get the transparent material only when ReflectionStrength is
                 ' non-zero.
                 If (TryCast(DataContext, Model3dViewModel)).ReflectionStrength <> 0 Then
@@ -214,8 +214,8 @@ Namespace Controls.Models3D
                     Plane2.BackMaterial = CType(Me.FindResource("Model3DGroup_1_2"), System.Windows.Media.Media3D.Material)
                     Plane2.Material = CType(Me.FindResource("Model3DGroup_1_2"), System.Windows.Media.Media3D.Material)
                 End If
-                reeffect.AddOpacityMask(Me.No1, d.ReflectionStrength, d.BackgroundColor)
-                reeffect.AddOpacityMask(Me.No2, d.ReflectionStrength, d.BackgroundColor)
+                reflection.AddOpacityMask(Me.No1, d.ReflectionStrength, d.BackgroundColor)
+                reflection.AddOpacityMask(Me.No2, d.ReflectionStrength, d.BackgroundColor)
             End If
         End Sub
 

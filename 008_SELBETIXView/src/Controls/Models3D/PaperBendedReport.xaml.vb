@@ -130,7 +130,7 @@ Namespace Controls.Models3D
             ' Both Loaded and IsVisibleChanged call this, so it runs only once both conditions
             ' hold.
             If reflectionViewPort.Visibility = Windows.Visibility.Visible AndAlso is_Loaded Then
-                Dim fefects As New ReflectionEffect()
+                Dim effect As New ReflectionEffect()
 
                 FirstActionRef.Children = FirstActionModel.Children.CloneCurrentValue()
                 NoActionRef.Children = NoActionModel.Children.CloneCurrentValue()
@@ -138,7 +138,7 @@ Namespace Controls.Models3D
                 BackRef.Children = BackModel.Children.CloneCurrentValue()
 
                 Dim m3dvm As Core.ViewModels.Model3dViewModel = TryCast(Me.DataContext, Core.ViewModels.Model3dViewModel)
-                fefects.WithBackMaterial = False
+                effect.WithBackMaterial = False
 
                 Dim i As Integer
 
@@ -155,11 +155,11 @@ Namespace Controls.Models3D
                 For i = 0 To TorusGoupRef.Children.Count - 1
                     ' The first clone gets 0.85 and each next one loses 1/n; with 12 clones the
                     ' seventh gets 0.35.
-                    fefects.AddOpacity(TorusGoupRef.Children(i), 0.85 - 1.0 / TorusGoupRef.Children.Count * i)
+                    effect.AddOpacity(TorusGoupRef.Children(i), 0.85 - 1.0 / TorusGoupRef.Children.Count * i)
                 Next
                 ' The opacity mask is added only when the strength is exactly zero.
                 If (TryCast(Me.DataContext, Core.ViewModels.Model3dViewModel).ReflectionStrength = 0.0) Then
-                    fefects.AddOpacityMask(NoOpacityRef, m3dvm.ReflectionStrength, m3dvm.BackgroundColor)
+                    effect.AddOpacityMask(NoOpacityRef, m3dvm.ReflectionStrength, m3dvm.BackgroundColor)
                 End If
 
             End If
