@@ -1488,15 +1488,15 @@ Public Class MainWindow
         Dim dg As New FontDialogWindow()
         dg.Style = Application.Current.Resources("WindowDialogStyle")
         dg.Owner = Me
-        Dim dga As New FontState
-        dga.FontFamily = GlobalDrawingState.Font
-        dga.FontSize = GlobalDrawingState.FontSize
-        dga.FontStretch = GlobalDrawingState.FontStretch
-        dga.FontStyle = GlobalDrawingState.FontStyle
-        dga.FontWeight = GlobalDrawingState.FontWeight
-        dga.FontDecorations = GlobalDrawingState.FontDecorations.TextDecorationCollection
+        Dim currentFont As New FontState
+        currentFont.FontFamily = GlobalDrawingState.Font
+        currentFont.FontSize = GlobalDrawingState.FontSize
+        currentFont.FontStretch = GlobalDrawingState.FontStretch
+        currentFont.FontStyle = GlobalDrawingState.FontStyle
+        currentFont.FontWeight = GlobalDrawingState.FontWeight
+        currentFont.FontDecorations = GlobalDrawingState.FontDecorations.TextDecorationCollection
 
-        dg.SetPropertiesFromFontState(dga)
+        dg.SetPropertiesFromFontState(currentFont)
         If dg.ShowDialog.Value Then
             Dim selectedFont = dg.GetFontState
             GlobalDrawingState.Font = selectedFont.FontFamily
