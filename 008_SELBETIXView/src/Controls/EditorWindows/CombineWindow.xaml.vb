@@ -526,9 +526,8 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineRotateAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
-                    For Each g As GraphicsBase In gr1
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    For Each g As GraphicsBase In selectedGraphics
                         ' The angle is set outright to the negated recorded angle rather than
                         ' added to the current one.
                         g.RotateAngle = -1 * (TryCast(command, CombineRotateAction).NewAngle)
@@ -539,9 +538,8 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineFlipAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
-                    For Each g As GraphicsBase In gr1
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    For Each g As GraphicsBase In selectedGraphics
                         ' Flip values are applied again: ScaleX 1 times -1 is -1, and times -1
                         ' again is 1.
                         g.ScaleX *= (TryCast(command, CombineFlipAction).FlipValue.X)
@@ -553,10 +551,9 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineOpacityAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
-                    For Each g As GraphicsBase In gr1
+                    For Each g As GraphicsBase In selectedGraphics
                         ' NewOpacity is a delta (see SetOpacity): raising 0.4 to 0.7 stores 0.3,
                         ' and undo gives 0.7 - 0.3 = 0.4.
                         g.Opacity = g.Opacity - TryCast(command, CombineOpacityAction).NewOpacity
@@ -571,10 +568,9 @@ Namespace Controls.EditorWindows
 
                     Next
 
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
-                    For Each g As GraphicsBase In gr1
+                    For Each g As GraphicsBase In selectedGraphics
                         ' Delta is old minus new (see MouseUp), so adding it returns the graphics
                         ' to where they were.
                         g.Move(TryCast(command, CombineMoveAction).Delta.X, TryCast(command, CombineMoveAction).Delta.Y)
@@ -593,10 +589,9 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineResizeAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
-                    For Each g As GraphicsBase In gr1
+                    For Each g As GraphicsBase In selectedGraphics
                         ' MoveTo + Delta is the handle position before the resize; see the worked
                         ' example in MouseUp.
                         g.MoveHandleTo(New Point(TryCast(command, CombineResizeAction).MoveTo.X + TryCast(command, CombineResizeAction).Delta.X, TryCast(command, CombineResizeAction).MoveTo.Y + TryCast(command, CombineResizeAction).Delta.Y), TryCast(command, CombineResizeAction).HandleNumber)
@@ -666,9 +661,8 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineRotateAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
-                    For Each g As GraphicsBase In gr1
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    For Each g As GraphicsBase In selectedGraphics
                         ' Redo sets the recorded angle outright.
                         g.RotateAngle = (TryCast(command, CombineRotateAction).NewAngle)
                         g.RefreshDrawing()
@@ -679,9 +673,8 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineFlipAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
-                    For Each g As GraphicsBase In gr1
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    For Each g As GraphicsBase In selectedGraphics
                         g.ScaleX *= TryCast(command, CombineFlipAction).FlipValue.X
                         g.ScaleY *= TryCast(command, CombineFlipAction).FlipValue.Y
                         g.RefreshDrawing()
@@ -692,11 +685,10 @@ Namespace Controls.EditorWindows
                         item.IsSelected = True
 
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
 
-                    For Each g As GraphicsBase In gr1
+                    For Each g As GraphicsBase In selectedGraphics
                         g.Opacity = g.Opacity + TryCast(command, CombineOpacityAction).NewOpacity
                         g.RefreshDrawing()
                     Next
@@ -706,10 +698,9 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineMoveAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
-                    For Each g As GraphicsBase In gr1
+                    For Each g As GraphicsBase In selectedGraphics
                         ' The negated delta reapplies the original move.
                         g.Move(-1 * (TryCast(command, CombineMoveAction).Delta.X), -1 * (TryCast(command, CombineMoveAction).Delta.Y))
                         g.RefreshDrawing()
@@ -725,9 +716,8 @@ Namespace Controls.EditorWindows
                     For Each item As CombineModelInstance In TryCast(command, CombineResizeAction).ModelList
                         item.IsSelected = True
                     Next
-                    Dim gr1 As List(Of GraphicsBase) = New List(Of GraphicsBase)()
-                    gr1 = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
-                    For Each g As GraphicsBase In gr1
+                    Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
+                    For Each g As GraphicsBase In selectedGraphics
 
                         ' MoveTo is where the handle ended, so moving it back there redoes the
                         ' resize.
