@@ -34,8 +34,8 @@ Public Class FileManager
     ''' </summary>
     Dim CurrentSaveItem As New SavedItem
 
-    Public Sub SaveFile(ByVal visual As FrameworkElement, ByVal modelSettins As ModelSettingsProperty)
-        SaveFileAs(visual, TryCast(visual, MainWindow).CurrentModel.ModelPath, modelSettins)
+    Public Sub SaveFile(ByVal visual As FrameworkElement, ByVal modelSettings As ModelSettingsProperty)
+        SaveFileAs(visual, TryCast(visual, MainWindow).CurrentModel.ModelPath, modelSettings)
     End Sub
 
     ''' <summary>
@@ -78,7 +78,7 @@ Public Class FileManager
     ''' Returns True as soon as the save thread starts, not when the file is written, and False
     ''' only when the dialog is cancelled. A non-empty filePath saves there without asking.
     ''' </summary>
-    Public Function SaveFileAs(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettins As ModelSettingsProperty) As Boolean
+    Public Function SaveFileAs(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettings As ModelSettingsProperty) As Boolean
 
         Dim dlg As New System.Windows.Forms.SaveFileDialog
         ' The format is taken from the chosen file's extension in SaveFileSub, not from the
@@ -93,7 +93,7 @@ Public Class FileManager
             Mouse.SetCursor(Cursors.Wait)
             ShowLoader(TryCast(visual, MainWindow))
             Dim tr As New Thread(AddressOf ThreadedMethod)
-            tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettins))
+            tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettings))
             ' The cursor is restored before the save runs; the loader overlay serves as the
             ' busy indicator.
             Mouse.SetCursor(Cursors.Arrow)
@@ -111,7 +111,7 @@ Public Class FileManager
                 Mouse.SetCursor(Cursors.Wait)
                 ShowLoader(TryCast(visual, MainWindow))
                 Dim tr As New Thread(AddressOf ThreadedMethod)
-                tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettins))
+                tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettings))
                 LoadModel = False
                 Mouse.SetCursor(Cursors.Arrow)
                 Return True
@@ -129,12 +129,12 @@ Public Class FileManager
     ''' selects "png". The match is case-sensitive, so "cover.PNG" matches no case and nothing
     ''' is written.
     ''' </summary>
-    Public Sub SaveFileSub(ByVal filepath As String, ByVal visual As FrameworkElement, ByVal modelSettins As ModelSettingsProperty)
+    Public Sub SaveFileSub(ByVal filepath As String, ByVal visual As FrameworkElement, ByVal modelSettings As ModelSettingsProperty)
         InitialDirectory = filepath.Substring(0, filepath.LastIndexOf("\"))
 
         Select Case filepath.Substring(filepath.LastIndexOf(".") + 1, filepath.Length - 1 - filepath.LastIndexOf("."))
             Case "selbetix"
-                SaveToPrt(visual, filepath, modelSettins)
+                SaveToPrt(visual, filepath, modelSettings)
             Case "xml"
                 SaveToXml(visual, filepath)
             Case "png"
@@ -244,7 +244,7 @@ Public Class FileManager
     End Function
 
 #Region "Saving"
-    Private Sub SaveToPrt(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettins As ModelSettingsProperty)
+    Private Sub SaveToPrt(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettings As ModelSettingsProperty)
         Dim TempFolderName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".") - 1 - filePath.LastIndexOf("\"))
         ' The project is staged in a folder named after the target without its extension.
         ' "C:\a\Cover.selbetix" is staged in "C:\a\Cover", which CreateZip zips into
@@ -262,12 +262,12 @@ Public Class FileManager
             My.Computer.FileSystem.DeleteFile(di.FullName & "\flatten.png")
         End If
 
-        If modelSettins IsNot Nothing Then
+        If modelSettings IsNot Nothing Then
             'create prewiev image
-            If modelSettins.PreviewImage IsNot Nothing Then
+            If modelSettings.PreviewImage IsNot Nothing Then
                 ' OpenFlattenImage loads any .png from the top folder, so this file is the
                 ' preview it returns.
-                Dim bFrame As BitmapFrame = BitmapFrame.Create(modelSettins.PreviewImage)
+                Dim bFrame As BitmapFrame = BitmapFrame.Create(modelSettings.PreviewImage)
                 Dim m_Encoder As PngBitmapEncoder = New PngBitmapEncoder
                 m_Encoder.Frames.Add(bFrame)
 
@@ -281,15 +281,15 @@ Public Class FileManager
 
             ' Every action is saved with LivePreview on. The live settings object is changed
             ' as well.
-            For Each action In modelSettins.ActionList
+            For Each action In modelSettings.ActionList
                 action.LivePreview = True
             Next
             Dim path As String = di.FullName & "\ModelSettings.xml"
-            modelSettins.IsHard = TryCast(visual, MainWindow).CurrentModelPanel.Hardcover.IsChecked
+            modelSettings.IsHard = TryCast(visual, MainWindow).CurrentModelPanel.Hardcover.IsChecked
             Dim writer As New StreamWriter(path)
-            Dim s As New XmlSerializer(modelSettins.GetType)
+            Dim s As New XmlSerializer(modelSettings.GetType)
 
-            s.Serialize(writer, modelSettins)
+            s.Serialize(writer, modelSettings)
             writer.Close()
 
         End If
@@ -364,7 +364,7 @@ Public Class FileManager
     ''' Renders at 600 DPI (6.25 × 96). A 400×600 element becomes a 2500×3750 pixel bitmap,
     ''' while drawing coordinates stay in 400×600 units.
     ''' </summary>
-    Function ToBitmap(ByVal visual As FrameworkElement, ByVal backgroung As Color, ByVal BitmapScale As System.Windows.Point) As RenderTargetBitmap
+    Function ToBitmap(ByVal visual As FrameworkElement, ByVal background As Color, ByVal BitmapScale As System.Windows.Point) As RenderTargetBitmap
         Dim width As Integer = visual.ActualWidth
         Dim height As Integer = visual.ActualHeight
         ' Clip must be Nothing or a RectangleGeometry, because another geometry fails this
@@ -393,7 +393,7 @@ Public Class FileManager
         Using dContext As DrawingContext = dVisual.RenderOpen()
             ' The background is drawn before the transform is pushed, so it always covers the
             ' full area and fills transparent parts.
-            dContext.DrawRectangle(New SolidColorBrush(backgroung), Nothing, New Rect(New Point(0, 0), New Point(width, height)))
+            dContext.DrawRectangle(New SolidColorBrush(background), Nothing, New Rect(New Point(0, 0), New Point(width, height)))
             ' Only elements wider than 400 are scaled, about their center. With Point(0.75, 1)
             ' an 800-wide view is drawn 600 wide, with background strips on both sides.
             If width > 400 Then
@@ -411,9 +411,9 @@ Public Class FileManager
     ''' An encoder can be saved only once, so callers pass a new one each time. Errors from
     ''' creating or writing the file are caught here.
     ''' </summary>
-    Private Sub SaveUsingEncoder(ByVal visual As FrameworkElement, ByVal fileName As String, ByVal encoder As BitmapEncoder, ByVal backgroung As Color, ByVal scale As System.Windows.Point)
+    Private Sub SaveUsingEncoder(ByVal visual As FrameworkElement, ByVal fileName As String, ByVal encoder As BitmapEncoder, ByVal background As Color, ByVal scale As System.Windows.Point)
 
-        Dim bFrame As BitmapFrame = BitmapFrame.Create(ToBitmap(visual, backgroung, scale))
+        Dim bFrame As BitmapFrame = BitmapFrame.Create(ToBitmap(visual, background, scale))
         encoder.Frames.Add(bFrame)
 
         Try
