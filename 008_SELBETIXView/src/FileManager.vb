@@ -753,34 +753,34 @@ Public Class FileManager
 
                 SaveImagesXml(imagesProperties, images, indexes, fileName)
 
-                ' count1 is the number of non-image graphics still on the canvas. All of them
-                ' are removed so each image can be rendered alone.
-                Dim count1 As Integer = list.Count - images.Count
+                ' nonImageCount is the number of non-image graphics still on the canvas. All of
+                ' them are removed so each image can be rendered alone.
+                Dim nonImageCount As Integer = list.Count - images.Count
 
-                For index22 = count1 - 1 To 0 Step -1
-                    canvas.RemoveAt(index22)
+                For i = nonImageCount - 1 To 0 Step -1
+                    canvas.RemoveAt(i)
                 Next
 
                 ' Each image is added alone at position 0 and rendered to "<n>.png", where n
                 ' matches its Name attribute in Images.xml. It is then removed and its
                 ' original bounds are restored.
-                For index22 = 0 To images.Count - 1
-                    canvas.Add(images(index22))
+                For i = 0 To images.Count - 1
+                    canvas.Add(images(i))
                     Dim m_Encoder As New PngBitmapEncoder
-                    SaveImagesForXml(images(index22), String.Format("{0}\\{1}.png", fileName, index22.ToString), m_Encoder)
+                    SaveImagesForXml(images(i), String.Format("{0}\\{1}.png", fileName, i.ToString), m_Encoder)
                     canvas.RemoveAt(0)
 
-                    images(index22).Left = imagesProperties(index22).Left
-                    images(index22).Top = imagesProperties(index22).Top
-                    images(index22).Right = imagesProperties(index22).Right
-                    images(index22).Bottom = imagesProperties(index22).Bottom
+                    images(i).Left = imagesProperties(i).Left
+                    images(i).Top = imagesProperties(i).Top
+                    images(i).Right = imagesProperties(i).Right
+                    images(i).Bottom = imagesProperties(i).Bottom
 
                 Next
 
                 ' The full list is added back in reverse list order, which restores the canvas
                 ' contents and stacking order as they were before saving.
-                For index22 = list.Count - 1 To 0 Step -1
-                    canvas.Add(list(index22))
+                For i = list.Count - 1 To 0 Step -1
+                    canvas.Add(list(i))
                 Next
 
                 ' The layer folder is zipped into "<n>.selbetix" and deleted before the window
