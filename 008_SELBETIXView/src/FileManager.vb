@@ -527,7 +527,6 @@ Public Class FileManager
     Public Sub SaveImagesXml(ByVal imagesProperties As List(Of Object), ByVal images As List(Of Object), ByVal indexes As List(Of Integer), ByVal fileName As String)
         Dim xmlDoc As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim xmlElement As XmlElement
         Dim xmlAttribute As XmlAttribute
 
         Dim xmlDeclaration As XmlDeclaration = xmlDoc.CreateXmlDeclaration("1.0", Nothing, Nothing)
@@ -860,7 +859,6 @@ Public Class FileManager
     ''' message and returns False. A cancelled dialog leaves FileName empty and returns False.
     ''' </summary>
     Public Function OpenTemplate(ByRef visual As FrameworkElement, ByVal path As String) As Boolean
-        Dim paths = String.Empty
         ModelPath = String.Empty
 
         If path IsNot Nothing Then
@@ -937,7 +935,6 @@ Public Class FileManager
                     TryCast(visual, MainWindow).ModelSettings = _modelSettings
                 End If
             Next
-            Dim listCount = 0
 
             ' The first line of model.txt must be an integer. When no .txt file was found,
             ' modelItemI is still "" and Parse throws.
@@ -989,7 +986,6 @@ Public Class FileManager
             If (ExtractZip(FilePath)) Then
 
                 Dim modelItemI = ""
-                Dim modelBackground As String = String.Empty
 
                 For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
 
@@ -1084,7 +1080,6 @@ Public Class FileManager
                 ' written by SaveToZip.
                 Dim layerName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".") - filePath.LastIndexOf("\") - 1)
                 filePath = String.Format("{0}\{1}\{2}", filePath.Substring(0, filePath.LastIndexOf("\")), layerName, String.Format("{0}.xml", layerName))
-                Dim tempName As String = filePath.Substring(0, filePath.LastIndexOf("\"))
                 dc.Clear()
                 dc.Load(filePath)
                 dc.SelectAll()

@@ -31,7 +31,6 @@ Partial Public Class CombineSettinsPanel
             Dim item As Object = parent.Items.GetItemAt(parent.OriginalItemIndex)
             Dim index As Integer = parent.SelectedIndex
 
-            Dim state As CustomListBoxItem = TryCast(Me.ModelListBox.SelectedItem, CustomListBoxItem)
             Dim s = index - parent.OriginalItemIndex
             ' A drop at the original position runs no action at all.
             If s = 0 Then
