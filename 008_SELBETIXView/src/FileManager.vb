@@ -991,15 +991,15 @@ Public Class FileManager
 
                     If fileItem.Substring(fileItem.LastIndexOf(".")) = ".png" Then
 
-                        Dim fileStreamL As New FileStream(fileItem, System.IO.FileMode.Open)
+                        Dim imageFile As New FileStream(fileItem, System.IO.FileMode.Open)
 
                         Dim memStream As New MemoryStream()
                         ' A VB array bound is the upper index, so this allocates Length+1
                         ' bytes. The last byte stays zero and is copied too.
-                        Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
+                        Dim bytes As Byte() = New Byte(imageFile.Length) {}
                         Dim index As Long
-                        For index = 0 To fileStreamL.Length - 1
-                            bytes(index) = fileStreamL.ReadByte()
+                        For index = 0 To imageFile.Length - 1
+                            bytes(index) = imageFile.ReadByte()
                         Next index
                         memStream.Write(bytes, 0, bytes.Length)
                         memStream.Seek(0, SeekOrigin.Begin)
@@ -1010,7 +1010,7 @@ Public Class FileManager
                         bImage.StreamSource = memStream
                         bImage.EndInit()
 
-                        fileStreamL.Close()
+                        imageFile.Close()
 
                     End If
 
@@ -1090,19 +1090,19 @@ Public Class FileManager
                 dc.LoadBackground(tempXml)
                 If System.IO.File.Exists(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp")) Then
                     Dim bImage As New BitmapImage
-                    Dim fileStreamL As New FileStream(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp"), System.IO.FileMode.Open)
+                    Dim imageFile As New FileStream(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp"), System.IO.FileMode.Open)
                     Dim memStream As New MemoryStream()
-                    Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
+                    Dim bytes As Byte() = New Byte(imageFile.Length) {}
                     Dim index As Long
-                    For index = 0 To fileStreamL.Length - 1
-                        bytes(index) = fileStreamL.ReadByte()
+                    For index = 0 To imageFile.Length - 1
+                        bytes(index) = imageFile.ReadByte()
                     Next index
                     memStream.Write(bytes, 0, bytes.Length)
                     memStream.Seek(0, SeekOrigin.Begin)
                     bImage.BeginInit()
                     bImage.StreamSource = memStream
                     bImage.EndInit()
-                    fileStreamL.Close()
+                    imageFile.Close()
                     Dim image As New ImageBrush
                     image.ImageSource = bImage
                     image.Stretch = Stretch.Fill
@@ -1153,21 +1153,21 @@ Public Class FileManager
                     If index1 < j AndAlso q.Count <> 0 AndAlso q(index1).Index = index Then
 
                         Dim tempImage As New BitmapImage
-                        Dim fileStreamL As New FileStream(String.Format("{0}{1}.png", filePath, q(index1).Name), System.IO.FileMode.Open)
+                        Dim imageFile As New FileStream(String.Format("{0}{1}.png", filePath, q(index1).Name), System.IO.FileMode.Open)
 
                         'wczytywanie obrazka
                         Dim memStream As New MemoryStream()
-                        Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
+                        Dim bytes As Byte() = New Byte(imageFile.Length) {}
                         Dim index22 As Long
-                        For index22 = 0 To fileStreamL.Length - 1
-                            bytes(index22) = fileStreamL.ReadByte()
+                        For index22 = 0 To imageFile.Length - 1
+                            bytes(index22) = imageFile.ReadByte()
                         Next index22
                         memStream.Write(bytes, 0, bytes.Length)
                         memStream.Seek(0, SeekOrigin.Begin)
                         tempImage.BeginInit()
                         tempImage.StreamSource = memStream
                         tempImage.EndInit()
-                        fileStreamL.Close()
+                        imageFile.Close()
 
 
                         Dim drw As DrawingVisual
