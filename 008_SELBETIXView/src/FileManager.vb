@@ -1122,7 +1122,7 @@ Public Class FileManager
                 End Using
 
 
-                Dim q = From temp In XDOC.Descendants("Image")
+                Dim savedImages = From temp In XDOC.Descendants("Image")
                         Select Name = temp.Attribute("Name").Value,
                                Left = temp.Attribute("Left").Value,
                                Top = temp.Attribute("Top").Value,
@@ -1143,17 +1143,17 @@ Public Class FileManager
                 Next
 
                 'check inserts additional shape
-                Dim imageCount As Integer = list.Count + q.Count
-                Dim j As Integer = q.Count
+                Dim graphicCount As Integer = list.Count + savedImages.Count
+                Dim savedImageCount As Integer = savedImages.Count
 
-                Dim index1 As Integer = j - 1
-                Dim index2 As Integer = list.Count - 1
-                For index = 0 To imageCount - 1
+                Dim savedImageIndex As Integer = savedImageCount - 1
+                Dim listIndex As Integer = list.Count - 1
+                For index = 0 To graphicCount - 1
 
-                    If index1 < j AndAlso q.Count <> 0 AndAlso q(index1).Index = index Then
+                    If savedImageIndex < savedImageCount AndAlso savedImages.Count <> 0 AndAlso savedImages(savedImageIndex).Index = index Then
 
                         Dim tempImage As New BitmapImage
-                        Dim imageFile As New FileStream(String.Format("{0}{1}.png", filePath, q(index1).Name), System.IO.FileMode.Open)
+                        Dim imageFile As New FileStream(String.Format("{0}{1}.png", filePath, savedImages(savedImageIndex).Name), System.IO.FileMode.Open)
 
                         'wczytywanie obrazka
                         Dim memStream As New MemoryStream()
@@ -1174,43 +1174,43 @@ Public Class FileManager
                         Dim OpenDrawingContext As DrawingContext
                         drw = New DrawingVisual()
                         OpenDrawingContext = drw.RenderOpen()
-                        Dim width As Integer = Double.Parse(q(index1).Right) - Double.Parse(q(index1).Left)
-                        Dim height As Integer = Double.Parse(q(index1).Bottom) - Double.Parse(q(index1).Top)
+                        Dim width As Integer = Double.Parse(savedImages(savedImageIndex).Right) - Double.Parse(savedImages(savedImageIndex).Left)
+                        Dim height As Integer = Double.Parse(savedImages(savedImageIndex).Bottom) - Double.Parse(savedImages(savedImageIndex).Top)
                         Dim imageRect As New Rect(0, 0, width, height)
                         OpenDrawingContext.DrawImage(tempImage, imageRect)
 
                         OpenDrawingContext.Close()
 
                         Dim s As AdditionalShapeBase
-                        If q(index1).AdditionalMark <> 0 Then
-                            Select Case q(index1).AdditionalMark
+                        If savedImages(savedImageIndex).AdditionalMark <> 0 Then
+                            Select Case savedImages(savedImageIndex).AdditionalMark
                                 Case AdditionalMarks.ThumbTaask
-                                    s = New ThumbTaskAdditionalShape(Double.Parse(q(index1).Left, cultureInfo), Double.Parse(q(index1).Top, cultureInfo), Double.Parse(q(index1).Right, cultureInfo), Double.Parse(q(index1).Bottom, cultureInfo),
-                                                                     Double.Parse(q(index1).Thickness, cultureInfo), 1, tempImage, 0, Byte.Parse(q(index1).A), Byte.Parse(q(index1).R), Byte.Parse(q(index1).G), Byte.Parse(q(index1).B))
+                                    s = New ThumbTaskAdditionalShape(Double.Parse(savedImages(savedImageIndex).Left, cultureInfo), Double.Parse(savedImages(savedImageIndex).Top, cultureInfo), Double.Parse(savedImages(savedImageIndex).Right, cultureInfo), Double.Parse(savedImages(savedImageIndex).Bottom, cultureInfo),
+                                                                     Double.Parse(savedImages(savedImageIndex).Thickness, cultureInfo), 1, tempImage, 0, Byte.Parse(savedImages(savedImageIndex).A), Byte.Parse(savedImages(savedImageIndex).R), Byte.Parse(savedImages(savedImageIndex).G), Byte.Parse(savedImages(savedImageIndex).B))
                             End Select
-                            s.OriginalAngle = Double.Parse(q(index1).OriginalAngle, cultureInfo)
+                            s.OriginalAngle = Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo)
                             dc.Add(s)
                         Else
                             ' The angle is applied only when it is not a multiple of 90. For
                             ' example, 45 is applied and 180 is not.
-                            Dim shape = New GraphicsImage(q(index1).Left, q(index1).Top, q(index1).Right, q(index1).Bottom, 1, Colors.Transparent, tempImage, 0)
-                            If Double.Parse(q(index1).OriginalAngle, cultureInfo) Mod 90 <> 0 Then
-                                shape.OriginalAngle = Double.Parse(q(index1).OriginalAngle, cultureInfo)
+                            Dim shape = New GraphicsImage(savedImages(savedImageIndex).Left, savedImages(savedImageIndex).Top, savedImages(savedImageIndex).Right, savedImages(savedImageIndex).Bottom, 1, Colors.Transparent, tempImage, 0)
+                            If Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo) Mod 90 <> 0 Then
+                                shape.OriginalAngle = Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo)
                                 shape.RefreshDrawing()
                             End If
                             dc.Add(shape)
                         End If
 
-                        ' index1 is clamped at 0 so q(index1) stays valid after every image
-                        ' has been placed. Index only grows, so the first image's Index cannot
-                        ' match again.
-                        index1 -= 1
-                        If index1 < 0 Then
-                            index1 = 0
+                        ' savedImageIndex is clamped at 0 so savedImages(savedImageIndex) stays
+                        ' valid after every image has been placed. Index only grows, so the first
+                        ' image's Index cannot match again.
+                        savedImageIndex -= 1
+                        If savedImageIndex < 0 Then
+                            savedImageIndex = 0
                         End If
                     Else
-                        dc.Add(list(index2))
-                        index2 -= 1
+                        dc.Add(list(listIndex))
+                        listIndex -= 1
                         HelperFunctions.ApplyFillTool(dc, True)
                     End If
                 Next
