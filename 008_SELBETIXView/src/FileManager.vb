@@ -1138,8 +1138,8 @@ Public Class FileManager
                                B = temp.Attribute("B").Value
 
 
-                For index22 = list.Count - 1 To 0 Step -1
-                    dc.RemoveAt(index22)
+                For i = list.Count - 1 To 0 Step -1
+                    dc.RemoveAt(i)
                 Next
 
                 'check inserts additional shape
@@ -1158,10 +1158,10 @@ Public Class FileManager
                         'wczytywanie obrazka
                         Dim memStream As New MemoryStream()
                         Dim bytes As Byte() = New Byte(imageFile.Length) {}
-                        Dim index22 As Long
-                        For index22 = 0 To imageFile.Length - 1
-                            bytes(index22) = imageFile.ReadByte()
-                        Next index22
+                        Dim byteIndex As Long
+                        For byteIndex = 0 To imageFile.Length - 1
+                            bytes(byteIndex) = imageFile.ReadByte()
+                        Next byteIndex
                         memStream.Write(bytes, 0, bytes.Length)
                         memStream.Seek(0, SeekOrigin.Begin)
                         tempImage.BeginInit()
