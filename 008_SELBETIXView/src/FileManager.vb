@@ -1036,9 +1036,7 @@ Public Class FileManager
 
             'open opacity
             Dim dir As New System.IO.DirectoryInfo(fileName)
-            Dim fileInfo1 As System.IO.FileInfo() = dir.GetFiles()
-
-            Dim fileCount As Integer = fileInfo1.Count
+            Dim fileCount As Integer = dir.GetFiles().Count
 
             ' The window's own first layer goes before the saved layers come in, so each one
             ' added is selected in turn and every layer stays shown.
