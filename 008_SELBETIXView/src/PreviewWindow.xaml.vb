@@ -260,12 +260,8 @@ Public Class PreviewWindow
             EnforceSize(ResizingGrid)
 
             ' Determine new width and height
-            Dim width As Double = ResizingGrid.Width
             Dim newWidth As Double = Math.Max(ResizingGrid.Width - e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim left As Double = Canvas.GetLeft(ResizingGrid)
-            Dim height As Double = ResizingGrid.Height
             Dim newHeight As Double = Math.Max(ResizingGrid.Height - e.VerticalChange, thumb.DesiredSize.Height)
-            Dim top As Double = Canvas.GetTop(ResizingGrid)
             ' Position and size change together or not at all. The grid's left and top must stay
             ' at or above 0, and both sides must stay larger than 10.
             If GridLeft + e.HorizontalChange >= 0 And (GridTop + e.VerticalChange >= 0) And newWidth > 10 And newHeight > 10 Then
@@ -293,9 +289,6 @@ Public Class PreviewWindow
             EnforceSize(ResizingGrid)
 
             ' Determine new width and height
-            Dim height As Double = ResizingGrid.Height
-            Dim newHeight As Double = Math.Max(ResizingGrid.Height + e.VerticalChange, thumb.DesiredSize.Height)
-            Dim top As Double = Canvas.GetTop(ResizingGrid)
             ' Dragging a right edge grows the width with HorizontalChange. The right edge may
             ' reach at most 540, and the width must stay above 10.
             If GridLeft + Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width) <= 540 And Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width) > 10 Then
@@ -339,9 +332,6 @@ Public Class PreviewWindow
             EnforceSize(ResizingGrid)
 
             ' Determine new width and height
-            Dim width As Double = ResizingGrid.Width
-            Dim newWidth As Double = Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim left As Double = Canvas.GetLeft(ResizingGrid)
             ' Dragging a left edge moves the left by HorizontalChange and shrinks the width by the
             ' same amount, so the right edge stays in place.
             If GridLeft + e.HorizontalChange >= 0 And Math.Max(ResizingGrid.Width - e.HorizontalChange, thumb.DesiredSize.Width) > 10 Then
@@ -385,9 +375,6 @@ Public Class PreviewWindow
             EnforceSize(ResizingGrid)
 
             ' Determine new width and height
-            Dim height As Double = ResizingGrid.Height
-            Dim newHeight As Double = Math.Max(ResizingGrid.Height + e.VerticalChange, thumb.DesiredSize.Height)
-            Dim top As Double = Canvas.GetTop(ResizingGrid)
             If GridTop + e.VerticalChange >= 0 And Math.Max(ResizingGrid.Height - e.VerticalChange, thumb.DesiredSize.Height) > 10 Then
                 GridTop += e.VerticalChange
                 Canvas.SetTop(ResizingGrid, GridTop)
@@ -407,9 +394,6 @@ Public Class PreviewWindow
             EnforceSize(ResizingGrid)
 
             ' Determine new width and height
-            Dim width As Double = ResizingGrid.Width
-            Dim newWidth As Double = Math.Max(ResizingGrid.Width + e.HorizontalChange, thumb.DesiredSize.Width)
-            Dim left As Double = Canvas.GetLeft(ResizingGrid)
             If GridLeft + e.HorizontalChange >= 0 And Math.Max(ResizingGrid.Width - e.HorizontalChange, thumb.DesiredSize.Width) > 10 Then
                 GridLeft += e.HorizontalChange
                 Canvas.SetLeft(ResizingGrid, GridLeft)
