@@ -985,8 +985,6 @@ Public Class FileManager
 
             If (ExtractZip(FilePath)) Then
 
-                Dim modelItemI = ""
-
                 For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
 
                     If fileItem.Substring(fileItem.LastIndexOf(".")) = ".png" Then
@@ -1109,8 +1107,6 @@ Public Class FileManager
 
                 Dim list As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dc)
                 dc.UnselectAll()
-
-                Dim images As List(Of GraphicsImage) = New List(Of GraphicsImage)
 
                 filePath = filePath.Substring(0, filePath.LastIndexOf("\") + 1)
 

@@ -167,7 +167,6 @@ Public Class BooksInBoxModel
     Sub AddReflection()
         ' IsVisibleChanged can fire before Loaded, so the reflection is built only when both hold.
         If (reflectionViewPort.Visibility = Visibility.Visible AndAlso is_Loaded) Then
-            Dim reflection = New ReflectionEffect()
             ' The reflection gets cloned copies instead of the box models shown in the main scene.
             Me.BoxOpacityRef.Children = BoxOpacityModel.Children.CloneCurrentValue()
             Me.BoxNoOpacityRef.Children = Me.BoxNoOpacityModel.Children.CloneCurrentValue()
