@@ -6,65 +6,65 @@ Imports SELBETIX.Core.DrawingGenerals
 ''' </summary>
 Public Class ResizableEditorFieldActionNamesFactory
     Function StartDraw(ByVal Type As ToolTypes) As String
-        Dim strctActionNames As String = String.Empty
+        Dim actionName As String = String.Empty
 
         Select Case Type
             Case ToolTypes.Rectangle
-                strctActionNames = "StartDrawRectangleAction"
+                actionName = "StartDrawRectangleAction"
             Case ToolTypes.Square
-                strctActionNames = "StartDrawSquareAction"
+                actionName = "StartDrawSquareAction"
             Case ToolTypes.Ellipse
-                strctActionNames = "StartDrawEllipseAction"
+                actionName = "StartDrawEllipseAction"
             Case ToolTypes.Circle
-                strctActionNames = "StartDrawCircleAction"
+                actionName = "StartDrawCircleAction"
             ' Text is the only tool with a start name and no Draw or StopDraw name. For Text,
             ' the other two methods return an empty string.
             Case ToolTypes.Text
-                strctActionNames = "InsertTextActionName"
+                actionName = "InsertTextActionName"
             Case ToolTypes.Line
-                strctActionNames = "StartDrawLineActionName"
+                actionName = "StartDrawLineActionName"
         End Select
 
-        Return strctActionNames
+        Return actionName
     End Function
     ''' <summary>
     ''' Covers the same shape types as StartDraw, minus Text. Keep the cases in step with
     ''' StartDraw and StopDraw when adding a tool.
     ''' </summary>
     Function Draw(ByVal Type As ToolTypes) As String
-        Dim strctActionNames As String = String.Empty
+        Dim actionName As String = String.Empty
 
         Select Case Type
             Case ToolTypes.Rectangle
-                strctActionNames = "DrawRectangleAction"
+                actionName = "DrawRectangleAction"
             Case ToolTypes.Square
-                strctActionNames = "DrawSquareAction"
+                actionName = "DrawSquareAction"
             Case ToolTypes.Ellipse
-                strctActionNames = "DrawEllipseAction"
+                actionName = "DrawEllipseAction"
             Case ToolTypes.Circle
-                strctActionNames = "DrawCircleAction"
+                actionName = "DrawCircleAction"
             Case ToolTypes.Line
-                strctActionNames = "DrawLineActionName"
+                actionName = "DrawLineActionName"
         End Select
 
-        Return strctActionNames
+        Return actionName
     End Function
     Function StopDraw(ByVal Type As ToolTypes) As String
-        Dim strctActionNames As String = String.Empty
+        Dim actionName As String = String.Empty
 
         Select Case Type
             Case ToolTypes.Rectangle
-                strctActionNames = "StopDrawRectangleAction"
+                actionName = "StopDrawRectangleAction"
             Case ToolTypes.Square
-                strctActionNames = "StopDrawSquareAction"
+                actionName = "StopDrawSquareAction"
             Case ToolTypes.Ellipse
-                strctActionNames = "StopDrawEllipseAction"
+                actionName = "StopDrawEllipseAction"
             Case ToolTypes.Circle
-                strctActionNames = "StopDrawCircleAction"
+                actionName = "StopDrawCircleAction"
             Case ToolTypes.Line
-                strctActionNames = "StopDrawLineActionName"
+                actionName = "StopDrawLineActionName"
         End Select
 
-        Return strctActionNames
+        Return actionName
     End Function
 End Class
