@@ -110,25 +110,25 @@ Public Class SettingsManager
     Public Function BrowseToFolder(ByVal title As String, ByVal rootPath As String) As String
         ' Late binding keeps the app from requiring the .NET wrapper for the Shell API
         Dim ShellApp As Type = type.GetTypeFromProgID("Shell.Application")
-        Dim bff As Object = Activator.CreateInstance(ShellApp)
+        Dim shell As Object = Activator.CreateInstance(ShellApp)
 
 
         ' Arguments are window handle 0, title, options 0 and root folder. The call yields Nothing
         ' when the user cancels.
-        Dim ns As Object = ShellApp.InvokeMember("BrowseForFolder",
+        Dim folder As Object = ShellApp.InvokeMember("BrowseForFolder",
 System.Reflection.BindingFlags.InvokeMethod, _
-Nothing, bff, New Object() {0, title, 0, rootPath})
-        If ns Is Nothing Then
+Nothing, shell, New Object() {0, title, 0, rootPath})
+        If folder Is Nothing Then
             Return Nothing
         End If
 
         ' The selected folder item's Path property gives the file-system path.
-        Dim nsself As Object = ns.GetType().InvokeMember("Self",
+        Dim folderItem As Object = folder.GetType().InvokeMember("Self",
              Reflection.BindingFlags.GetProperty, _
-             Nothing, ns, Nothing)
-        Return TryCast(nsself.GetType().InvokeMember("Path",
+             Nothing, folder, Nothing)
+        Return TryCast(folderItem.GetType().InvokeMember("Path",
              Reflection.BindingFlags.GetProperty, _
-             Nothing, nsself, Nothing), String)
+             Nothing, folderItem, Nothing), String)
 
 
     End Function
