@@ -659,10 +659,10 @@ Public Class FileManager
         props.ObjectFillColor = Colors.White
 
         Dim index As Integer = 0
-        For Each visual1 As UIElement In win.EditorFieldsContainer.Children
-            If TypeOf visual1 Is EditorLayer Then
+        For Each child As UIElement In win.EditorFieldsContainer.Children
+            If TypeOf child Is EditorLayer Then
 
-                Dim canvas As DrawingCanvas = CType(visual1, EditorLayer).EditorField.DrawCanvas
+                Dim canvas As DrawingCanvas = CType(child, EditorLayer).EditorField.DrawCanvas
                 ' A canvas with no properties receives the defaults, or the object from the
                 ' last earlier canvas that had one. The object is shared by reference, not
                 ' copied.
