@@ -34,8 +34,8 @@ Public Class FileManager
     ''' </summary>
     Dim CurrentSaveItem As New SavedItem
 
-    Public Sub SaveFile(ByVal visual As FrameworkElement, ByVal modelSettins As ModelSettingsProperty)
-        SaveFileAs(visual, TryCast(visual, MainWindow).CurrentModel.ModelPath, modelSettins)
+    Public Sub SaveFile(ByVal visual As FrameworkElement, ByVal modelSettings As ModelSettingsProperty)
+        SaveFileAs(visual, TryCast(visual, MainWindow).CurrentModel.ModelPath, modelSettings)
     End Sub
 
     ''' <summary>
@@ -78,7 +78,7 @@ Public Class FileManager
     ''' Returns True as soon as the save thread starts, not when the file is written, and False
     ''' only when the dialog is cancelled. A non-empty filePath saves there without asking.
     ''' </summary>
-    Public Function SaveFileAs(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettins As ModelSettingsProperty) As Boolean
+    Public Function SaveFileAs(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettings As ModelSettingsProperty) As Boolean
 
         Dim dlg As New System.Windows.Forms.SaveFileDialog
         ' The format is taken from the chosen file's extension in SaveFileSub, not from the
@@ -93,7 +93,7 @@ Public Class FileManager
             Mouse.SetCursor(Cursors.Wait)
             ShowLoader(TryCast(visual, MainWindow))
             Dim tr As New Thread(AddressOf ThreadedMethod)
-            tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettins))
+            tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettings))
             ' The cursor is restored before the save runs; the loader overlay serves as the
             ' busy indicator.
             Mouse.SetCursor(Cursors.Arrow)
@@ -111,7 +111,7 @@ Public Class FileManager
                 Mouse.SetCursor(Cursors.Wait)
                 ShowLoader(TryCast(visual, MainWindow))
                 Dim tr As New Thread(AddressOf ThreadedMethod)
-                tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettins))
+                tr.Start(New SavedItem(filePath, CType(visual, MainWindow), modelSettings))
                 LoadModel = False
                 Mouse.SetCursor(Cursors.Arrow)
                 Return True
@@ -129,12 +129,12 @@ Public Class FileManager
     ''' selects "png". The match is case-sensitive, so "cover.PNG" matches no case and nothing
     ''' is written.
     ''' </summary>
-    Public Sub SaveFileSub(ByVal filepath As String, ByVal visual As FrameworkElement, ByVal modelSettins As ModelSettingsProperty)
+    Public Sub SaveFileSub(ByVal filepath As String, ByVal visual As FrameworkElement, ByVal modelSettings As ModelSettingsProperty)
         InitialDirectory = filepath.Substring(0, filepath.LastIndexOf("\"))
 
         Select Case filepath.Substring(filepath.LastIndexOf(".") + 1, filepath.Length - 1 - filepath.LastIndexOf("."))
             Case "selbetix"
-                SaveToPrt(visual, filepath, modelSettins)
+                SaveToPrt(visual, filepath, modelSettings)
             Case "xml"
                 SaveToXml(visual, filepath)
             Case "png"
@@ -244,7 +244,7 @@ Public Class FileManager
     End Function
 
 #Region "Saving"
-    Private Sub SaveToPrt(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettins As ModelSettingsProperty)
+    Private Sub SaveToPrt(ByVal visual As FrameworkElement, ByVal filePath As String, ByVal modelSettings As ModelSettingsProperty)
         Dim TempFolderName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".") - 1 - filePath.LastIndexOf("\"))
         ' The project is staged in a folder named after the target without its extension.
         ' "C:\a\Cover.selbetix" is staged in "C:\a\Cover", which CreateZip zips into
@@ -262,12 +262,12 @@ Public Class FileManager
             My.Computer.FileSystem.DeleteFile(di.FullName & "\flatten.png")
         End If
 
-        If modelSettins IsNot Nothing Then
+        If modelSettings IsNot Nothing Then
             'create prewiev image
-            If modelSettins.PreviewImage IsNot Nothing Then
+            If modelSettings.PreviewImage IsNot Nothing Then
                 ' OpenFlattenImage loads any .png from the top folder, so this file is the
                 ' preview it returns.
-                Dim bFrame As BitmapFrame = BitmapFrame.Create(modelSettins.PreviewImage)
+                Dim bFrame As BitmapFrame = BitmapFrame.Create(modelSettings.PreviewImage)
                 Dim m_Encoder As PngBitmapEncoder = New PngBitmapEncoder
                 m_Encoder.Frames.Add(bFrame)
 
@@ -281,15 +281,15 @@ Public Class FileManager
 
             ' Every action is saved with LivePreview on. The live settings object is changed
             ' as well.
-            For Each action In modelSettins.ActionList
+            For Each action In modelSettings.ActionList
                 action.LivePreview = True
             Next
             Dim path As String = di.FullName & "\ModelSettings.xml"
-            modelSettins.IsHard = TryCast(visual, MainWindow).CurrentModelPanel.Hardcover.IsChecked
+            modelSettings.IsHard = TryCast(visual, MainWindow).CurrentModelPanel.Hardcover.IsChecked
             Dim writer As New StreamWriter(path)
-            Dim s As New XmlSerializer(modelSettins.GetType)
+            Dim s As New XmlSerializer(modelSettings.GetType)
 
-            s.Serialize(writer, modelSettins)
+            s.Serialize(writer, modelSettings)
             writer.Close()
 
         End If
@@ -364,7 +364,7 @@ Public Class FileManager
     ''' Renders at 600 DPI (6.25 × 96). A 400×600 element becomes a 2500×3750 pixel bitmap,
     ''' while drawing coordinates stay in 400×600 units.
     ''' </summary>
-    Function ToBitmap(ByVal visual As FrameworkElement, ByVal backgroung As Color, ByVal BitmapScale As System.Windows.Point) As RenderTargetBitmap
+    Function ToBitmap(ByVal visual As FrameworkElement, ByVal background As Color, ByVal BitmapScale As System.Windows.Point) As RenderTargetBitmap
         Dim width As Integer = visual.ActualWidth
         Dim height As Integer = visual.ActualHeight
         ' Clip must be Nothing or a RectangleGeometry, because another geometry fails this
@@ -393,7 +393,7 @@ Public Class FileManager
         Using dContext As DrawingContext = dVisual.RenderOpen()
             ' The background is drawn before the transform is pushed, so it always covers the
             ' full area and fills transparent parts.
-            dContext.DrawRectangle(New SolidColorBrush(backgroung), Nothing, New Rect(New Point(0, 0), New Point(width, height)))
+            dContext.DrawRectangle(New SolidColorBrush(background), Nothing, New Rect(New Point(0, 0), New Point(width, height)))
             ' Only elements wider than 400 are scaled, about their center. With Point(0.75, 1)
             ' an 800-wide view is drawn 600 wide, with background strips on both sides.
             If width > 400 Then
@@ -411,9 +411,9 @@ Public Class FileManager
     ''' An encoder can be saved only once, so callers pass a new one each time. Errors from
     ''' creating or writing the file are caught here.
     ''' </summary>
-    Private Sub SaveUsingEncoder(ByVal visual As FrameworkElement, ByVal fileName As String, ByVal encoder As BitmapEncoder, ByVal backgroung As Color, ByVal scale As System.Windows.Point)
+    Private Sub SaveUsingEncoder(ByVal visual As FrameworkElement, ByVal fileName As String, ByVal encoder As BitmapEncoder, ByVal background As Color, ByVal scale As System.Windows.Point)
 
-        Dim bFrame As BitmapFrame = BitmapFrame.Create(ToBitmap(visual, backgroung, scale))
+        Dim bFrame As BitmapFrame = BitmapFrame.Create(ToBitmap(visual, background, scale))
         encoder.Frames.Add(bFrame)
 
         Try
@@ -527,7 +527,6 @@ Public Class FileManager
     Public Sub SaveImagesXml(ByVal imagesProperties As List(Of Object), ByVal images As List(Of Object), ByVal indexes As List(Of Integer), ByVal fileName As String)
         Dim xmlDoc As New XmlDocument
         Dim xmlNode As XmlNode
-        Dim xmlElement As XmlElement
         Dim xmlAttribute As XmlAttribute
 
         Dim xmlDeclaration As XmlDeclaration = xmlDoc.CreateXmlDeclaration("1.0", Nothing, Nothing)
@@ -660,10 +659,10 @@ Public Class FileManager
         props.ObjectFillColor = Colors.White
 
         Dim index As Integer = 0
-        For Each visual1 As UIElement In win.EditorFieldsContainer.Children
-            If TypeOf visual1 Is EditorLayer Then
+        For Each child As UIElement In win.EditorFieldsContainer.Children
+            If TypeOf child Is EditorLayer Then
 
-                Dim canvas As DrawingCanvas = CType(visual1, EditorLayer).EditorField.DrawCanvas
+                Dim canvas As DrawingCanvas = CType(child, EditorLayer).EditorField.DrawCanvas
                 ' A canvas with no properties receives the defaults, or the object from the
                 ' last earlier canvas that had one. The object is shared by reference, not
                 ' copied.
@@ -753,34 +752,34 @@ Public Class FileManager
 
                 SaveImagesXml(imagesProperties, images, indexes, fileName)
 
-                ' count1 is the number of non-image graphics still on the canvas. All of them
-                ' are removed so each image can be rendered alone.
-                Dim count1 As Integer = list.Count - images.Count
+                ' nonImageCount is the number of non-image graphics still on the canvas. All of
+                ' them are removed so each image can be rendered alone.
+                Dim nonImageCount As Integer = list.Count - images.Count
 
-                For index22 = count1 - 1 To 0 Step -1
-                    canvas.RemoveAt(index22)
+                For i = nonImageCount - 1 To 0 Step -1
+                    canvas.RemoveAt(i)
                 Next
 
                 ' Each image is added alone at position 0 and rendered to "<n>.png", where n
                 ' matches its Name attribute in Images.xml. It is then removed and its
                 ' original bounds are restored.
-                For index22 = 0 To images.Count - 1
-                    canvas.Add(images(index22))
+                For i = 0 To images.Count - 1
+                    canvas.Add(images(i))
                     Dim m_Encoder As New PngBitmapEncoder
-                    SaveImagesForXml(images(index22), String.Format("{0}\\{1}.png", fileName, index22.ToString), m_Encoder)
+                    SaveImagesForXml(images(i), String.Format("{0}\\{1}.png", fileName, i.ToString), m_Encoder)
                     canvas.RemoveAt(0)
 
-                    images(index22).Left = imagesProperties(index22).Left
-                    images(index22).Top = imagesProperties(index22).Top
-                    images(index22).Right = imagesProperties(index22).Right
-                    images(index22).Bottom = imagesProperties(index22).Bottom
+                    images(i).Left = imagesProperties(i).Left
+                    images(i).Top = imagesProperties(i).Top
+                    images(i).Right = imagesProperties(i).Right
+                    images(i).Bottom = imagesProperties(i).Bottom
 
                 Next
 
                 ' The full list is added back in reverse list order, which restores the canvas
                 ' contents and stacking order as they were before saving.
-                For index22 = list.Count - 1 To 0 Step -1
-                    canvas.Add(list(index22))
+                For i = list.Count - 1 To 0 Step -1
+                    canvas.Add(list(i))
                 Next
 
                 ' The layer folder is zipped into "<n>.selbetix" and deleted before the window
@@ -860,7 +859,6 @@ Public Class FileManager
     ''' message and returns False. A cancelled dialog leaves FileName empty and returns False.
     ''' </summary>
     Public Function OpenTemplate(ByRef visual As FrameworkElement, ByVal path As String) As Boolean
-        Dim paths = String.Empty
         ModelPath = String.Empty
 
         If path IsNot Nothing Then
@@ -937,7 +935,6 @@ Public Class FileManager
                     TryCast(visual, MainWindow).ModelSettings = _modelSettings
                 End If
             Next
-            Dim listCount = 0
 
             ' The first line of model.txt must be an integer. When no .txt file was found,
             ' modelItemI is still "" and Parse throws.
@@ -988,22 +985,19 @@ Public Class FileManager
 
             If (ExtractZip(FilePath)) Then
 
-                Dim modelItemI = ""
-                Dim modelBackground As String = String.Empty
-
                 For Each fileItem As String In System.IO.Directory.GetFiles(fileName)
 
                     If fileItem.Substring(fileItem.LastIndexOf(".")) = ".png" Then
 
-                        Dim fileStreamL As New FileStream(fileItem, System.IO.FileMode.Open)
+                        Dim imageFile As New FileStream(fileItem, System.IO.FileMode.Open)
 
                         Dim memStream As New MemoryStream()
                         ' A VB array bound is the upper index, so this allocates Length+1
                         ' bytes. The last byte stays zero and is copied too.
-                        Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
+                        Dim bytes As Byte() = New Byte(imageFile.Length) {}
                         Dim index As Long
-                        For index = 0 To fileStreamL.Length - 1
-                            bytes(index) = fileStreamL.ReadByte()
+                        For index = 0 To imageFile.Length - 1
+                            bytes(index) = imageFile.ReadByte()
                         Next index
                         memStream.Write(bytes, 0, bytes.Length)
                         memStream.Seek(0, SeekOrigin.Begin)
@@ -1014,7 +1008,7 @@ Public Class FileManager
                         bImage.StreamSource = memStream
                         bImage.EndInit()
 
-                        fileStreamL.Close()
+                        imageFile.Close()
 
                     End If
 
@@ -1040,9 +1034,7 @@ Public Class FileManager
 
             'open opacity
             Dim dir As New System.IO.DirectoryInfo(fileName)
-            Dim fileInfo1 As System.IO.FileInfo() = dir.GetFiles()
-
-            Dim fileCount As Integer = fileInfo1.Count
+            Dim fileCount As Integer = dir.GetFiles().Count
 
             ' The window's own first layer goes before the saved layers come in, so each one
             ' added is selected in turn and every layer stays shown.
@@ -1084,7 +1076,6 @@ Public Class FileManager
                 ' written by SaveToZip.
                 Dim layerName As String = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".") - filePath.LastIndexOf("\") - 1)
                 filePath = String.Format("{0}\{1}\{2}", filePath.Substring(0, filePath.LastIndexOf("\")), layerName, String.Format("{0}.xml", layerName))
-                Dim tempName As String = filePath.Substring(0, filePath.LastIndexOf("\"))
                 dc.Clear()
                 dc.Load(filePath)
                 dc.SelectAll()
@@ -1095,19 +1086,19 @@ Public Class FileManager
                 dc.LoadBackground(tempXml)
                 If System.IO.File.Exists(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp")) Then
                     Dim bImage As New BitmapImage
-                    Dim fileStreamL As New FileStream(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp"), System.IO.FileMode.Open)
+                    Dim imageFile As New FileStream(String.Format("{0}\{1}", filePath.Substring(0, filePath.LastIndexOf("\")), "Background.bmp"), System.IO.FileMode.Open)
                     Dim memStream As New MemoryStream()
-                    Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
+                    Dim bytes As Byte() = New Byte(imageFile.Length) {}
                     Dim index As Long
-                    For index = 0 To fileStreamL.Length - 1
-                        bytes(index) = fileStreamL.ReadByte()
+                    For index = 0 To imageFile.Length - 1
+                        bytes(index) = imageFile.ReadByte()
                     Next index
                     memStream.Write(bytes, 0, bytes.Length)
                     memStream.Seek(0, SeekOrigin.Begin)
                     bImage.BeginInit()
                     bImage.StreamSource = memStream
                     bImage.EndInit()
-                    fileStreamL.Close()
+                    imageFile.Close()
                     Dim image As New ImageBrush
                     image.ImageSource = bImage
                     image.Stretch = Stretch.Fill
@@ -1117,8 +1108,6 @@ Public Class FileManager
                 Dim list As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dc)
                 dc.UnselectAll()
 
-                Dim images As List(Of GraphicsImage) = New List(Of GraphicsImage)
-
                 filePath = filePath.Substring(0, filePath.LastIndexOf("\") + 1)
 
                 Dim XDOC As XDocument
@@ -1127,7 +1116,7 @@ Public Class FileManager
                 End Using
 
 
-                Dim q = From temp In XDOC.Descendants("Image")
+                Dim savedImages = From temp In XDOC.Descendants("Image")
                         Select Name = temp.Attribute("Name").Value,
                                Left = temp.Attribute("Left").Value,
                                Top = temp.Attribute("Top").Value,
@@ -1143,79 +1132,79 @@ Public Class FileManager
                                B = temp.Attribute("B").Value
 
 
-                For index22 = list.Count - 1 To 0 Step -1
-                    dc.RemoveAt(index22)
+                For i = list.Count - 1 To 0 Step -1
+                    dc.RemoveAt(i)
                 Next
 
                 'check inserts additional shape
-                Dim imageCount As Integer = list.Count + q.Count
-                Dim j As Integer = q.Count
+                Dim graphicCount As Integer = list.Count + savedImages.Count
+                Dim savedImageCount As Integer = savedImages.Count
 
-                Dim index1 As Integer = j - 1
-                Dim index2 As Integer = list.Count - 1
-                For index = 0 To imageCount - 1
+                Dim savedImageIndex As Integer = savedImageCount - 1
+                Dim listIndex As Integer = list.Count - 1
+                For index = 0 To graphicCount - 1
 
-                    If index1 < j AndAlso q.Count <> 0 AndAlso q(index1).Index = index Then
+                    If savedImageIndex < savedImageCount AndAlso savedImages.Count <> 0 AndAlso savedImages(savedImageIndex).Index = index Then
 
                         Dim tempImage As New BitmapImage
-                        Dim fileStreamL As New FileStream(String.Format("{0}{1}.png", filePath, q(index1).Name), System.IO.FileMode.Open)
+                        Dim imageFile As New FileStream(String.Format("{0}{1}.png", filePath, savedImages(savedImageIndex).Name), System.IO.FileMode.Open)
 
                         'wczytywanie obrazka
                         Dim memStream As New MemoryStream()
-                        Dim bytes As Byte() = New Byte(fileStreamL.Length) {}
-                        Dim index22 As Long
-                        For index22 = 0 To fileStreamL.Length - 1
-                            bytes(index22) = fileStreamL.ReadByte()
-                        Next index22
+                        Dim bytes As Byte() = New Byte(imageFile.Length) {}
+                        Dim byteIndex As Long
+                        For byteIndex = 0 To imageFile.Length - 1
+                            bytes(byteIndex) = imageFile.ReadByte()
+                        Next byteIndex
                         memStream.Write(bytes, 0, bytes.Length)
                         memStream.Seek(0, SeekOrigin.Begin)
                         tempImage.BeginInit()
                         tempImage.StreamSource = memStream
                         tempImage.EndInit()
-                        fileStreamL.Close()
+                        imageFile.Close()
 
 
                         Dim drw As DrawingVisual
                         Dim OpenDrawingContext As DrawingContext
                         drw = New DrawingVisual()
                         OpenDrawingContext = drw.RenderOpen()
-                        Dim width As Integer = Double.Parse(q(index1).Right) - Double.Parse(q(index1).Left)
-                        Dim height As Integer = Double.Parse(q(index1).Bottom) - Double.Parse(q(index1).Top)
+                        Dim width As Integer = Double.Parse(savedImages(savedImageIndex).Right) - Double.Parse(savedImages(savedImageIndex).Left)
+                        Dim height As Integer = Double.Parse(savedImages(savedImageIndex).Bottom) - Double.Parse(savedImages(savedImageIndex).Top)
                         Dim imageRect As New Rect(0, 0, width, height)
                         OpenDrawingContext.DrawImage(tempImage, imageRect)
 
                         OpenDrawingContext.Close()
 
                         Dim s As AdditionalShapeBase
-                        If q(index1).AdditionalMark <> 0 Then
-                            Select Case q(index1).AdditionalMark
+                        If savedImages(savedImageIndex).AdditionalMark <> 0 Then
+                            Select Case savedImages(savedImageIndex).AdditionalMark
                                 Case AdditionalMarks.ThumbTaask
-                                    s = New ThumbTaskAdditionalShape(Double.Parse(q(index1).Left, cultureInfo), Double.Parse(q(index1).Top, cultureInfo), Double.Parse(q(index1).Right, cultureInfo), Double.Parse(q(index1).Bottom, cultureInfo),
-                                                                     Double.Parse(q(index1).Thickness, cultureInfo), 1, tempImage, 0, Byte.Parse(q(index1).A), Byte.Parse(q(index1).R), Byte.Parse(q(index1).G), Byte.Parse(q(index1).B))
+                                    s = New ThumbTaskAdditionalShape(Double.Parse(savedImages(savedImageIndex).Left, cultureInfo), Double.Parse(savedImages(savedImageIndex).Top, cultureInfo), Double.Parse(savedImages(savedImageIndex).Right, cultureInfo), Double.Parse(savedImages(savedImageIndex).Bottom, cultureInfo),
+                                                                     Double.Parse(savedImages(savedImageIndex).Thickness, cultureInfo), 1, tempImage, 0, Byte.Parse(savedImages(savedImageIndex).A), Byte.Parse(savedImages(savedImageIndex).R), Byte.Parse(savedImages(savedImageIndex).G), Byte.Parse(savedImages(savedImageIndex).B))
                             End Select
-                            s.OriginalAngle = Double.Parse(q(index1).OriginalAngle, cultureInfo)
+                            s.OriginalAngle = Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo)
                             dc.Add(s)
                         Else
                             ' The angle is applied only when it is not a multiple of 90. For
                             ' example, 45 is applied and 180 is not.
-                            Dim shape = New GraphicsImage(q(index1).Left, q(index1).Top, q(index1).Right, q(index1).Bottom, 1, Colors.Transparent, tempImage, 0)
-                            If Double.Parse(q(index1).OriginalAngle, cultureInfo) Mod 90 <> 0 Then
-                                shape.OriginalAngle = Double.Parse(q(index1).OriginalAngle, cultureInfo)
+                            Dim shape = New GraphicsImage(savedImages(savedImageIndex).Left, savedImages(savedImageIndex).Top, savedImages(savedImageIndex).Right, savedImages(savedImageIndex).Bottom, 1, Colors.Transparent, tempImage, 0)
+                            If Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo) Mod 90 <> 0 Then
+                                shape.OriginalAngle = Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo)
                                 shape.RefreshDrawing()
                             End If
                             dc.Add(shape)
                         End If
 
-                        ' index1 is clamped at 0 so q(index1) stays valid after every image
-                        ' has been placed. Index only grows, so the first image's Index cannot
-                        ' match again.
-                        index1 -= 1
-                        If index1 < 0 Then
-                            index1 = 0
+                        ' savedImageIndex is clamped at 0 so savedImages(savedImageIndex) stays
+                        ' valid after every image has been placed. Index only grows, so the first
+                        ' image's Index cannot match again.
+                        savedImageIndex -= 1
+                        If savedImageIndex < 0 Then
+                            savedImageIndex = 0
                         End If
                     Else
-                        dc.Add(list(index2))
-                        index2 -= 1
+                        dc.Add(list(listIndex))
+                        listIndex -= 1
                         HelperFunctions.ApplyFillTool(dc, True)
                     End If
                 Next
