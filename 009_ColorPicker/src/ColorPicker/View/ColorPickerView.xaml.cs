@@ -904,7 +904,7 @@ namespace ColorPicker.View
         /// <summary>
         /// Numeric값 변경 이벤트 핸들러
         /// </summary>
-        private void numR_ValueChanged(object sender, EventArgs e)
+        private void RgbValue_ValueChanged(object sender, EventArgs e)
         {
             // Same conversion as NumericUpDown_ValueChanged, for the plain EventArgs signature.
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
