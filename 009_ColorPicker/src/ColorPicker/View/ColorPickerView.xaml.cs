@@ -493,12 +493,12 @@ namespace ColorPicker.View
         /// <summary>
         /// 텍스트박스 값 변경 이벤트 핸들러 
         /// </summary>
-        private void txtC_GotFocus(object sender, RoutedEventArgs e)
+        private void CmykText_GotFocus(object sender, RoutedEventArgs e)
         {
             isTexTBoxFocused = true;
         }
 
-        private void txtC_LostFocus(object sender, RoutedEventArgs e)
+        private void CmykText_LostFocus(object sender, RoutedEventArgs e)
         {
             isTexTBoxFocused = false;
         }
