@@ -891,7 +891,7 @@ namespace ColorPicker.View
         /// <summary>
         /// 색상없음 이벤트 핸들러
         /// </summary>
-        private void Button_Click(object sender, RoutedEventArgs e)
+        private void NoColorButton_Click(object sender, RoutedEventArgs e)
         {
             // "No Color" goes through the OK path with Transparent, so it is recorded, reported
             // and closes the popup like any other color.
