@@ -74,7 +74,7 @@ namespace ColorPicker.View
         /// </summary>
         private bool m_sliderMouseDown;
         private bool m_sampleMouseDown;
-        private bool isTexTBoxFocused = false;
+        private bool isCmykTextFocused = false;
         /// <summary>
         /// While false, a change to SelectedColor is reported to the host instead of being loaded
         /// back into the editors. btOk_Click clears it around its assignment and restores it
@@ -395,7 +395,7 @@ namespace ColorPicker.View
             // Taking focus clears the CMYK boxes' focus flag. Their text updates below then cannot
             // be treated as user input.
             if (tb != null) tb.Focus();
-            isTexTBoxFocused = false;
+            isCmykTextFocused = false;
 
             changedMode = true;
             double cTemp = 0;
@@ -424,7 +424,7 @@ namespace ColorPicker.View
         {
             // Only runs for text typed by the user into a focused box. Code writes happen under
             // changedMode or without focus.
-            if (m_sampleMouseDown || m_sliderMouseDown || changedMode || !isTexTBoxFocused) { return; }
+            if (m_sampleMouseDown || m_sliderMouseDown || changedMode || !isCmykTextFocused) { return; }
             var tb = sender as TextBox;
 
             if (tb != null)
@@ -495,12 +495,12 @@ namespace ColorPicker.View
         /// </summary>
         private void CmykText_GotFocus(object sender, RoutedEventArgs e)
         {
-            isTexTBoxFocused = true;
+            isCmykTextFocused = true;
         }
 
         private void CmykText_LostFocus(object sender, RoutedEventArgs e)
         {
-            isTexTBoxFocused = false;
+            isCmykTextFocused = false;
         }
 
         /// <summary>
@@ -608,7 +608,7 @@ namespace ColorPicker.View
             if (isSetColor)
             {
                 changedMode = true;
-                isTexTBoxFocused = false;
+                isCmykTextFocused = false;
 
                 numR.Value = this.SelectedColor.R;
                 numG.Value = this.SelectedColor.G;
@@ -910,7 +910,7 @@ namespace ColorPicker.View
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
             var tb = sender as UpDownControl.UpDownControl;
             if (tb != null) tb.Focus();
-            isTexTBoxFocused = false;
+            isCmykTextFocused = false;
 
             changedMode = true;
             double cTemp = 0;
