@@ -705,94 +705,94 @@ namespace ColorPicker.View
         {
             #region 표준(standard)
 
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC0, (byte)0x00, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x00, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xC0, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x92, (byte)0xD0, (byte)0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0xF0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x70, (byte)0xC0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x20, (byte)0x60)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x70, (byte)0x30, (byte)0xA0)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xC0, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xC0, 0x00)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x00)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x92, 0xD0, 0x50)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0x50)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0xF0)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0x70, 0xC0)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0x20, 0x60)));
+            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x70, 0x30, 0xA0)));
 
             #endregion
 
             #region Palette
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC0, (byte)0x00, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x00, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xC0, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x92, (byte)0xD0, (byte)0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0xF0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x70, (byte)0xC0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x20, (byte)0x60))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x70, (byte)0x30, (byte)0xA0))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xC0, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xC0, 0x00))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x00))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x92, 0xD0, 0x50))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0x50))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0xF0))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x70, 0xC0))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x20, 0x60))));
+            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x70, 0x30, 0xA0))));
 
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xBF, (byte)0xBF))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x80, (byte)0x80))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x40, (byte)0x40))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x90, (byte)0x00, (byte)0x00))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x60, (byte)0x00, (byte)0x00))));
+            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xBF, 0xBF))));
+            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x80, 0x80))));
+            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x40, 0x40))));
+            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0x90, 0x00, 0x00))));
+            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0x60, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xCC, (byte)0xCC))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x99, (byte)0x99))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x66, (byte)0x66))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0x00, (byte)0x00))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x00, (byte)0x00))));
+            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xCC, 0xCC))));
+            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x99, 0x99))));
+            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x66, 0x66))));
+            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0x00, 0x00))));
+            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xF2, (byte)0xCC))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xE6, (byte)0x99))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xD9, (byte)0x66))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0x90, (byte)0x00))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x60, (byte)0x00))));
+            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xF2, 0xCC))));
+            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xE6, 0x99))));
+            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xD9, 0x66))));
+            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0x90, 0x00))));
+            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x60, 0x00))));
 
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0xCC))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x99))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x66))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0xBF, (byte)0x00))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x80, (byte)0x00))));
+            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0xCC))));
+            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x99))));
+            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x66))));
+            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0xBF, 0x00))));
+            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x80, 0x00))));
 
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xE9, (byte)0xF6, (byte)0xDC))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xD3, (byte)0xEC, (byte)0xB9))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBE, (byte)0xE3, (byte)0x96))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x6E, (byte)0xAA, (byte)0x2E))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x49, (byte)0x72, (byte)0x1E))));
+            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xE9, 0xF6, 0xDC))));
+            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xD3, 0xEC, 0xB9))));
+            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xBE, 0xE3, 0x96))));
+            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0x6E, 0xAA, 0x2E))));
+            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0x49, 0x72, 0x1E))));
 
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBC, (byte)0xFF, (byte)0xDB))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x79, (byte)0xFF, (byte)0xB6))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x37, (byte)0xFF, (byte)0x92))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x84, (byte)0x3C))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x58, (byte)0x28))));
+            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0xBC, 0xFF, 0xDB))));
+            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x79, 0xFF, 0xB6))));
+            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x37, 0xFF, 0x92))));
+            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x84, 0x3C))));
+            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x58, 0x28))));
 
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC9, (byte)0xF1, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x93, (byte)0xE2, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x5D, (byte)0xD4, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x84, (byte)0xB4))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x58, (byte)0x78))));
+            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0xC9, 0xF1, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x93, 0xE2, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x5D, 0xD4, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x84, 0xB4))));
+            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x58, 0x78))));
 
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0xE4, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0xCA, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x40, (byte)0xAF, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x54, (byte)0x90))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x2E, (byte)0x89))));
+            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0xE4, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x80, 0xCA, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x40, 0xAF, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x54, 0x90))));
+            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xD6, (byte)0xE3, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x98, (byte)0xBA, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x30, (byte)0x75, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x43, (byte)0xC8))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x2E, (byte)0x89))));
+            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0xD6, 0xE3, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x98, 0xBA, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x30, 0x75, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x43, 0xC8))));
+            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xE3, (byte)0xD1, (byte)0xF1))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC7, (byte)0xA2, (byte)0xE3))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xAB, (byte)0x74, (byte)0xD5))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x54, (byte)0x24, (byte)0x78))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x38, (byte)0x18, (byte)0x50))));
+            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xE3, 0xD1, 0xF1))));
+            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xC7, 0xA2, 0xE3))));
+            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xAB, 0x74, 0xD5))));
+            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0x54, 0x24, 0x78))));
+            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0x38, 0x18, 0x50))));
             #endregion
 
             #region Recent
-            recentPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0xFF)));
+            recentPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0xFF)));
             // The white swatch is marked selected explicitly and made the current selection,
             // matching the SelectedColor default.
             recentPanel.ColorsView[0].IsSelected = true;
