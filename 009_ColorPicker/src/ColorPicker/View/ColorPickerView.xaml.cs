@@ -514,8 +514,8 @@ namespace ColorPicker.View
             if (changedMode) return;
             // Half the selector height (5) is subtracted so the 10x10 ring is centered on the
             // point.
-            SampleSelector.SetValue(Canvas.LeftProperty, ((double)xPos - SampleSelector.Height / 2.0));
-            SampleSelector.SetValue(Canvas.TopProperty, ((double)yPos - SampleSelector.Height / 2.0));
+            SampleSelector.SetValue(Canvas.LeftProperty, (xPos - SampleSelector.Height / 2.0));
+            SampleSelector.SetValue(Canvas.TopProperty, (yPos - SampleSelector.Height / 2.0));
 
             float vval = 1 - (float)(yPos / rectSample.Height);
             float sval = (float)(xPos / rectSample.Width);
@@ -561,7 +561,7 @@ namespace ColorPicker.View
             int div = 6;
             rectSample.Fill = new SolidColorBrush(m_colorSpace.GetColorFromPosition(value * div));
 
-            HueSelector.SetValue(Canvas.TopProperty, (((double)yPos) - HueSelector.Height / 2.0));
+            HueSelector.SetValue(Canvas.TopProperty, (yPos - HueSelector.Height / 2.0));
 
             // Hue in degrees, from 0 at the top to 360 at the bottom.
             m_selectedHue = (float)(yPos / rectHueMonitor.Height) * 360;
