@@ -391,10 +391,10 @@ namespace ColorPicker.View
             // Ignored during drags and code-driven updates, so only user edits convert RGB to
             // CMYK.
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
-            var tb = sender as UpDownControl.UpDownControl;
+            var upDown = sender as UpDownControl.UpDownControl;
             // Taking focus clears the CMYK boxes' focus flag. Their text updates below then cannot
             // be treated as user input.
-            if (tb != null) tb.Focus();
+            if (upDown != null) upDown.Focus();
             isCmykTextFocused = false;
 
             changedMode = true;
@@ -908,8 +908,8 @@ namespace ColorPicker.View
         {
             // Same conversion as NumericUpDown_ValueChanged, for the plain EventArgs signature.
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
-            var tb = sender as UpDownControl.UpDownControl;
-            if (tb != null) tb.Focus();
+            var upDown = sender as UpDownControl.UpDownControl;
+            if (upDown != null) upDown.Focus();
             isCmykTextFocused = false;
 
             changedMode = true;
