@@ -25,13 +25,13 @@ namespace Dralarel.PluginSystem
             // Subfolders are not searched.
             string[] assemblies = Directory.GetFiles(directoryPath, "*.dll", SearchOption.TopDirectoryOnly);
 
-            foreach (string assembl in assemblies)
+            foreach (string assemblyFile in assemblies)
             {
                 // Any failure, including a type without a public parameterless constructor, drops
                 // every remaining plugin of this file, not just the bad type.
                 try
                 {
-                    Assembly assemblyItem = Assembly.LoadFile(Path.GetFullPath(assembl));
+                    Assembly assemblyItem = Assembly.LoadFile(Path.GetFullPath(assemblyFile));
 
                     // Enumerate types in dll
                     foreach (Type type in assemblyItem.GetTypes())
