@@ -85,9 +85,9 @@ namespace ColorPicker.View
                 flag = (colorPanelView == null);
                 if (!flag)
                 {
-                    foreach (ColorView colorsView in colorPanelView.ColorsView)
+                    foreach (ColorView colorView in colorPanelView.ColorsView)
                     {
-                        colorsView.IsRecent = colorPanelView.IsRecent;
+                        colorView.IsRecent = colorPanelView.IsRecent;
                     }
                 }
             }
