@@ -118,7 +118,7 @@ namespace ColorPicker.View
         #endregion
 
         /// <summary>
-        /// Every swatch view created by CreateColorViewModel, across all panels. Selection is
+        /// Every swatch view created by CreateColorView, across all panels. Selection is
         /// cleared through this list, so a recent swatch must be removed from it when it leaves the
         /// recent panel.
         /// </summary>
@@ -698,101 +698,101 @@ namespace ColorPicker.View
 
         /// <summary>
         /// Panels are filled in order: standard, theme top row, five shades per theme column, then
-        /// recent. Every CreateColorViewModel call selects the new swatch, so the recent white one
+        /// recent. Every CreateColorView call selects the new swatch, so the recent white one
         /// ends up selected.
         /// </summary>
         private void InitColors()
         {
             #region 표준(standard)
 
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xC0, 0x00, 0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x00, 0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xC0, 0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x92, 0xD0, 0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0xF0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0x70, 0xC0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x00, 0x20, 0x60)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0x70, 0x30, 0xA0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xC0, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xC0, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x92, 0xD0, 0x50)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0x50)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0xF0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0x70, 0xC0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0x20, 0x60)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x70, 0x30, 0xA0)));
 
             #endregion
 
             #region Palette
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xC0, 0x00, 0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x00, 0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xC0, 0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x92, 0xD0, 0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0xB0, 0xF0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x70, 0xC0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x20, 0x60))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb(255, 0x70, 0x30, 0xA0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xC0, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0xC0, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x92, 0xD0, 0x50))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0x50))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0xF0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0x70, 0xC0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0x20, 0x60))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x70, 0x30, 0xA0))));
 
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xBF, 0xBF))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x80, 0x80))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x40, 0x40))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0x90, 0x00, 0x00))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb(255, 0x60, 0x00, 0x00))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0xBF, 0xBF))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0x80, 0x80))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0x40, 0x40))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0x90, 0x00, 0x00))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0x60, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xCC, 0xCC))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x99, 0x99))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0x66, 0x66))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0x00, 0x00))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x00, 0x00))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0xCC, 0xCC))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0x99, 0x99))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0x66, 0x66))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xBF, 0x00, 0x00))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0x80, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xF2, 0xCC))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xE6, 0x99))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xD9, 0x66))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0x90, 0x00))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x60, 0x00))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xF2, 0xCC))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xE6, 0x99))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xD9, 0x66))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xBF, 0x90, 0x00))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0x80, 0x60, 0x00))));
 
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0xCC))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x99))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0x66))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0xBF, 0x00))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb(255, 0x80, 0x80, 0x00))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0xCC))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x99))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x66))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xBF, 0xBF, 0x00))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0x80, 0x80, 0x00))));
 
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xE9, 0xF6, 0xDC))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xD3, 0xEC, 0xB9))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0xBE, 0xE3, 0x96))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0x6E, 0xAA, 0x2E))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb(255, 0x49, 0x72, 0x1E))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xE9, 0xF6, 0xDC))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xD3, 0xEC, 0xB9))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xBE, 0xE3, 0x96))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0x6E, 0xAA, 0x2E))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0x49, 0x72, 0x1E))));
 
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0xBC, 0xFF, 0xDB))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x79, 0xFF, 0xB6))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x37, 0xFF, 0x92))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x84, 0x3C))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x58, 0x28))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0xBC, 0xFF, 0xDB))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x79, 0xFF, 0xB6))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x37, 0xFF, 0x92))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x00, 0x84, 0x3C))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x00, 0x58, 0x28))));
 
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0xC9, 0xF1, 0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x93, 0xE2, 0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x5D, 0xD4, 0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x84, 0xB4))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x58, 0x78))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0xC9, 0xF1, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x93, 0xE2, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x5D, 0xD4, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x00, 0x84, 0xB4))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x00, 0x58, 0x78))));
 
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0xBF, 0xE4, 0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x80, 0xCA, 0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x40, 0xAF, 0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x54, 0x90))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0xBF, 0xE4, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x80, 0xCA, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x40, 0xAF, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x00, 0x54, 0x90))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0xD6, 0xE3, 0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x98, 0xBA, 0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x30, 0x75, 0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x43, 0xC8))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0xD6, 0xE3, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x98, 0xBA, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x30, 0x75, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x00, 0x43, 0xC8))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xE3, 0xD1, 0xF1))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xC7, 0xA2, 0xE3))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0xAB, 0x74, 0xD5))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0x54, 0x24, 0x78))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb(255, 0x38, 0x18, 0x50))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xE3, 0xD1, 0xF1))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xC7, 0xA2, 0xE3))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xAB, 0x74, 0xD5))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0x54, 0x24, 0x78))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0x38, 0x18, 0x50))));
             #endregion
 
             #region Recent
-            recentPanel.AddColor(CreateColorViewModel(Color.FromArgb(255, 0xFF, 0xFF, 0xFF)));
+            recentPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0xFF)));
             // The white swatch is marked selected explicitly and made the current selection,
             // matching the SelectedColor default.
             recentPanel.ColorsView[0].IsSelected = true;
@@ -809,25 +809,25 @@ namespace ColorPicker.View
         /// </summary>
         /// <param name="color"></param>
         /// <returns></returns>
-        private ColorView CreateColorViewModel(Color color)
+        private ColorView CreateColorView(Color color)
         {
 
-            var model = new ColorView { Color = color };
-            model.Select += new SelectedColor(model_Select);
-            _colors.Add(model);
+            var colorView = new ColorView { Color = color };
+            colorView.Select += new SelectedColor(colorView_Select);
+            _colors.Add(colorView);
             foreach (var colorItem in _colors)
             {
                 colorItem.IsSelected = false;
             }
-            model.IsSelected = true;
+            colorView.IsSelected = true;
 
-            return model;
+            return colorView;
         }
 
         /// <summary>
         /// 색견본 선택에 의한 이벤트 핸들러
         /// </summary>
-        void model_Select(object sender, ColorSelectEventArgs e)
+        void colorView_Select(object sender, ColorSelectEventArgs e)
         {
             // Name comes from Color.ToString, the "#AARRGGBB" form, which is the same key
             // AddRecentColor compares against.
@@ -869,7 +869,7 @@ namespace ColorPicker.View
                     recentPanel.ColorsView.RemoveAt(0);
                 }
 
-                recentPanel.AddColor(CreateColorViewModel(color));
+                recentPanel.AddColor(CreateColorView(color));
             }
             else
             {
@@ -878,12 +878,12 @@ namespace ColorPicker.View
 
                 if (isRecent)
                 {
-                    recentPanel.AddColor(CreateColorViewModel(color));
+                    recentPanel.AddColor(CreateColorView(color));
                 }
                 else
                 {
                     // Rebuilt from the existing entry's own color rather than the argument.
-                    recentPanel.AddColor(CreateColorViewModel(model.Color));
+                    recentPanel.AddColor(CreateColorView(model.Color));
                 }
             }
         }
