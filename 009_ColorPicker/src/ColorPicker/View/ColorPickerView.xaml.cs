@@ -852,14 +852,14 @@ namespace ColorPicker.View
         /// </summary>
         public void AddRecentColor(Color color, bool isRecent)
         {
-            ColorView model = null;
+            ColorView existing = null;
             foreach (ColorView colorItem in recentPanel.ColorsView)
             {
                 if (colorItem.ColorName == color.ToString())
-                    model = colorItem;
+                    existing = colorItem;
             }
 
-            if (model == null)
+            if (existing == null)
             {
                 if (recentPanel.ColorsView.Count == 10)
                 {
@@ -873,8 +873,8 @@ namespace ColorPicker.View
             }
             else
             {
-                _colors.Remove(model);
-                recentPanel.ColorsView.Remove(model);
+                _colors.Remove(existing);
+                recentPanel.ColorsView.Remove(existing);
 
                 if (isRecent)
                 {
@@ -883,7 +883,7 @@ namespace ColorPicker.View
                 else
                 {
                     // Rebuilt from the existing entry's own color rather than the argument.
-                    recentPanel.AddColor(CreateColorView(model.Color));
+                    recentPanel.AddColor(CreateColorView(existing.Color));
                 }
             }
         }
