@@ -74,7 +74,7 @@ namespace ColorPicker.View
         /// </summary>
         private bool m_sliderMouseDown;
         private bool m_sampleMouseDown;
-        private bool isTexTBoxFocused = false;
+        private bool isCmykTextFocused = false;
         /// <summary>
         /// While false, a change to SelectedColor is reported to the host instead of being loaded
         /// back into the editors. btOk_Click clears it around its assignment and restores it
@@ -118,7 +118,7 @@ namespace ColorPicker.View
         #endregion
 
         /// <summary>
-        /// Every swatch view created by CreateColorViewModel, across all panels. Selection is
+        /// Every swatch view created by CreateColorView, across all panels. Selection is
         /// cleared through this list, so a recent swatch must be removed from it when it leaves the
         /// recent panel.
         /// </summary>
@@ -391,11 +391,11 @@ namespace ColorPicker.View
             // Ignored during drags and code-driven updates, so only user edits convert RGB to
             // CMYK.
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
-            var tb = sender as UpDownControl.UpDownControl;
+            var upDown = sender as UpDownControl.UpDownControl;
             // Taking focus clears the CMYK boxes' focus flag. Their text updates below then cannot
             // be treated as user input.
-            if (tb != null) tb.Focus();
-            isTexTBoxFocused = false;
+            if (upDown != null) upDown.Focus();
+            isCmykTextFocused = false;
 
             changedMode = true;
             double cTemp = 0;
@@ -424,7 +424,7 @@ namespace ColorPicker.View
         {
             // Only runs for text typed by the user into a focused box. Code writes happen under
             // changedMode or without focus.
-            if (m_sampleMouseDown || m_sliderMouseDown || changedMode || !isTexTBoxFocused) { return; }
+            if (m_sampleMouseDown || m_sliderMouseDown || changedMode || !isCmykTextFocused) { return; }
             var tb = sender as TextBox;
 
             if (tb != null)
@@ -493,14 +493,14 @@ namespace ColorPicker.View
         /// <summary>
         /// 텍스트박스 값 변경 이벤트 핸들러 
         /// </summary>
-        private void txtC_GotFocus(object sender, RoutedEventArgs e)
+        private void CmykText_GotFocus(object sender, RoutedEventArgs e)
         {
-            isTexTBoxFocused = true;
+            isCmykTextFocused = true;
         }
 
-        private void txtC_LostFocus(object sender, RoutedEventArgs e)
+        private void CmykText_LostFocus(object sender, RoutedEventArgs e)
         {
-            isTexTBoxFocused = false;
+            isCmykTextFocused = false;
         }
 
         /// <summary>
@@ -514,8 +514,8 @@ namespace ColorPicker.View
             if (changedMode) return;
             // Half the selector height (5) is subtracted so the 10x10 ring is centered on the
             // point.
-            SampleSelector.SetValue(Canvas.LeftProperty, ((double)xPos - SampleSelector.Height / 2.0));
-            SampleSelector.SetValue(Canvas.TopProperty, ((double)yPos - SampleSelector.Height / 2.0));
+            SampleSelector.SetValue(Canvas.LeftProperty, (xPos - SampleSelector.Height / 2.0));
+            SampleSelector.SetValue(Canvas.TopProperty, (yPos - SampleSelector.Height / 2.0));
 
             float vval = 1 - (float)(yPos / rectSample.Height);
             float sval = (float)(xPos / rectSample.Width);
@@ -561,7 +561,7 @@ namespace ColorPicker.View
             int div = 6;
             rectSample.Fill = new SolidColorBrush(m_colorSpace.GetColorFromPosition(value * div));
 
-            HueSelector.SetValue(Canvas.TopProperty, (((double)yPos) - HueSelector.Height / 2.0));
+            HueSelector.SetValue(Canvas.TopProperty, (yPos - HueSelector.Height / 2.0));
 
             // Hue in degrees, from 0 at the top to 360 at the bottom.
             m_selectedHue = (float)(yPos / rectHueMonitor.Height) * 360;
@@ -608,7 +608,7 @@ namespace ColorPicker.View
             if (isSetColor)
             {
                 changedMode = true;
-                isTexTBoxFocused = false;
+                isCmykTextFocused = false;
 
                 numR.Value = this.SelectedColor.R;
                 numG.Value = this.SelectedColor.G;
@@ -698,101 +698,101 @@ namespace ColorPicker.View
 
         /// <summary>
         /// Panels are filled in order: standard, theme top row, five shades per theme column, then
-        /// recent. Every CreateColorViewModel call selects the new swatch, so the recent white one
+        /// recent. Every CreateColorView call selects the new swatch, so the recent white one
         /// ends up selected.
         /// </summary>
         private void InitColors()
         {
             #region 표준(standard)
 
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC0, (byte)0x00, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x00, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xC0, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x00)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x92, (byte)0xD0, (byte)0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0x50)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0xF0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x70, (byte)0xC0)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x20, (byte)0x60)));
-            standardPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x70, (byte)0x30, (byte)0xA0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xC0, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0x00, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xC0, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x00)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x92, 0xD0, 0x50)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0x50)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0xF0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0x70, 0xC0)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x00, 0x20, 0x60)));
+            standardPanel.AddColor(CreateColorView(Color.FromArgb(255, 0x70, 0x30, 0xA0)));
 
             #endregion
 
             #region Palette
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC0, (byte)0x00, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x00, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xC0, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x00))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x92, (byte)0xD0, (byte)0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0x50))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0xB0, (byte)0xF0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x70, (byte)0xC0))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x20, (byte)0x60))));
-            palettePanel.AddColor((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x70, (byte)0x30, (byte)0xA0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xC0, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0x00, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0xC0, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x00))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x92, 0xD0, 0x50))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0x50))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0xB0, 0xF0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0x70, 0xC0))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x00, 0x20, 0x60))));
+            palettePanel.AddColor((CreateColorView(Color.FromArgb(255, 0x70, 0x30, 0xA0))));
 
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xBF, (byte)0xBF))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x80, (byte)0x80))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x40, (byte)0x40))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x90, (byte)0x00, (byte)0x00))));
-            palettePanel.AddPalettecolors1((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x60, (byte)0x00, (byte)0x00))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0xBF, 0xBF))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0x80, 0x80))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0xFF, 0x40, 0x40))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0x90, 0x00, 0x00))));
+            palettePanel.AddPalettecolors1((CreateColorView(Color.FromArgb(255, 0x60, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xCC, (byte)0xCC))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x99, (byte)0x99))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0x66, (byte)0x66))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0x00, (byte)0x00))));
-            palettePanel.AddPalettecolors2((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x00, (byte)0x00))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0xCC, 0xCC))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0x99, 0x99))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xFF, 0x66, 0x66))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0xBF, 0x00, 0x00))));
+            palettePanel.AddPalettecolors2((CreateColorView(Color.FromArgb(255, 0x80, 0x00, 0x00))));
 
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xF2, (byte)0xCC))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xE6, (byte)0x99))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xD9, (byte)0x66))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0x90, (byte)0x00))));
-            palettePanel.AddPalettecolors3((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x60, (byte)0x00))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xF2, 0xCC))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xE6, 0x99))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xFF, 0xD9, 0x66))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0xBF, 0x90, 0x00))));
+            palettePanel.AddPalettecolors3((CreateColorView(Color.FromArgb(255, 0x80, 0x60, 0x00))));
 
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0xCC))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x99))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0x66))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0xBF, (byte)0x00))));
-            palettePanel.AddPalettecolors4((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0x80, (byte)0x00))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0xCC))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x99))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0x66))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0xBF, 0xBF, 0x00))));
+            palettePanel.AddPalettecolors4((CreateColorView(Color.FromArgb(255, 0x80, 0x80, 0x00))));
 
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xE9, (byte)0xF6, (byte)0xDC))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xD3, (byte)0xEC, (byte)0xB9))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBE, (byte)0xE3, (byte)0x96))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x6E, (byte)0xAA, (byte)0x2E))));
-            palettePanel.AddPalettecolors5((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x49, (byte)0x72, (byte)0x1E))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xE9, 0xF6, 0xDC))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xD3, 0xEC, 0xB9))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0xBE, 0xE3, 0x96))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0x6E, 0xAA, 0x2E))));
+            palettePanel.AddPalettecolors5((CreateColorView(Color.FromArgb(255, 0x49, 0x72, 0x1E))));
 
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBC, (byte)0xFF, (byte)0xDB))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x79, (byte)0xFF, (byte)0xB6))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x37, (byte)0xFF, (byte)0x92))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x84, (byte)0x3C))));
-            palettePanel.AddPalettecolors6((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x58, (byte)0x28))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0xBC, 0xFF, 0xDB))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x79, 0xFF, 0xB6))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x37, 0xFF, 0x92))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x00, 0x84, 0x3C))));
+            palettePanel.AddPalettecolors6((CreateColorView(Color.FromArgb(255, 0x00, 0x58, 0x28))));
 
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC9, (byte)0xF1, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x93, (byte)0xE2, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x5D, (byte)0xD4, (byte)0xFF))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x84, (byte)0xB4))));
-            palettePanel.AddPalettecolors7((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x58, (byte)0x78))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0xC9, 0xF1, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x93, 0xE2, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x5D, 0xD4, 0xFF))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x00, 0x84, 0xB4))));
+            palettePanel.AddPalettecolors7((CreateColorView(Color.FromArgb(255, 0x00, 0x58, 0x78))));
 
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xBF, (byte)0xE4, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x80, (byte)0xCA, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x40, (byte)0xAF, (byte)0xFF))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x54, (byte)0x90))));
-            palettePanel.AddPalettecolors8((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x2E, (byte)0x89))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0xBF, 0xE4, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x80, 0xCA, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x40, 0xAF, 0xFF))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x00, 0x54, 0x90))));
+            palettePanel.AddPalettecolors8((CreateColorView(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xD6, (byte)0xE3, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x98, (byte)0xBA, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x30, (byte)0x75, (byte)0xFF))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x43, (byte)0xC8))));
-            palettePanel.AddPalettecolors9((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x00, (byte)0x2E, (byte)0x89))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0xD6, 0xE3, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x98, 0xBA, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x30, 0x75, 0xFF))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x00, 0x43, 0xC8))));
+            palettePanel.AddPalettecolors9((CreateColorView(Color.FromArgb(255, 0x00, 0x2E, 0x89))));
 
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xE3, (byte)0xD1, (byte)0xF1))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xC7, (byte)0xA2, (byte)0xE3))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xAB, (byte)0x74, (byte)0xD5))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x54, (byte)0x24, (byte)0x78))));
-            palettePanel.AddPalettecolors10((CreateColorViewModel(Color.FromArgb((byte)255, (byte)0x38, (byte)0x18, (byte)0x50))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xE3, 0xD1, 0xF1))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xC7, 0xA2, 0xE3))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0xAB, 0x74, 0xD5))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0x54, 0x24, 0x78))));
+            palettePanel.AddPalettecolors10((CreateColorView(Color.FromArgb(255, 0x38, 0x18, 0x50))));
             #endregion
 
             #region Recent
-            recentPanel.AddColor(CreateColorViewModel(Color.FromArgb((byte)255, (byte)0xFF, (byte)0xFF, (byte)0xFF)));
+            recentPanel.AddColor(CreateColorView(Color.FromArgb(255, 0xFF, 0xFF, 0xFF)));
             // The white swatch is marked selected explicitly and made the current selection,
             // matching the SelectedColor default.
             recentPanel.ColorsView[0].IsSelected = true;
@@ -809,25 +809,25 @@ namespace ColorPicker.View
         /// </summary>
         /// <param name="color"></param>
         /// <returns></returns>
-        private ColorView CreateColorViewModel(Color color)
+        private ColorView CreateColorView(Color color)
         {
 
-            var model = new ColorView { Color = color };
-            model.Select += new SelectedColor(model_Select);
-            _colors.Add(model);
+            var colorView = new ColorView { Color = color };
+            colorView.Select += new SelectedColor(colorView_Select);
+            _colors.Add(colorView);
             foreach (var colorItem in _colors)
             {
                 colorItem.IsSelected = false;
             }
-            model.IsSelected = true;
+            colorView.IsSelected = true;
 
-            return model;
+            return colorView;
         }
 
         /// <summary>
         /// 색견본 선택에 의한 이벤트 핸들러
         /// </summary>
-        void model_Select(object sender, ColorSelectEventArgs e)
+        void colorView_Select(object sender, ColorSelectEventArgs e)
         {
             // Name comes from Color.ToString, the "#AARRGGBB" form, which is the same key
             // AddRecentColor compares against.
@@ -852,14 +852,14 @@ namespace ColorPicker.View
         /// </summary>
         public void AddRecentColor(Color color, bool isRecent)
         {
-            ColorView model = null;
+            ColorView existing = null;
             foreach (ColorView colorItem in recentPanel.ColorsView)
             {
                 if (colorItem.ColorName == color.ToString())
-                    model = colorItem;
+                    existing = colorItem;
             }
 
-            if (model == null)
+            if (existing == null)
             {
                 if (recentPanel.ColorsView.Count == 10)
                 {
@@ -869,21 +869,21 @@ namespace ColorPicker.View
                     recentPanel.ColorsView.RemoveAt(0);
                 }
 
-                recentPanel.AddColor(CreateColorViewModel(color));
+                recentPanel.AddColor(CreateColorView(color));
             }
             else
             {
-                _colors.Remove(model);
-                recentPanel.ColorsView.Remove(model);
+                _colors.Remove(existing);
+                recentPanel.ColorsView.Remove(existing);
 
                 if (isRecent)
                 {
-                    recentPanel.AddColor(CreateColorViewModel(color));
+                    recentPanel.AddColor(CreateColorView(color));
                 }
                 else
                 {
                     // Rebuilt from the existing entry's own color rather than the argument.
-                    recentPanel.AddColor(CreateColorViewModel(model.Color));
+                    recentPanel.AddColor(CreateColorView(existing.Color));
                 }
             }
         }
@@ -891,7 +891,7 @@ namespace ColorPicker.View
         /// <summary>
         /// 색상없음 이벤트 핸들러
         /// </summary>
-        private void Button_Click(object sender, RoutedEventArgs e)
+        private void NoColorButton_Click(object sender, RoutedEventArgs e)
         {
             // "No Color" goes through the OK path with Transparent, so it is recorded, reported
             // and closes the popup like any other color.
@@ -904,13 +904,13 @@ namespace ColorPicker.View
         /// <summary>
         /// Numeric값 변경 이벤트 핸들러
         /// </summary>
-        private void numR_ValueChanged(object sender, EventArgs e)
+        private void RgbValue_ValueChanged(object sender, EventArgs e)
         {
             // Same conversion as NumericUpDown_ValueChanged, for the plain EventArgs signature.
             if (m_sampleMouseDown || m_sliderMouseDown || changedMode) { return; }
-            var tb = sender as UpDownControl.UpDownControl;
-            if (tb != null) tb.Focus();
-            isTexTBoxFocused = false;
+            var upDown = sender as UpDownControl.UpDownControl;
+            if (upDown != null) upDown.Focus();
+            isCmykTextFocused = false;
 
             changedMode = true;
             double cTemp = 0;
