@@ -16,7 +16,7 @@ Partial Public Class ResizableEditorField
     Inherits UserControl
 
 #Region " Resize Fields"
-    Private risizingElement As FrameworkElement
+    Private resizingElement As FrameworkElement
     Private parentElement As FrameworkElement = TryCast(Me.Parent, FrameworkElement)
 
     Public ReadOnly Property DrawCanvas() As DrawingCanvas
@@ -32,8 +32,8 @@ Partial Public Class ResizableEditorField
     ''' A handle's drag starts from the canvas size and the mouse position of the press.
     ''' </summary>
     Private Sub ResizingGrid_DragStarted(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragStartedEventArgs)
-        EnforceSize(risizingElement)
-        dragStartSize = New Size(risizingElement.Width, risizingElement.Height)
+        EnforceSize(resizingElement)
+        dragStartSize = New Size(resizingElement.Width, resizingElement.Height)
         dragStartPoint = Mouse.GetPosition(DragReference)
     End Sub
 
@@ -62,28 +62,28 @@ Partial Public Class ResizableEditorField
 
     Private Sub thmbLeftTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
 
             ' Change the size by the amount the user drags the mouse, as long as it's larger
             ' than the width or height of an adorner, respectively. Dragging left or up grows
             ' the canvas; the grid places it, so the far edges are not held in place.
-            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
-            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
+            resizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
+            resizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
     Private Sub thmbRightBottomCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
-            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
+            resizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
             ' Only the size changes, so the top-left corner stays where it is.
-            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
+            resizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -107,25 +107,25 @@ Partial Public Class ResizableEditorField
     ''' </summary>
     Private Sub thmbCenterTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
-            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
+            EnforceSize(resizingElement)
+            resizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
     Private Sub thmbRightTopCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
 
-            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
+            resizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
 
             ' Width grows with a drag to the right, but height with a drag upward.
-            risizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
+            resizingElement.Height = Math.Max(dragStartSize.Height - DragOffset.Y, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -134,10 +134,10 @@ Partial Public Class ResizableEditorField
     ''' </summary>
     Private Sub thmbLeftMiddleCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
-            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
+            EnforceSize(resizingElement)
+            resizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
         End If
     End Sub
 
@@ -146,25 +146,25 @@ Partial Public Class ResizableEditorField
     ''' </summary>
     Private Sub thmbRightMiddleCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
             ' Change the size by the amount the user drags the mouse, as long as it's larger 
             ' than the width or height of an adorner, respectively.
-            risizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
+            resizingElement.Width = Math.Max(dragStartSize.Width + DragOffset.X, thumb.DesiredSize.Width)
 
         End If
     End Sub
 
     Private Sub thmbLeftBottomCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
             ' Height grows with a drag downward, while width grows with a drag to the left.
-            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
+            resizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
 
-            risizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
+            resizingElement.Width = Math.Max(dragStartSize.Width - DragOffset.X, thumb.DesiredSize.Width)
         End If
     End Sub
 
@@ -174,12 +174,12 @@ Partial Public Class ResizableEditorField
     ''' </summary>
     Private Sub thmbCenterBottomCorner_DragDelta(ByVal sender As Object, ByVal e As System.Windows.Controls.Primitives.DragDeltaEventArgs)
         Dim thumb As Primitives.Thumb = TryCast(sender, System.Windows.Controls.Primitives.Thumb)
-        If risizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
+        If resizingElement IsNot Nothing AndAlso thumb IsNot Nothing Then
             ' Ensure that the Width and Height are properly initialized after the resize.
-            EnforceSize(risizingElement)
+            EnforceSize(resizingElement)
             ' Change the height by the amount the user drags the mouse, as long as it's larger 
             ' than the height of an adorner.
-            risizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
+            resizingElement.Height = Math.Max(DragOffset.Y + dragStartSize.Height, thumb.DesiredSize.Height)
         End If
     End Sub
 
@@ -651,7 +651,7 @@ Partial Public Class ResizableEditorField
 
         ' Add any initialization after the InitializeComponent() call.
         ' The handles resize the drawing canvas; DrawingCanvas_SizeChanged then fits the grid to it.
-        risizingElement = dcPaintingField
+        resizingElement = dcPaintingField
         If GlobalDrawingState.Model IsNot Nothing Then
             If GlobalDrawingState.Model.ModelName = "Model3D_CD" Then
                 If GlobalDrawingState.Model.ModelSides.Count = 1 Then
