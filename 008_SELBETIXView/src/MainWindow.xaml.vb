@@ -49,7 +49,7 @@ Public Class MainWindow
         rtProgram.Visibility = If(CurrentUser.RegisterVersion, Visibility.Collapsed, Visibility.Visible)
         ' DomainUpDown raises a routed ValueChangedEvent, so the handler is attached in code
         ' rather than in XAML.
-        dudOutlineWidth.AddHandler(Controls.UIControls.DomainUpDown.ValueChangedEvent, New RoutedEventHandler(AddressOf dudOutlineWidth_ValueChaned))
+        dudOutlineWidth.AddHandler(Controls.UIControls.DomainUpDown.ValueChangedEvent, New RoutedEventHandler(AddressOf dudOutlineWidth_ValueChanged))
     End Sub
 
     ''' <summary>
@@ -1449,7 +1449,7 @@ Public Class MainWindow
     ''' ValueChangedOutlineWidthActionParameter. The refresh below reads
     ''' GlobalDrawingState.BorderThickness, so it must run after the action.
     ''' </summary>
-    Private Sub dudOutlineWidth_ValueChaned(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double))
+    Private Sub dudOutlineWidth_ValueChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of Double))
         factory = New WindowActionFactoryCommand
         factory.Execute(New Core.CommandParameterObject("ValueChangedOutlineWidthActionName", CurrentInstance))
 
