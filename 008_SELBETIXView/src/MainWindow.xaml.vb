@@ -1217,11 +1217,11 @@ Public Class MainWindow
     ''' </summary>
     Private Sub ContentFrame_SizeChanged(ByVal sender As System.Object, ByVal e As System.Windows.SizeChangedEventArgs)
 
-        UpdateContentDemensions(ContentFrame)
+        UpdateContentDimensions(ContentFrame)
 
     End Sub
 
-    Private Sub UpdateContentDemensions(ByVal container As Panel)
+    Private Sub UpdateContentDimensions(ByVal container As Panel)
 
         For Each item In container.Children
             If TypeOf item Is EditorWindow Then
