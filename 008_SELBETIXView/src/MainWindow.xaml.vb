@@ -1346,7 +1346,7 @@ Public Class MainWindow
         End If
     End Sub
 
-    Private Sub rbtnQatOpenMenu_Pressed(sender As Object, e As EventArgs)
+    Private Sub rbtnInsertPicture_Pressed(sender As Object, e As EventArgs)
         If Not GetActiveEditorWindow() Is Nothing Then
 
             Dim fileDialog As New System.Windows.Forms.OpenFileDialog
@@ -1380,7 +1380,7 @@ Public Class MainWindow
         End If
     End Sub
 
-    Private Sub rbtnQatClose_Pressed(sender As Object, e As EventArgs)
+    Private Sub rbtnRemovePicture_Pressed(sender As Object, e As EventArgs)
         If Not GetActiveEditorWindow() Is Nothing Then
             Dim imageIndex As Integer = GetActiveEditorWindow.ImageIndex
             If imageIndex > 0 Then
