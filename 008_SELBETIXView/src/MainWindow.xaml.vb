@@ -211,7 +211,7 @@ Public Class MainWindow
     End Sub
 
 
-    Private Sub RibbonButton_Pressed(sender As Object, e As EventArgs)
+    Private Sub LanguageButton_Pressed(sender As Object, e As EventArgs)
         ChangeLanguage(CType(sender, RibbonButton).CommandParameter)
     End Sub
     ''' <summary>
@@ -1828,7 +1828,7 @@ Public Class MainWindow
         AddModelPanel()
     End Sub
 
-    Private Sub RibbonButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub SelectAllButton_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         For Each ew As EditorWindow In ContentFrame.Children
             If Not ew.LayersVM.SelectedLayer Is Nothing Then
                 ew.LayersVM.SelectedLayer.DrawCanvas.SelectAll()
