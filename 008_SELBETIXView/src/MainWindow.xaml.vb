@@ -1919,7 +1919,7 @@ Public Class MainWindow
     ''' Both tabs' flip buttons share this handler. The target is chosen by whether a combine window
     ''' exists, not by which button was pressed.
     ''' </summary>
-    Private Sub ribBtn_FlipHorisontal_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ribBtn_FlipHorizontal_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim selectedShapes As New List(Of GraphicsBase)
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
