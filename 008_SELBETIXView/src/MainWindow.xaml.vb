@@ -1920,7 +1920,7 @@ Public Class MainWindow
     ''' exists, not by which button was pressed.
     ''' </summary>
     Private Sub ribBtn_FlipHorizontal_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim selectedShapes As New List(Of GraphicsBase)
+        Dim selectedShapes As List(Of GraphicsBase)
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
             ' In combine mode the whole combine view is flipped as well as the shapes selected on
@@ -1939,7 +1939,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub ribBtn_FlipVertical_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim selectedShapes As New List(Of GraphicsBase)
+        Dim selectedShapes As List(Of GraphicsBase)
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
             CombineWnd.ApplyFlip(New Point(1, -1))
@@ -1954,7 +1954,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub ribBtn_RotateCCW_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim selectedShapes As New List(Of GraphicsBase)
+        Dim selectedShapes As List(Of GraphicsBase)
         Dim rotateAngle As Double = 0
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
@@ -1978,7 +1978,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub ribBtn_RotateCW_Pressed(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim selectedShapes As New List(Of GraphicsBase)
+        Dim selectedShapes As List(Of GraphicsBase)
         Dim rotateAngle As Double = 0
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
