@@ -1747,7 +1747,7 @@ Public Class MainWindow
     Public Function CloseCombineWindow() As Boolean
         If Not CombineWnd Is Nothing Then
             If CombineWnd.IsChanged Then
-                Dim res As MessageBoxResult = MessageBox.Show((String.Format("Save combine image?")), "Close", MessageBoxButton.YesNoCancel)
+                Dim res As MessageBoxResult = MessageBox.Show("Save combine image?", "Close", MessageBoxButton.YesNoCancel)
                 Dim isOk As Boolean = True
                 If res = MessageBoxResult.Yes Then
                     isOk = CombineWnd.SaveImage()
