@@ -157,7 +157,7 @@ Public Class WindowActionFactoryCommand
                         ' Yes saves first, and the view closes only if SaveImage returns True. No
                         ' closes without saving. Cancel leaves everything as it is.
                         If CType(obj, CombineWindow).IsChanged Then
-                            Dim res = MessageBox.Show($"Save combine image?", "Close", MessageBoxButton.YesNoCancel)
+                            Dim res = MessageBox.Show("Save combine image?", "Close", MessageBoxButton.YesNoCancel)
                             Dim isSave = True
                             If res = MessageBoxResult.Yes Then
                                 isSave = CType(obj, CombineWindow).SaveImage()
