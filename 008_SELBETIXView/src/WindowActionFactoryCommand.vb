@@ -129,7 +129,7 @@ Public Class WindowActionFactoryCommand
             Select Case commandName
 
                 Case "MergeBackgroundActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                     New MergeBackgroundAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
@@ -137,7 +137,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "AddTextPanelIntoAdditionalPanelAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddTextPanelIntoAdditionalPanelActionParameter)
                        }
@@ -146,7 +146,7 @@ Public Class WindowActionFactoryCommand
                 ' Leaves actionsToRun as Nothing, so nothing runs after the Select for
                 ' this command.
                 Case "CloseEditorWindowAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    If (TypeOf obj Is CombineWindow) Then
                         Dim ancestor = CType(obj, UIElement)
                         ' The combine window must sit inside a MainWindow's visual tree, because
                         ' this loop has no other exit. If the walk reaches the top without finding
@@ -181,14 +181,14 @@ Public Class WindowActionFactoryCommand
                         End If
                     End If
                 Case "AddBrushPanelIntoAdditionalPanelActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                     New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddBrushPanelIntoAdditionalPanelActionParameter)
                                                    }
                     End If
 
                 Case "MinimizeEditorWindowAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    If (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New MinimizeEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
@@ -196,7 +196,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "MaximizeRestoreEditorWindowAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    If (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New MaximizeRestoreEditorWindowAction(CType(obj, EditorWindow).EditorWindowActionParameter())
                                                    }
@@ -204,7 +204,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "ChangeWindowFocusAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    If (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeWindowFocusAction(CType(obj, EditorWindow).EditorWindowWithContainerParameter())
                                                    }
@@ -212,42 +212,42 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "StartDrawRectangleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StartDrawRectangleAction(CType(obj, ResizableEditorField).StartDrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "DrawRectangleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New DrawRectangleAction(CType(obj, ResizableEditorField).DrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawRectangleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StopDrawRectangleAction(CType(obj, ResizableEditorField).StopDrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StartDrawEllipseAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StartDrawEllipseAction(CType(obj, ResizableEditorField).StartDrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "DrawEllipseAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New DrawEllipseAction(CType(obj, ResizableEditorField).DrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawEllipseAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StopDrawEllipseAction(CType(obj, ResizableEditorField).StopDrawEllipseActionParameter())
                                                    }
@@ -258,21 +258,21 @@ Public Class WindowActionFactoryCommand
                 ' Circle reuses the ellipse actions. Only the start step takes a circle-specific
                 ' parameter; the draw and stop steps use the ellipse parameters.
                 Case "StartDrawCircleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StartDrawEllipseAction(CType(obj, ResizableEditorField).StartDrawCircleActionParameter())
                                                    }
                     End If
 
                 Case "DrawCircleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New DrawEllipseAction(CType(obj, ResizableEditorField).DrawEllipseActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawCircleAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StopDrawEllipseAction(CType(obj, ResizableEditorField).StopDrawEllipseActionParameter())
                                                    }
@@ -285,21 +285,21 @@ Public Class WindowActionFactoryCommand
                 ' Square reuses the rectangle actions in the same way. Only the start step takes a
                 ' square-specific parameter.
                 Case "StartDrawSquareAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StartDrawRectangleAction(CType(obj, ResizableEditorField).StartDrawSquareActionParameter())
                                                    }
                     End If
 
                 Case "DrawSquareAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New DrawRectangleAction(CType(obj, ResizableEditorField).DrawRectangleActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawSquareAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StopDrawRectangleAction(CType(obj, ResizableEditorField).StopDrawRectangleActionParameter())
                                                    }
@@ -310,21 +310,21 @@ Public Class WindowActionFactoryCommand
 #Region "Line"
 
                 Case "StartDrawLineActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StartDrawLineAction(CType(obj, ResizableEditorField).StartDrawLineActionParameter())
                                                    }
                     End If
 
                 Case "DrawLineActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New DrawLineAction(CType(obj, ResizableEditorField).DrawLineActionParameter())
                                                    }
                     End If
 
                 Case "StopDrawLineActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ResizableEditorField) Then
+                    If (TypeOf obj Is ResizableEditorField) Then
                         actionsToRun = New IAction() {
                                                     New StopDrawLineAction(CType(obj, ResizableEditorField).StopDrawLineActionParameter())
                                                    }
@@ -336,30 +336,30 @@ Public Class WindowActionFactoryCommand
                 ' state parameter from the window it was given. Any other base object makes the
                 ' command do nothing.
                 Case "RedoAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    ElseIf (TypeOf obj Is CombineWindow) Then
                         actionsToRun = New IAction() {
                                                    New RedoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
                                         }
                     End If
 
                 Case "UndoAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, MainWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, EditorWindow).ExecuteActionStateParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    ElseIf (TypeOf obj Is CombineWindow) Then
                         actionsToRun = New IAction() {
                                                    New Core.UndoAction(CType(obj, CombineWindow).ExecuteActionStateParameter())
                                         }
@@ -368,7 +368,7 @@ Public Class WindowActionFactoryCommand
                 ' Each shape selection runs two actions in array order: first the tool parameters
                 ' are changed, then the shape panel is put into the additional panel.
                 Case "SelectEllipseShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectEllipseShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -376,7 +376,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectCircleShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectCircleShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -384,7 +384,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectRectangleShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRectangleShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -392,7 +392,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectSquareShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectSquareShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -400,7 +400,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectLineShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectLineShapeActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -410,7 +410,7 @@ Public Class WindowActionFactoryCommand
                 ' The parameter method here is named SelectPolygonShapeActionName, not
                 ' ...ActionParameter like the others.
                 Case "SelectPolygonShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPolygonShapeActionName()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -418,7 +418,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectArrowShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectArrowToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -426,7 +426,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectCheckMarkArrowShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectCheckMarkToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -434,7 +434,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectRoundedSquareArrowShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRoundedSquareToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -446,7 +446,7 @@ Public Class WindowActionFactoryCommand
                 ' "SelectStarShapeActionName". That nested call runs while ShowDialog is still
                 ' open, and this outer call then finds no actions to run.
                 Case "SelectStarSidesActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         Dim chooseStarWindow As ChooseStarSetings = New ChooseStarSetings()
                         AddHandler chooseStarWindow.Closed, AddressOf chooseStarWindow_Close
                         ' Left and Top are screen coordinates. The dialog's top-left corner is
@@ -461,7 +461,7 @@ Public Class WindowActionFactoryCommand
 
                 ' Gradient fill shows the create-gradient panel instead of the shape panel.
                 Case "SelectFillGradientActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectGradientFillToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddCreateGradientIntoAdditionalPanelActionParameter())
@@ -469,7 +469,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectStarShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
 
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectStarToolActionParameter()),
@@ -478,7 +478,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectNoSignShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectNoSignToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -486,7 +486,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectRegistrationTargetShapeActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectRegistrationTargetToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -494,7 +494,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectThumbTaskActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectThumbTaskToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -504,53 +504,53 @@ Public Class WindowActionFactoryCommand
                 ' Only the point tip also accepts an EditorWindow. The other tip commands act only for a
                 ' MainWindow.
                 Case "SelectPointTip"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectPointTipActionParameter())
                                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, EditorWindow).SelectPointTipActionParameter())
                                         }
                     End If
 
                 Case "SelectVerticalTip"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectVerticalTipActionParameter())
                                         }
                     End If
 
                 Case "SelectHorizontalTip"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectHorizontalTipActionParameter())
                                         }
                     End If
 
                 Case "SelectBevelToLeftTip"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectBevelToLeftTipActionParameter())
                                         }
                     End If
 
                 Case "SelectBevelToRightTip"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangePenParametersAction(CType(obj, MainWindow).SelectBevelToRightTipActionParameter())
                                         }
                     End If
 
                 Case "ValueChangedOutlineWidthActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeOutlineWidthParametersAction(CType(obj, MainWindow).ValueChangedOutlineWidthActionParameter())
                                         }
                     End If
 
                 Case "SelectPenActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         ' The tool is changed before the panel's getter writes its widths, so that
                         ' change has dropped any selection first.
                         Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectPenToolActionParameter()).ExecuteAction()
@@ -560,7 +560,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "SelectBrushActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         ' The tool is changed before the panel's getter writes its widths, so that
                         ' change has dropped any selection first.
                         Call New ChangeShapeParametersAction(CType(obj, MainWindow).SelectBrushToolActionParameter()).ExecuteAction()
@@ -572,14 +572,14 @@ Public Class WindowActionFactoryCommand
                 ' Eraser, image and none change only the tool parameters and leave the additional
                 ' panel as it is.
                 Case "SelectEraserActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectEraserToolActionParameter())
                                         }
                     End If
 
                 Case "SelectFillActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectFillToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddShapePanelIntoAdditionalPanelActionParameter())
@@ -589,14 +589,14 @@ Public Class WindowActionFactoryCommand
 #Region "Text Action"
 
                 Case "SelectImageActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectImageToolActionParameter())
                                         }
                     End If
 
                 Case "SelectTextActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         CurrentInstance = (CType(parameter, CommandParameterObject).ParametersBaseObject)
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectTextToolActionParameter()),
@@ -607,7 +607,7 @@ Public Class WindowActionFactoryCommand
 #End Region
 
                 Case "SelectNoneActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectNoneToolActionParameter())
                                         }
@@ -619,7 +619,7 @@ Public Class WindowActionFactoryCommand
                 ' Each linked model window is captured before PreviewModelSettingsViewAction runs,
                 ' so that action sees the new images. Models with no WindowLink are skipped.
                 Case "PreviewModelSettingsViewAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is ModelSettingPanel) Then
+                    If (TypeOf obj Is ModelSettingPanel) Then
                         ' WindowLink is cast both to EditorWindowBase and to EditorWindow, so every linked
                         ' window must be both.
                         For Each model In CType(obj, ModelSettingPanel).ModelInfoList
@@ -654,7 +654,7 @@ Public Class WindowActionFactoryCommand
                     End If
 
                 Case "FinishDravingCanvasAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    If (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                            New FinishDravingCanvasAction(CType(obj, EditorWindow).FinishDravingCanvasActionParameter())
                                         }
@@ -665,45 +665,45 @@ Public Class WindowActionFactoryCommand
                 ' Copy, paste and cut accept the same three window kinds as undo and redo. Each
                 ' passes its own EditorWindowParameter.
                 Case "CopyAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                        New CopyAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                        New CopyAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    ElseIf (TypeOf obj Is CombineWindow) Then
                         actionsToRun = New IAction() {
                        New CopyAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
                     End If
 
                 Case "PasteAction"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                        New PasteAction(CType(obj, MainWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                                New PasteAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    ElseIf (TypeOf obj Is CombineWindow) Then
                         actionsToRun = New IAction() {
                                New PasteAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
                     End If
 
                 Case "CutActionName"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                         New CutAction(CType(obj, MainWindow).EditorWindowParameter)
                         }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is EditorWindow) Then
+                    ElseIf (TypeOf obj Is EditorWindow) Then
                         actionsToRun = New IAction() {
                        New CutAction(CType(obj, EditorWindow).EditorWindowParameter)
                        }
-                    ElseIf (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is CombineWindow) Then
+                    ElseIf (TypeOf obj Is CombineWindow) Then
                         actionsToRun = New IAction() {
                        New CutAction(CType(obj, CombineWindow).EditorWindowParameter)
                        }
@@ -712,21 +712,21 @@ Public Class WindowActionFactoryCommand
                 ' ZoomIn, ZoomOut and ZoomNone differ only in which MainWindow transform parameter
                 ' they pass. They act only for a MainWindow.
                 Case "ZoomIn"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                             New ZoomAction(CType(obj, MainWindow).ZoomInTransformEditorWindowParameter)
                        }
                     End If
 
                 Case "ZoomOut"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                         New ZoomAction(CType(obj, MainWindow).ZoomOutTransformEditorWindowParameter)
                        }
                     End If
 
                 Case "ZoomNone"
-                    If (TypeOf CType(parameter, CommandParameterObject).ParametersBaseObject Is MainWindow) Then
+                    If (TypeOf obj Is MainWindow) Then
                         actionsToRun = New IAction() {
                                         New ZoomAction(CType(obj, MainWindow).ZoomResetTransformEditorWindowParameter)
                        }
