@@ -597,7 +597,7 @@ Public Class WindowActionFactoryCommand
 
                 Case "SelectTextActionName"
                     If (TypeOf obj Is MainWindow) Then
-                        CurrentInstance = (CType(parameter, CommandParameterObject).ParametersBaseObject)
+                        CurrentInstance = CType(obj, MainWindow)
                         actionsToRun = New IAction() {
                                                    New ChangeShapeParametersAction(CType(obj, MainWindow).SelectTextToolActionParameter()),
                                                    New AddUserControlIntoPanelAction(CType(obj, MainWindow).AddTextPanelIntoAdditionalPanelActionParameter())
