@@ -396,16 +396,12 @@ Public Class EditorWindow
     End Sub
 
     Private Sub ExecuteClickCommandAction(ByVal button As ContextButton)
-        Dim action As IAction = Nothing
         Select Case button.Name
             Case "cbMinimize"
                 factory.Execute(New CommandParameterObject("MinimizeEditorWindowAction", Me))
             Case "cbMaximize"
                 factory.Execute(New CommandParameterObject("MaximizeRestoreEditorWindowAction", Me))
         End Select
-        If Not action Is Nothing Then
-            action.ExecuteAction()
-        End If
     End Sub
 
     Private Sub cbMinimize_ButtonClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
