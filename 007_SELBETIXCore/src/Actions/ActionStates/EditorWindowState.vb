@@ -84,7 +84,7 @@ Public Class EditorWindowState
 
             If TypeOf Me.f_EditorWindowControl Is EditorWindowUIControl Then
 
-                DirectCast(stateObj, EditorWindowState).EditorWindowControl = Me.f_EditorWindowControl
+                DirectCast(stateObj, EditorWindowState).EditorWindowControl = DirectCast(Me.f_EditorWindowControl, EditorWindowUIControl)
 
             Else
                 ' maybe it is EditorChildWindowUIControl that containe in
