@@ -122,21 +122,21 @@ namespace VELDATIX.Ribbon
         protected override void OnItemsSourceChanged(System.Collections.IEnumerable oldValue, System.Collections.IEnumerable newValue)
         {
             base.OnItemsSourceChanged(oldValue, newValue);
-            // Each new item is cast with "as" and then dereferenced, so the source must hold only
-            // RibbonBaseItemsControl instances, and a null newValue throws when the source is
-            // cleared.
-            foreach (var item in newValue)
-            {
-                (item as RibbonBaseItemsControl).parentControl = this;
-            }
+            // A cleared source has nothing to adopt, and only ribbon controls get this as their parent.
+            if (newValue != null)
+                foreach (var item in newValue)
+                {
+                    if (item is RibbonBaseItemsControl)
+                        (item as RibbonBaseItemsControl).parentControl = this;
+                }
         }
 
         protected override void AddChild(object value)
         {
-            // The value is assumed to be a RibbonBaseItemsControl; any other child type ends in a
-            // null dereference after it has already been added.
+            // Only a RibbonBaseItemsControl child gets this as its parent.
             base.AddChild(value);
-            (value as RibbonBaseItemsControl).parentControl = this;
+            if (value is RibbonBaseItemsControl)
+                (value as RibbonBaseItemsControl).parentControl = this;
         }
 
         protected override void OnItemsChanged(System.Collections.Specialized.NotifyCollectionChangedEventArgs e)
@@ -177,13 +177,12 @@ namespace VELDATIX.Ribbon
 
         private void OnWindowMouseDown(object d, MouseButtonEventArgs e)
         {
-            // Bounds use DesiredSize rather than ActualSize, and the point is read relative to the
-            // event source instead of the window, so the test compares positions in different
-            // frames unless the source is the window.
+            // Bounds use DesiredSize rather than ActualSize; they and the point are both taken
+            // relative to the window.
             Rect bounds = new Rect(this.TranslatePoint(new Point(0, 0), Window.GetWindow(this)), this.DesiredSize);
             // A click whose source is any ribbon control never closes this popup, whatever its
             // position.
-            if (!bounds.Contains(e.GetPosition(e.Source as IInputElement)) && !(e.Source is RibbonBaseItemsControl))
+            if (!bounds.Contains(e.GetPosition(Window.GetWindow(this))) && !(e.Source is RibbonBaseItemsControl))
                 ClosingPopup();
 
             // recursion
