@@ -31,7 +31,7 @@ Public Class PasteAction
 
             If (Item.Name = bufferingModel.Name + "Copy" + counter.ToString) Then
 
-                FindCounter(counter + 1, bufferingModel)
+                Return FindCounter(counter + 1, bufferingModel)
 
             End If
         Next
@@ -53,9 +53,9 @@ Public Class PasteAction
             Dim bufferPrimitives As GraphicsBase
             Dim serializedBufferingPrimitivesList As List(Of PropertiesGraphicsBase) = GlobalDrawingState.PopBufferGraphsElements
             If GlobalDrawingState.CombineModelSettings.ModelsList.Count >= 0 Then
-                ' counter starts at 1 and rises by one for each existing model whose name is a
-                ' buffered name plus "Copy" plus the current number. With "BoxCopy1" present, the
-                ' copy of "Box" becomes "BoxCopy2".
+                ' counter starts at 1. FindCounter gives the first number from there that no existing
+                ' model's name uses after the buffered name plus "Copy". With "BoxCopy1" and
+                ' "BoxCopy2" present, the copy of "Box" becomes "BoxCopy3".
                 Dim counter As Integer = 1
 
                 For Each model In GlobalDrawingState.CombineModelSettings.ModelsList
@@ -75,11 +75,11 @@ Public Class PasteAction
 
                 ' Buffered models are read in order, and each copy is inserted at position 0. For a
                 ' buffer [A,B], the list starts with B then A, mirroring the shapes, which are added
-                ' to the canvas end in the same order. All copies in one paste share the same counter.
+                ' to the canvas end in the same order. Each copy is numbered past the copies already in the list.
                 For Each item In GlobalDrawingState.BufferModel
 
                     ' The index argument is the list count before this copy is inserted.
-                    Dim modelCopy = New CombineModelInstance(item.Name + "Copy" + counter.ToString, item.ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, item.ModelSize)
+                    Dim modelCopy = New CombineModelInstance(item.Name + "Copy" + FindCounter(counter, item).ToString, item.ModelImageSource, GlobalDrawingState.CombineModelSettings.ModelsList.Count, item.ModelSize)
 
                     modelCopy.ModelAngle = item.ModelAngle
                     modelCopy.OpacityModel = item.OpacityModel
