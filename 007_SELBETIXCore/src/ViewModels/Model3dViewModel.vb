@@ -449,7 +449,7 @@ Public Class Model3dViewModel
                 ' three axis fields again from the new point.
                 x_cameraPositon = value
                 CameraPosition = New Point3D(x_cameraPositon, camera_position.Y, camera_position.Z)
-                NotifyPropertyChanged("XCameraPosition")
+                NotifyPropertyChanged("XCameraPositon")
             End If
         End Set
     End Property
@@ -479,7 +479,7 @@ Public Class Model3dViewModel
             If LivePreview = True Then
                 z_cameraPositon = value
                 CameraPosition = New Point3D(camera_position.X, camera_position.Y, z_cameraPositon)
-                NotifyPropertyChanged("ZCameraPosition")
+                NotifyPropertyChanged("ZCameraPositon")
             End If
         End Set
     End Property
@@ -1457,6 +1457,8 @@ Public Class Model3dViewModel
         BackgroundColor = settings.BackgroundColor
     End Sub
 
+    Private Declare Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Boolean
+
     ''' <summary>
     ''' The path must be a full manifest resource name in the entry assembly. A missing resource
     ''' gives a Nothing stream, and the Bitmap constructor then throws. GetEntryAssembly is Nothing
@@ -1467,10 +1469,14 @@ Public Class Model3dViewModel
         Dim asm As System.Reflection.Assembly
         asm = System.Reflection.Assembly.GetEntryAssembly
 
-        Dim bmp As New System.Drawing.Bitmap(asm.GetManifestResourceStream(path))
-        ' This converts the GDI+ bitmap into a WPF BitmapSource so it can be used as an ImageBrush
-        ' source.
-        Dim imsc As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bmp.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+        Dim imsc As BitmapSource
+        Using stream = asm.GetManifestResourceStream(path), bmp As New System.Drawing.Bitmap(stream)
+            ' This converts the GDI+ bitmap into a WPF BitmapSource so it can be used as an
+            ' ImageBrush source. The copy holds its own pixels, so the GDI handle is freed at once.
+            Dim hBitmap As IntPtr = bmp.GetHbitmap()
+            imsc = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+            DeleteObject(hBitmap)
+        End Using
 
         Dim m As New DiffuseMaterial()
         Dim ib As New ImageBrush()
