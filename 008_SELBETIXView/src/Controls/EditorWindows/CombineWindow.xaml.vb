@@ -528,9 +528,8 @@ Namespace Controls.EditorWindows
                     Next
                     Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
                     For Each g As GraphicsBase In selectedGraphics
-                        ' The angle is set outright to the negated recorded angle rather than
-                        ' added to the current one.
-                        g.RotateAngle = -1 * (TryCast(command, CombineRotateAction).NewAngle)
+                        ' The recorded step is taken off the current angle, as Undo does on the model.
+                        g.RotateAngle -= (TryCast(command, CombineRotateAction).NewAngle)
                         g.RefreshDrawing()
                     Next
                     Exit Select
@@ -663,8 +662,8 @@ Namespace Controls.EditorWindows
                     Next
                     Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
                     For Each g As GraphicsBase In selectedGraphics
-                        ' Redo sets the recorded angle outright.
-                        g.RotateAngle = (TryCast(command, CombineRotateAction).NewAngle)
+                        ' Redo adds the recorded step again.
+                        g.RotateAngle += (TryCast(command, CombineRotateAction).NewAngle)
                         g.RefreshDrawing()
                     Next
                     Exit Select
