@@ -198,6 +198,8 @@ Public Class BooksInBoxModel
     End Sub
 
     Private Sub UserControl_DataContextChanged(sender As Object, e As DependencyPropertyChangedEventArgs)
+        ' Before its template is swapped, the old view is handed the next model, of another type.
+        If Me.Model Is Nothing Then Return
         Dim list = New List(Of BookView) From {
     New BookView(0, Me.Model.Book1Front, Me.Model.Book1Spine),
     New BookView(0.14, Me.Model.Book2Front, Me.Model.Book2Spine),
