@@ -164,8 +164,8 @@ Public Class EditorWindow
         Set(value As DrawToolsLib.DrawingCanvas)
             If LayersVM Is Nothing Then
                 LayersVM = New LayersViewModel(Me, defaultLayer, EditorFieldsContainer)
-                LayersVM.SelectedLayer.DrawCanvas = value
             End If
+            LayersVM.SelectedLayer.DrawCanvas = value
         End Set
     End Property
 
