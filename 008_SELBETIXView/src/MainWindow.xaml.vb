@@ -1636,10 +1636,10 @@ Public Class MainWindow
     Private Sub clpkrBackground_SelectColorChanged(ByVal c As System.Windows.Media.Color)
         ' The colour is rebuilt component by component from A, R, G and B.
         GlobalDrawingState.BackgroundColor = System.Windows.Media.Color.FromArgb(c.A, c.R, c.G, c.B)
-        GetActiveEditorWindow.DrawCanvas.UnselectAll()
 
         'replace fill color in selected model shape
         RefreshAdditionalShapesObjectFillColor()
+        GetActiveEditorWindow.DrawCanvas.UnselectAll()
 
     End Sub
 
