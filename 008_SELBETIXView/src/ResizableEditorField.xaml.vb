@@ -495,9 +495,8 @@ Partial Public Class ResizableEditorField
     End Property
 
     ''' <summary>
-    ''' Loaded can fire again when the control re-enters the visual tree, and each time adds
-    ''' another subscription. These are static-event subscriptions, so they also keep this
-    ''' control reachable.
+    ''' Loaded can fire again when the control re-enters the visual tree. The static-event
+    ''' subscriptions added here are removed on Unloaded, so each load holds one of each.
     ''' </summary>
     Private Sub ResizableEditorField_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         AddHandlers()
@@ -507,6 +506,12 @@ Partial Public Class ResizableEditorField
         ' keeps its own Move tool and colours.
         If Me.dcPaintingField.DisableSelectItems Then Return
         SetStateValuesAside()
+    End Sub
+
+    Private Sub ResizableEditorField_Unloaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
+        RemoveHandler ListenerHook.MouseDown, AddressOf MouseDownEventHandler_Execute
+        RemoveHandler ListenerHook.MouseUp, AddressOf MouseUpEventHandler_Execute
+        RemoveHandler GlobalDrawingState.DrawingStateChanged, AddressOf GlobalDrawingState_DrawingStateChanged
     End Sub
 
     Public Property EditorWindow As EditorWindow
