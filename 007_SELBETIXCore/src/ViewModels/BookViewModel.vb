@@ -117,7 +117,7 @@ Public Class BookViewModel
                     XOffset = 0
                 End If
 
-                If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 40 Then
+                If Math.Abs(value) < 90 AndAlso Math.Abs(value) >= 40 Then
                     YOffset = CalcValue(40, 90, 0.08, 0, Math.Abs(value))
                     XOffset = CalcValue(40, 90, 0, -0.35, Math.Abs(value))
                     ' In the 40 to 90 band, negative angles mirror the horizontal offset to the

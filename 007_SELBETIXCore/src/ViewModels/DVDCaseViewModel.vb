@@ -157,8 +157,7 @@ Namespace ViewModels
                 If Me.LivePreview Then
                     Me.y_angle_model = value
                     ' The bands use the absolute angle, so turning left or right gives the same
-                    ' offsets. An angle of exactly 90 falls in no band and keeps the
-                    ' previous offsets.
+                    ' offsets.
                     If Math.Abs(value) < 40 Then
                         Me.YOffset = Me.CalcValue(0, 40, 0, 0.02, Math.Abs(value))
                         Me.XOffset = 0
@@ -169,7 +168,7 @@ Namespace ViewModels
                     End If
                     ' Past 90 degrees the Y offset is zero and only X varies. All offsets go
                     ' through the setters above, so they are stored times ten.
-                    If Math.Abs(value) > 90 Then
+                    If Math.Abs(value) >= 90 Then
                         Me.YOffset = 0
                         Me.XOffset = Me.CalcValue(90, 125, -0.01, 0, Math.Abs(value))
                     End If

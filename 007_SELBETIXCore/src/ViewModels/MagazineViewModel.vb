@@ -78,13 +78,13 @@ Namespace ViewModels
                 ' Ignored while LivePreview is off.
                 If Me.LivePreview Then
                     Me.y_angle_model = value
-                    ' The bands use the absolute angle. An angle of exactly 40, or of 90 and
-                    ' beyond, matches no band and keeps the previous offsets.
+                    ' The bands use the absolute angle. An angle of 90 and beyond matches no
+                    ' band and keeps the previous offsets.
                     If Math.Abs(value) < 40 Then
                         Me.YOffset = Me.CalcValue(0, 40, 0, 0.2, Math.Abs(value))
                         Me.XOffset = 0
                     End If
-                    If Math.Abs(value) < 90 AndAlso Math.Abs(value) > 40 Then
+                    If Math.Abs(value) < 90 AndAlso Math.Abs(value) >= 40 Then
                         Me.YOffset = Me.CalcValue(40, 90, 0.2, 0, Math.Abs(value))
                         Me.XOffset = Me.CalcValue(40, 90, 0, 0.1, Math.Abs(value))
                         ' Negative angles flip the sign of the X offset, so turns to either side

@@ -1055,7 +1055,7 @@ Public Class Model3dViewModel
             ' The derived offsets come from a piecewise mapping of the absolute angle.
             If LivePreview = True Then
                 ' Below 40, YOffset follows the 0→0.2 line over 0..40, while XOffset is 0. From 40
-                ' to 90, at 65: YOffset = 0.1, XOffset = 0.05. Above 90, YOffset is 0 and XOffset
+                ' to 90, at 65: YOffset = 0.1, XOffset = 0.05. From 90, YOffset is 0 and XOffset
                 ' runs 0.1 at 90, 0 at 107.5 and -0.1 at 125. In the outer two bands XOffset is mirrored for negative angles.
                 y_angle_model = value
                 If Math.Abs(value) < 40 Then
@@ -1071,9 +1071,7 @@ Public Class Model3dViewModel
                     End If
                 End If
 
-                ' Exactly 90 matches no band, so the offsets keep whatever they held
-                ' before.
-                If Math.Abs(value) > 90 Then
+                If Math.Abs(value) >= 90 Then
                     YOffset = 0
                     XOffset = CalcValue(90, 125, 0.1, -0.1, Math.Abs(value))
                     If value < 0 Then
