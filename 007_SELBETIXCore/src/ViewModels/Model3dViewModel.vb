@@ -1328,8 +1328,7 @@ Public Class Model3dViewModel
 
     ''' <summary>
     ''' Each action in ActionList receives the same flag. A list replaced by Nothing throws when the
-    ''' loop starts. The change is raised once per action, so with an empty list no
-    ''' LivePreview change is raised at all.
+    ''' loop starts. The change is raised once, after the loop.
     ''' </summary>
     Private f_livePreview As Boolean
     Public Property LivePreview As Boolean
@@ -1341,9 +1340,8 @@ Public Class Model3dViewModel
             Dim m As ModelAction
             For Each m In ActionList
                 m.LivePreview = value
-
-                NotifyPropertyChanged("LivePreview")
             Next
+            NotifyPropertyChanged("LivePreview")
         End Set
     End Property
 
