@@ -394,7 +394,7 @@ Namespace Controls.EditorWindows
                         addAction.ModelList.Add(GlobalDrawingState.CombineModelSettings.ModelsList(GlobalDrawingState.BufferModel.Count - i))
                     Next
                     _comandManager.AddAction(addAction)
-                    GlobalDrawingState.CombineModelSettings.ModelsList.First().IsSelected = True
+                    If GlobalDrawingState.BufferModel.Count > 0 Then GlobalDrawingState.CombineModelSettings.ModelsList.First().IsSelected = True
 
                     Exit Select
                 Case 3
@@ -736,7 +736,7 @@ Namespace Controls.EditorWindows
         End Sub
 
         ''' <summary>
-        ''' At least one model must be selected: the delta is taken from the first selected model.
+        ''' The delta is taken from the first selected model.
         ''' </summary>
         Public Sub SetOpacity(ByVal opacity As Double)
             For Each g As GraphicsBase In HelperFunctions.GetSelectedGraphicCollection(defaultLayer.DrawCanvas)
@@ -744,7 +744,9 @@ Namespace Controls.EditorWindows
             Next
 
             Dim List As List(Of CombineModelInstance) = GlobalDrawingState.CombineModelSettings.ModelsList.Where(Function(k) k.IsSelected = True).Select(Function(k) k).ToList()
-            ' The delta must be taken before the loop below overwrites OpacityModel.
+            ' With nothing selected there is nothing to record. The delta must be taken before the
+            ' loop below overwrites OpacityModel.
+            If List.Count = 0 Then Return
             _comandManager.AddAction(New CombineOpacityAction(List, (opacity - List(0).OpacityModel)))
 
             For Each model As CombineModelInstance In GlobalDrawingState.CombineModelSettings.ModelsList
