@@ -105,6 +105,9 @@ Public Class MainWindow
             ' Yes, the HideLoderAfterSave handler runs CreateNewModel with "ExitModel" after the
             ' save and closes the window from there. On Cancel, the window stays open.
             e.Cancel = True
+        ElseIf Not CloseCombineWindow() Then
+            ' A changed combine image is offered for saving first, as New and Open do.
+            e.Cancel = True
         Else
             MyBase.OnClosing(e)
         End If
