@@ -1290,7 +1290,8 @@ Public Class MainWindow
         If Not CombineWnd Is Nothing Then
             ContentFrame.Children.Clear()
         End If
-        If _fileManager.OpenTemplate(CurrentInstance, path) Then
+        ModelSettings = Nothing
+        If _fileManager.OpenTemplate(CurrentInstance, path) AndAlso CurrentModel IsNot Nothing Then
             UpdateModelSides()
             AdditionalPanel.Children.Clear()
             CurrentModelPanel = New Controls.UIControls.ModelSettingPanel(CurrentModel, ContentFrame)
@@ -1329,7 +1330,7 @@ Public Class MainWindow
                 PreviewDictionary.ModelSettingsDictionary.Add(CurrentModel.ModelType.ToString, ModelSettings)
             End If
         End If
-        ' This runs even when OpenTemplate returned False. Setting SelectedItem raises
+        ' This runs even when no model was opened. Setting SelectedItem raises
         ' rcbModel_SelectionChanged with ExistingModelSelected already True.
         ExistingModelSelected = True
         rcbModel.SelectedItem = CurrentModel
