@@ -1964,12 +1964,14 @@ Public Class MainWindow
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
             ' The box is normalised to the range -360 to 360 before use. VB's Mod keeps the sign
             ' of the dividend, so 370 becomes 10 and -400 becomes -40.
-            textBox_RotateAngelModel.Text = (Double.Parse(textBox_RotateAngelModel.Text) Mod 360)
+            If Not Double.TryParse(textBox_RotateAngelModel.Text, rotateAngle) Then Return
+            textBox_RotateAngelModel.Text = (rotateAngle Mod 360)
             rotateAngle = Double.Parse(textBox_RotateAngelModel.Text)
             CombineWnd.ApplyRotate(-1 * rotateAngle)
         Else
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(GetActiveEditorWindow.DrawCanvas)
-            textBox_RotateAngel.Text = (Double.Parse(textBox_RotateAngel.Text) Mod 360)
+            If Not Double.TryParse(textBox_RotateAngel.Text, rotateAngle) Then Return
+            textBox_RotateAngel.Text = (rotateAngle Mod 360)
             rotateAngle = Double.Parse(textBox_RotateAngel.Text)
         End If
 
@@ -1986,12 +1988,14 @@ Public Class MainWindow
         Dim rotateAngle As Double = 0
         If Not CombineWnd Is Nothing Then
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(CombineWnd.DrawCanvas)
-            textBox_RotateAngelModel.Text = (Double.Parse(textBox_RotateAngelModel.Text) Mod 360)
+            If Not Double.TryParse(textBox_RotateAngelModel.Text, rotateAngle) Then Return
+            textBox_RotateAngelModel.Text = (rotateAngle Mod 360)
             rotateAngle = Double.Parse(textBox_RotateAngelModel.Text)
             CombineWnd.ApplyRotate(rotateAngle)
         Else
             selectedShapes = HelperFunctions.GetSelectedGraphicCollection(GetActiveEditorWindow.DrawCanvas)
-            textBox_RotateAngel.Text = (Double.Parse(textBox_RotateAngel.Text) Mod 360)
+            If Not Double.TryParse(textBox_RotateAngel.Text, rotateAngle) Then Return
+            textBox_RotateAngel.Text = (rotateAngle Mod 360)
             rotateAngle = Double.Parse(textBox_RotateAngel.Text)
         End If
 
