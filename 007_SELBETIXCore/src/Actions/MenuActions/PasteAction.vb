@@ -58,24 +58,10 @@ Public Class PasteAction
                 ' "BoxCopy2" present, the copy of "Box" becomes "BoxCopy3".
                 Dim counter As Integer = 1
 
-                For Each model In GlobalDrawingState.CombineModelSettings.ModelsList
-                    If GlobalDrawingState.BufferModel IsNot Nothing Then
-
-
-                        For Each bufferingModel In GlobalDrawingState.BufferModel
-                            If (model.Name = (bufferingModel.Name + "Copy" + FindCounter(counter, bufferingModel).ToString)) Then
-
-                                counter += 1
-                            End If
-
-                        Next
-                    End If
-                Next
-
-
                 ' Buffered models are read in order, and each copy is inserted at position 0. For a
                 ' buffer [A,B], the list starts with B then A, mirroring the shapes, which are added
-                ' to the canvas end in the same order. Each copy is numbered past the copies already in the list.
+                ' to the canvas end in the same order. Each copy is numbered past the copies already
+                ' in the list.
                 For Each item In GlobalDrawingState.BufferModel
 
                     ' The index argument is the list count before this copy is inserted.
