@@ -457,9 +457,8 @@ Public Module GlobalDrawingState
             Dim oldValue As Double = Helper.CloneObject(Of Double)(f_BorderThickness)
             ' Where the width is stored depends on the active ToolType, not on who sets it. The
             ' Pen and Brush widths are always remembered, the shape width only when it differs
-            ' from ShapeModel's. If a model
-            ' raises ChangeValue on assignment, its handler writes the value back into this
-            ' setter, and the inequality check then ends the round trip.
+            ' from ShapeModel's. If a model raises ChangeValue on assignment, its handler writes
+            ' the value back into this setter, and the inequality check then ends the round trip.
             If ToolType = ToolTypes.Pen Then
                 If PenModel.BorderThickness <> value Then
                     PenModel.BorderThickness = value

@@ -1056,7 +1056,8 @@ Public Class Model3dViewModel
             If LivePreview = True Then
                 ' Below 40, YOffset follows the 0→0.2 line over 0..40, while XOffset is 0. From 40
                 ' to 90, at 65: YOffset = 0.1, XOffset = 0.05. From 90, YOffset is 0 and XOffset
-                ' runs 0.1 at 90, 0 at 107.5 and -0.1 at 125. In the outer two bands XOffset is mirrored for negative angles.
+                ' runs 0.1 at 90, 0 at 107.5 and -0.1 at 125. In the outer two bands XOffset is
+                ' mirrored for negative angles.
                 y_angle_model = value
                 If Math.Abs(value) < 40 Then
                     YOffset = CalcValue(0, 40, 0, 0.2, Math.Abs(value))
