@@ -620,8 +620,13 @@ Public Class EditorWindow
 
         ' CommandExecuted is a shared event on HelperFunctions, raised for every canvas; each
         ' window stacks FinishDravingCanvasAction only for commands on its own active canvas.
+        ' Unloaded removes the handler, so a closed window is no longer held or called.
         RemoveHandler DrawToolsLib.HelperFunctions.CommandExecuted, AddressOf EditorWindow_NewObjectAdded
         AddHandler DrawToolsLib.HelperFunctions.CommandExecuted, AddressOf EditorWindow_NewObjectAdded
+    End Sub
+
+    Private Sub EditorWindow_Unloaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
+        RemoveHandler DrawToolsLib.HelperFunctions.CommandExecuted, AddressOf EditorWindow_NewObjectAdded
     End Sub
 
     Public Sub DrawCanvas_GotMouseCapture(sender As Object, e As System.Windows.Input.MouseEventArgs)
