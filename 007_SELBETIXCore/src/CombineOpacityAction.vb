@@ -2,8 +2,8 @@ Imports SELBETIX.Core.ViewModels.ToolsModels
 Imports Odyssey.ApplicationExceptions
 
 ''' <summary>
-''' Applies one opacity change to every model in the list as a relative offset, so Undo subtracts
-''' exactly what Redo added and the pair returns each model to its prior value.
+''' Applies one opacity to every model in the list. The models' prior opacities are kept when the
+''' action is made, so Undo returns each model to its own prior value.
 ''' </summary>
 Public Class CombineOpacityAction
     Inherits BaseCombineAction
@@ -29,25 +29,34 @@ Public Class CombineOpacityAction
     End Property
 
 
+    ''' <summary>
+    ''' Each model's opacity before the change, in ModelList order.
+    ''' </summary>
+    Private f_oldOpacity As List(Of Double) = New List(Of Double)
+    Public ReadOnly Property OldOpacity() As List(Of Double)
+        Get
+            Return f_oldOpacity
+        End Get
+    End Property
+
     Public Sub New()
 
     End Sub
     Public Sub New(ByVal newModel As List(Of CombineModelInstance), ByVal opacity As Double)
         NewOpacity = opacity
         ModelList = newModel
+        f_oldOpacity = newModel.Select(Function(m) m.OpacityModel).ToList()
     End Sub
 
     Public Overrides Sub Redo()
         For Each item In ModelList
-            ' NewOpacity is added, not assigned: an offset of 0.2 on models at 0.5 and 0.7 gives
-            ' 0.7 and 0.9, and a second Redo adds it again.
-            item.OpacityModel += NewOpacity
+            item.OpacityModel = NewOpacity
         Next
     End Sub
 
     Public Overrides Sub Undo()
-        For Each item In ModelList
-            item.OpacityModel -= NewOpacity
+        For i = 0 To ModelList.Count - 1
+            ModelList(i).OpacityModel = OldOpacity(i)
         Next
     End Sub
 

@@ -553,9 +553,9 @@ Namespace Controls.EditorWindows
                     Dim selectedGraphics As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(Me.DrawCanvas)
 
                     For Each g As GraphicsBase In selectedGraphics
-                        ' NewOpacity is a delta (see SetOpacity): raising 0.4 to 0.7 stores 0.3,
-                        ' and undo gives 0.7 - 0.3 = 0.4.
-                        g.Opacity = g.Opacity - TryCast(command, CombineOpacityAction).NewOpacity
+                        ' Each graphic gets back its own model's prior opacity, paired by position
+                        ' as in MouseUp.
+                        g.Opacity = TryCast(command, CombineOpacityAction).OldOpacity(selectedGraphics.IndexOf(g))
                         g.RefreshDrawing()
                     Next
                     Exit Select
@@ -688,7 +688,7 @@ Namespace Controls.EditorWindows
 
 
                     For Each g As GraphicsBase In selectedGraphics
-                        g.Opacity = g.Opacity + TryCast(command, CombineOpacityAction).NewOpacity
+                        g.Opacity = TryCast(command, CombineOpacityAction).NewOpacity
                         g.RefreshDrawing()
                     Next
                     Exit Select
@@ -744,10 +744,10 @@ Namespace Controls.EditorWindows
             Next
 
             Dim List As List(Of CombineModelInstance) = GlobalDrawingState.CombineModelSettings.ModelsList.Where(Function(k) k.IsSelected = True).Select(Function(k) k).ToList()
-            ' With nothing selected there is nothing to record. The delta must be taken before the
-            ' loop below overwrites OpacityModel.
+            ' With nothing selected there is nothing to record. The action must be made before the
+            ' loop below overwrites OpacityModel, as it keeps each model's prior value.
             If List.Count = 0 Then Return
-            _comandManager.AddAction(New CombineOpacityAction(List, (opacity - List(0).OpacityModel)))
+            _comandManager.AddAction(New CombineOpacityAction(List, opacity))
 
             For Each model As CombineModelInstance In GlobalDrawingState.CombineModelSettings.ModelsList
                 If model.IsSelected Then
