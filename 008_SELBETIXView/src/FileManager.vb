@@ -315,7 +315,9 @@ Public Class FileManager
 
 
         CreateZip(di.FullName, "selbetix")
-        ' Changed flags are cleared only after the archive step.
+        ' Changed flags are cleared only after the archive step, and not when it failed and
+        ' kept the staging folder.
+        If Directory.Exists(di.FullName) Then Return
         For Each _modelSide As ModelSide In TryCast(visual, MainWindow).CurrentModel.ModelSides
             If _modelSide.WindowLink IsNot Nothing Then
                 _modelSide.WindowLink.IsChanged = False
@@ -797,7 +799,7 @@ Public Class FileManager
     ''' <summary>
     ''' Writes "&lt;filePath&gt;.&lt;extension&gt;" from the folder at filePath and then deletes
     ''' that folder with all its contents. Callers must finish writing into the folder before
-    ''' calling this.
+    ''' calling this. A failed write shows a message and keeps the folder.
     ''' </summary>
     Sub CreateZip(ByVal filePath As String, ByVal extension As String)
         Dim pathLenght As Integer
@@ -814,6 +816,8 @@ Public Class FileManager
         Try
             zf.Save(String.Format("{0}.{1}", filePath, extension))
         Catch ex As Exception
+            MessageBox.Show("Error occured when try to save a file.")
+            Return
         End Try
         My.Computer.FileSystem.DeleteDirectory(filePath, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
 
