@@ -546,19 +546,19 @@ Public Class FileManager
             xmlAttribute = xmlDoc.CreateAttribute("Left")
             ' Values are formatted with en-US, so the decimal separator is a dot whatever the
             ' user's locale.
-            xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).Left)
+            xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).Left)
             xmlNode.Attributes.Append(xmlAttribute)
             xmlAttribute = xmlDoc.CreateAttribute("Top")
-            xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).Top)
+            xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).Top)
             xmlNode.Attributes.Append(xmlAttribute)
             xmlAttribute = xmlDoc.CreateAttribute("Right")
-            xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).Right)
+            xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).Right)
             xmlNode.Attributes.Append(xmlAttribute)
             xmlAttribute = xmlDoc.CreateAttribute("Bottom")
-            xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).Bottom)
+            xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).Bottom)
             xmlNode.Attributes.Append(xmlAttribute)
             xmlAttribute = xmlDoc.CreateAttribute("OriginalAngle")
-            xmlAttribute.Value = String.Format(cultureInfo, images(index).OriginalAngle)
+            xmlAttribute.Value = String.Format(cultureInfo, "{0}", images(index).OriginalAngle)
             xmlNode.Attributes.Append(xmlAttribute)
             xmlAttribute = xmlDoc.CreateAttribute("Index")
             xmlAttribute.Value = indexes(index)
@@ -572,23 +572,23 @@ Public Class FileManager
                 xmlNode.Attributes.Append(xmlAttribute)
 
                 xmlAttribute = xmlDoc.CreateAttribute("Thickness")
-                xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).Thickness)
+                xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).Thickness)
                 xmlNode.Attributes.Append(xmlAttribute)
 
                 xmlAttribute = xmlDoc.CreateAttribute("A")
-                xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).A)
+                xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).A)
                 xmlNode.Attributes.Append(xmlAttribute)
 
                 xmlAttribute = xmlDoc.CreateAttribute("R")
-                xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).R)
+                xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).R)
                 xmlNode.Attributes.Append(xmlAttribute)
 
                 xmlAttribute = xmlDoc.CreateAttribute("G")
-                xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).G)
+                xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).G)
                 xmlNode.Attributes.Append(xmlAttribute)
 
                 xmlAttribute = xmlDoc.CreateAttribute("B")
-                xmlAttribute.Value = String.Format(cultureInfo, imagesProperties(index).B)
+                xmlAttribute.Value = String.Format(cultureInfo, "{0}", imagesProperties(index).B)
                 xmlNode.Attributes.Append(xmlAttribute)
             Else
                 ' Plain images get AdditionalMark 0, which OpenZip reads back as a
@@ -1191,7 +1191,7 @@ Public Class FileManager
                         Else
                             ' The angle is applied only when it is not a multiple of 90. For
                             ' example, 45 is applied and 180 is not.
-                            Dim shape = New GraphicsImage(savedImages(savedImageIndex).Left, savedImages(savedImageIndex).Top, savedImages(savedImageIndex).Right, savedImages(savedImageIndex).Bottom, 1, Colors.Transparent, tempImage, 0)
+                            Dim shape = New GraphicsImage(Double.Parse(savedImages(savedImageIndex).Left, cultureInfo), Double.Parse(savedImages(savedImageIndex).Top, cultureInfo), Double.Parse(savedImages(savedImageIndex).Right, cultureInfo), Double.Parse(savedImages(savedImageIndex).Bottom, cultureInfo), 1, Colors.Transparent, tempImage, 0)
                             If Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo) Mod 90 <> 0 Then
                                 shape.OriginalAngle = Double.Parse(savedImages(savedImageIndex).OriginalAngle, cultureInfo)
                                 shape.RefreshDrawing()
