@@ -456,11 +456,16 @@ Public Class FileManager
 
     ''' <summary>
     ''' A canvas containing any GraphicsImage is not written. A message is shown and the Save As
-    ''' dialog opens instead.
+    ''' dialog opens instead. A visual that is no canvas, such as the main window, shows the
+    ''' message and writes nothing.
     ''' </summary>
     Private Sub SaveToXml(ByVal visual As FrameworkElement, ByVal fileName As String)
         Dim dc As DrawingCanvas
         dc = TryCast(visual, DrawingCanvas)
+        If dc Is Nothing Then
+            MessageBox.Show("This file can't be save in xml format. Please select another file format.")
+            Return
+        End If
         dc.SelectAll()
         Dim list As List(Of GraphicsBase) = HelperFunctions.GetSelectedGraphicCollection(dc)
         dc.UnselectAll()
