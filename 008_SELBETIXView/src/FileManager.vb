@@ -1026,7 +1026,8 @@ Public Class FileManager
             End If
             ' "C:\a\Cover.selbetix" gives the model name "Cover".
             GlobalDrawingState.CombineModelSettings.CurrentModelName = currentModelName
-            My.Computer.FileSystem.DeleteDirectory(fileName, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
+            ' An archive that could not be read leaves no folder to delete.
+            If Directory.Exists(fileName) Then My.Computer.FileSystem.DeleteDirectory(fileName, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
 
         Else
             Cancel = True
