@@ -226,6 +226,7 @@ Public Class FileManager
                         m_Encoder.Save(stream)
                     End Using
                 Catch e As Exception
+                    MessageBox.Show("Error occured when try to save a file.")
                 End Try
             Else
                 SaveUsingEncoder((TryCast(visual, CombineWindow).defaultLayer), filePath, m_Encoder, tempColor, New System.Windows.Point(1, 1))
@@ -411,7 +412,7 @@ Public Class FileManager
 
     ''' <summary>
     ''' An encoder can be saved only once, so callers pass a new one each time. Errors from
-    ''' creating or writing the file are caught here.
+    ''' creating or writing the file are caught here and shown in a message.
     ''' </summary>
     Private Sub SaveUsingEncoder(ByVal visual As FrameworkElement, ByVal fileName As String, ByVal encoder As BitmapEncoder, ByVal background As Color, ByVal scale As System.Windows.Point)
 
@@ -423,6 +424,7 @@ Public Class FileManager
                 encoder.Save(stream)
             End Using
         Catch e As Exception
+            MessageBox.Show("Error occured when try to save a file.")
         End Try
     End Sub
 
