@@ -736,7 +736,7 @@ Namespace Controls.EditorWindows
         End Sub
 
         ''' <summary>
-        ''' The delta is taken from the first selected model.
+        ''' The step records each selected model's prior opacity before the new one is set.
         ''' </summary>
         Public Sub SetOpacity(ByVal opacity As Double)
             For Each g As GraphicsBase In HelperFunctions.GetSelectedGraphicCollection(defaultLayer.DrawCanvas)
